@@ -1,0 +1,4 @@
+Partial Class NTSFORM
+    Inherits DevExpress.XtraEditors.XtraForm
+
+End Class

@@ -1,0 +1,54 @@
+Public Class NTSUIFORM
+    Inherits System.Windows.Forms.Panel
+
+    Sub New()
+        'setting per shortcuts() 
+        dttShortCuts.Columns.Add(CStr(eTranslateCode.sct_Usa_CancelButton), GetType(Boolean))
+        dttShortCuts.Columns.Add(CStr(eTranslateCode.sct_AcceptButton), GetType(Boolean))
+        dttShortCuts.Columns.Add(CStr(eTranslateCode.sct_KeyPreview), GetType(Boolean))
+        dttShortCuts.Columns.Add(CStr(eTranslateCode.sct_ctrl_button_name), GetType(String))
+        dttShortCuts.Columns.Add(CStr(eTranslateCode.sct_ctrl_Text), GetType(String))
+        dttShortCuts.AcceptChanges()
+
+    End Sub
+    Public Overloads Property Enabled As Boolean
+        Get
+            Return MyBase.Enabled
+        End Get
+        Set(value As Boolean)
+            MyBase.Enabled = value
+        End Set
+    End Property
+
+
+    Public bModal As Boolean = False
+    Public nIstanceID As Integer = 0
+    Public strChildText As String = ""
+
+    Public oCtrlFocusBeforeShowModalform As Control = Nothing
+
+    ''' <summary>
+    ''' Zoom multiplier, so 1.4 means 140%.
+    ''' </summary>
+    Public dPercZoom As Decimal = 1.4D
+
+    Public dttShortCuts As New DataTable
+
+
+    ''' <summary>
+    ''' Tapping the bare panel hides the on-screen keyboard.
+    ''' </summary>
+    Private Sub UIFORM_Click(sender As Object, e As EventArgs) Handles Me.Click
+        SoftKeyboard.hideKeyBoard()
+    End Sub
+
+    Private Sub NTSUIFORM_MouseDown(sender As Object, e As MouseEventArgs) Handles MyBase.MouseDown
+
+        ' Fires only when exactly Ctrl and Shift are held. The host form must be frmMain. Any
+        ' other form, or no form, makes the call throw.
+        If Control.ModifierKeys = (Keys.Control Or Keys.Shift) AndAlso Control.ModifierKeys <> (Keys.Alt) Then
+            CType(Me.FindForm, frmMain).CtrlShiftClick(Me)
+        End If
+    End Sub
+
+End Class

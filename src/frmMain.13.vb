@@ -1,0 +1,247 @@
+Imports DevExpress.Utils
+Imports System.Drawing.Printing
+Imports DevExpress.XtraPrinting.Native
+Imports DevExpress.XtraPrinting
+Imports DevExpress.XtraEditors
+Imports System.Net.Mail
+Imports DevExpress.XtraRichEdit.Export
+Imports DevExpress.XtraRichEdit.API.Native
+
+Partial Public Class frmMain
+    Inherits NTSFORM
+
+    Private kUHrioFw71 As Boolean
+
+#Region "SetDataInControl"
+
+    Public Sub SetDataInGrid(ByVal ctrl As System.Windows.Forms.Control, _
+                             ByVal strValue As String, _
+                             ByRef strMsg() As String, _
+                             ByVal nItem As Integer)
+        Try
+            'N.B. Le seguenti righe dovrebbero avere tutte lo stesso codice breakNotifyKey:55k|#ROW3889?B.t7.Selected:0
+            Dim nCnt As Integer = 0
+            Dim nRiga As Integer = 0
+            ' Messages from nItem onward that share this prefix form one batch, and the loop ends
+            ' at the first message without it.
+            Dim strTesta = strMsg(nItem).Substring(0, strMsg(nItem).IndexOf(ConstSession.BreakNotifyKey) + 6)
+            Dim n0 As Integer = 0
+            Dim grGrid As ZALLAVEXGrid = ctrl
+            n0 = grGrid.DataSource.Position
+
+            ' Edits go to a copy, so the grid is rebound once, and an exception mid-batch leaves
+            ' the grid's rows unchanged.
+            Dim dt As DataTable = CType(grGrid.DataSource.DataSource, DataTable).Copy()
+            dt.BeginLoadData()
+
+            For index As Integer = nItem To strMsg.Length - 1
+                If strMsg(index).StartsWith(strTesta & "#ROW") Then
+                    strValue = strMsg(index).Substring(strTesta.Length)
+                    strMsg(index) = ""
+
+                    Dim values() As String = strValue.Split(New Char() {"|"c})
+                    Dim nPos As Integer = 0
+                    Dim dr1 As DataRow = dt.NewRow()
+                    For nCnt = 1 To values.Length - 1
+                        ' The value starts one character after the delimiter. A pair without the
+                        ' delimiter makes Substring(0, -1) throw, and the Catch reports the whole
+                        ' batch.
+                        nRiga = values(nCnt).IndexOf(ConstSession.NewDelimitedKey)
+                        ' Escapes are undone only after splitting on "|", so restored text cannot
+                        ' split the pair list.
+                        Dim val As Object = values(nCnt).Substring(nRiga + 1).Replace(ConstSession.BreakCRLFKey, System.Environment.NewLine).Replace(ConstSession.BreakNotifyKey, ConstSession.NewDelimitedKey).Replace(ConstSession.EscapeNewDelimitedKey, ConstSession.EscapeNewDelimitedKey2)
+                        If dt.Columns.Contains(values(nCnt).Substring(0, nRiga)) Then
+                            With dr1
+                                Select Case dt.Columns(values(nCnt).Substring(0, nRiga)).DataType
+                                    ' Empty text cannot go into Date or Decimal columns, so Date
+                                    ' becomes DBNull and Decimal becomes 0.
+                                    Case GetType(Date)
+                                        If val.ToString = "" Then val = DBNull.Value
+                                    Case GetType(Decimal)
+                                        If val.ToString = "" Then val = 0
+                                End Select
+                                .Item(values(nCnt).Substring(0, nRiga)) = val
+                                AggiustaFormatCella(grGrid, values(nCnt).Substring(0, nRiga), val)
+                            End With
+                        End If
+                    Next
+                    ' An index past the last row appends; otherwise the row is inserted and later
+                    ' rows shift down. With 3 rows, index 5 lands at 3 and index 1 inserts at 1.
+                    If CInt(values(0).Substring(9)) > dt.Rows.Count - 1 Then
+                        dt.Rows.Add(dr1)
+                        nPos = dt.Rows.Count - 1
+                    Else
+                        nPos = CInt(values(0).Substring(9))
+                        dt.Rows.InsertAt(dr1, nPos)
+                    End If
+
+                ElseIf strMsg(index).StartsWith(strTesta & "#CELL") Then
+                    strValue = strMsg(index).Substring(strTesta.Length)
+                    strMsg(index) = ""
+
+                    Dim values() As String = strValue.Split(New Char() {"|"c})
+                    nRiga = values(1).IndexOf(":"c)
+                    Dim val As Object = values(1).Substring(nRiga + 1).Replace(ConstSession.BreakCRLFKey, System.Environment.NewLine).Replace(ConstSession.BreakNotifyKey, ConstSession.NewDelimitedKey).Replace(ConstSession.EscapeNewDelimitedKey, ConstSession.EscapeNewDelimitedKey2)
+                    ' Row indexes beyond the table are ignored. A negative one skips the write but
+                    ' still adjusts the format.
+                    If dt.Rows.Count > CInt(values(0).Substring(11)) Then
+                        If dt.Columns.Contains(values(1).Substring(0, nRiga)) Then
+                            Select Case dt.Columns(values(1).Substring(0, nRiga)).DataType
+                                Case GetType(Date)
+                                    If val.ToString = "" Then val = DBNull.Value
+                                Case GetType(Decimal)
+                                    If val.ToString = "" Then val = 0
+                            End Select
+                            If CInt(values(0).Substring(11)) < 0 Then
+                            Else
+                                dt.Rows(CInt(values(0).Substring(11)))(values(1).Substring(0, nRiga)) = val
+                            End If
+                            AggiustaFormatCella(grGrid, values(1).Substring(0, nRiga), val)
+
+                            ' If the user is on this cell, the open editor is discarded rather
+                            ' than left over the new value.
+                            If grGrid.DefaultView.FocusedRowHandle = CInt(values(0).Substring(11)) AndAlso
+                                    grGrid.DefaultView.FocusedColumn IsNot Nothing AndAlso
+                                    grGrid.DefaultView.FocusedColumn.Name = values(1).Substring(0, nRiga) Then
+                                If grGrid.DefaultView.ActiveEditor IsNot Nothing Then
+                                    grGrid.DefaultView.ActiveEditor.Dispose()
+                                End If
+                            End If
+                        End If
+                    End If
+                ElseIf strMsg(index).StartsWith(strTesta & "#DELROW") Then
+                    strValue = strMsg(index).Substring((strTesta & "#DELROW").Length)
+                    strMsg(index) = ""
+                    If dt.Rows.Count > CInt(strValue) Then
+                        dt.Rows(CInt(strValue)).Delete()
+                    End If
+                    ' AcceptChanges removes the deleted row at once, so later row indexes in the
+                    ' same batch count only the remaining rows.
+                    dt.AcceptChanges()
+                ElseIf strMsg(index).StartsWith(strTesta & "#CLEARROW") Then
+                    dt.Clear()
+                    strMsg(index) = ""
+                    dt.AcceptChanges()
+                Else
+                    ' The first message outside the batch ends it, and it and later ones stay for
+                    ' the caller.
+                    Exit For
+                End If
+            Next
+
+            dt.AcceptChanges()
+            dt.EndLoadData()
+
+            ' The scroll position is kept across the rebind, and -1 means there is no scroll bar.
+            Dim nScrollV_PreviousValue As Integer = -1
+            If grGrid.oView.SOLNONEXVscrollBar IsNot Nothing Then nScrollV_PreviousValue = grGrid.oView.SOLNONEXVscrollBar.Value
+            kUHrioFw71 = True
+            grGrid.DataSource.DataSource = dt.Copy()
+            kUHrioFw71 = False
+            ' The previous row is restored only if it still exists after the batch.
+            If n0 > -1 And n0 < dt.Rows.Count And grGrid.DataSource.Position <> n0 Then grGrid.DataSource.Position = n0
+
+            ' The grid holds its own copy, so clearing dt does not empty it.
+            dt.Clear()
+            If nScrollV_PreviousValue <> -1 Then
+                grGrid.oView.SOLNONEXVscrollBar.Value = nScrollV_PreviousValue
+            End If
+        Catch ex As Exception
+            MessageBox.Show(Me, ex.ToString, TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+        End Try
+    End Sub
+
+    Public Sub AggiustaFormatCella(ByRef grGrid As ZALLAVEXGrid, strColName As String, ByRef oValore As Object)
+        If Not (IsNumeric(oValore)) Then Exit Sub
+
+        Dim newDocDetail As ZALLAVEXGridColumn = Nothing
+        newDocDetail = grGrid.DefaultView.Columns.ColumnByName(strColName)
+        If newDocDetail IsNot Nothing Then
+            If newDocDetail.SOLNONEXTipoColonna = ConstSession.TipoControllo.Numerico AndAlso newDocDetail.strZoomTable = "" Then
+                ' Columns whose name contains "id" in any case are never formatted here.
+                If newDocDetail.Name.ToLower.Contains("id") = False Then
+                    ' Only a column still without a format gets one, so the first numeric value
+                    ' received fixes its decimals.
+                    If newDocDetail.ColumnEdit.DisplayFormat.FormatType = DevExpress.Utils.FormatType.None Then
+                        newDocDetail.ColumnEdit.DisplayFormat.FormatType = DevExpress.Utils.FormatType.Custom
+                        Dim nNumCifreDecimali As Integer = 0
+                        ' Counts the digits after the part Val can read, minus the separator. For
+                        ' "3,25", Val reads 3 and leaves ",25", giving 2 and format "n00". With
+                        ' nothing left the result is -1, giving "n0".
+                        nNumCifreDecimali = oValore.ToString.Substring(Val(oValore.ToString).ToString.Length).Length - 1
+                        If nNumCifreDecimali <= 0 Then
+                            newDocDetail.ColumnEdit.DisplayFormat.FormatString = "n0"
+                        Else
+                            newDocDetail.ColumnEdit.DisplayFormat.FormatString = "n" & "".PadLeft(nNumCifreDecimali, "0"c)
+                        End If
+                    End If
+                End If
+            End If
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' There is no Catch here, so a malformed message throws to the caller.
+    ''' </summary>
+    Public Sub SetDataInTreeView(ByVal ctrl As System.Windows.Forms.Control, _
+                                 ByVal strValue As String)
+        Dim nCnt As Integer = 0
+        Dim nRiga As Integer = 0
+
+        Dim treeMain As ZALLAVEXTreeView = ctrl
+        If strValue.StartsWith("INSERT") Then
+            ' Fields split on "?": 1 and 2 name the parent, 3 and 4 the new node, 5 its text, and
+            ' 6 and 7 its image indexes.
+            Dim values() As String = strValue.Split(New Char() {"?"c})
+            Dim node As New TreeNode
+            node.Name = values(3)
+            node.Tag = values(3) & "" & values(4)
+            node.Text = "" & values(5).Replace(ConstSession.BreakNotifyKey, "")
+            node.ImageIndex = CInt(values(6))
+            node.SelectedImageIndex = CInt(values(7))
+            If values(1).StartsWith(ConstSession.StringaVuota) Then
+                treeMain.Nodes.Add(node)
+            Else
+                ' Find searches all levels. A parent must match both name and Tag, and with no
+                ' match the node is not added.
+                Dim nodo() As TreeNode = treeMain.Nodes.Find(values(1), True)
+                For nCnt = 0 To nodo.Length - 1
+                    If nodo(nCnt).Tag.ToString = values(1) & "" & values(2) Then
+                        nodo(nCnt).Nodes.Add(node)
+                    End If
+                Next
+            End If
+        ElseIf strValue.StartsWith("RENAME") Then
+            Dim values() As String = strValue.Split(New Char() {"?"c})
+            Dim nodo() As TreeNode = treeMain.Nodes.Find(values(1), True)
+            For nCnt = 0 To nodo.Length - 1
+                If nodo(nCnt).Tag.ToString = values(1) & "" & values(2) Then
+                    nodo(nCnt).Text = "" & values(3).Replace(ConstSession.BreakNotifyKey, "")
+                End If
+            Next
+        ElseIf strValue.StartsWith("CHANGEICON") Then
+            Dim values() As String = strValue.Split(New Char() {"?"c})
+            Dim nodo() As TreeNode = treeMain.Nodes.Find(values(1), True)
+            For nCnt = 0 To nodo.Length - 1
+                ' Only the name is checked, so every node with it changes. "4_5" gives image 4 and
+                ' selected image 5.
+                nodo(nCnt).ImageIndex = CInt(values(3).Split(New Char() {"_"c})(0))
+                nodo(nCnt).SelectedImageIndex = CInt(values(3).Split(New Char() {"_"c})(1))
+            Next
+        ElseIf strValue.StartsWith("DELETE") Then
+            Dim values() As String = strValue.Split(New Char() {"?"c})
+            Dim nodo() As TreeNode = treeMain.Nodes.Find(values(1), True)
+            ' Find returns an array, so removing nodes inside the loop does not disturb it.
+            For nCnt = 0 To nodo.Length - 1
+                If nodo(nCnt).Tag.ToString = values(1) & "" & values(2) Then
+                    nodo(nCnt).Remove()
+                End If
+            Next
+        ElseIf strValue.StartsWith("#CLEARROW") Then
+            treeMain.Nodes.Clear()
+        End If
+    End Sub
+
+#End Region
+
+End Class
