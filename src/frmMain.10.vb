@@ -105,6 +105,14 @@ Partial Public Class frmMain
     End Function
 
     ''' <summary>
+    ''' Tells the server which screen is now in front: "form|instance|form|ACTIVATED". Its reply
+    ''' is applied like any other.
+    ''' </summary>
+    Public Sub AggiornaChildAttivo(ByVal strForm As String, ByVal nIstanceID As Integer)
+        ProcessServerMessage(InviaRicevi(strForm & cSH & nIstanceID.ToString & cSH & strForm & cSH & "ACTIVATED"))
+    End Sub
+
+    ''' <summary>
     ''' Every existing entry ages by one, and the new entry takes order 0. Example: orders 0,1
     ''' become 1,2, plus a new 0.
     ''' </summary>

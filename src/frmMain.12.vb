@@ -94,7 +94,7 @@ Partial Public Class frmMain
                     strImage = ""
                 End If
 
-                img = ConvertStringToImage(strImage)
+                img = IS_StringToImage(strImage)
 
                 If Not img Is Nothing Then
                     Dim bmpImg As New System.Drawing.Bitmap(img)

@@ -14,6 +14,79 @@ Partial Public Class frmMain
 
 #Region "SetDataInControl"
 
+    ''' <summary>
+    ''' Applies a server reply to the open screens. A reply is a list of lines separated by
+    ''' Chr(10), each one of:
+    ''' - "form|instance|control|KEY=VALUE": a layout key (as CreaChild reads them) for a control
+    '''   of an open screen: TEXT, VISIBLE, ENABLED, BACKCOLOR, FORECOLOR, SIZE, LOCATION,
+    '''   AUTOSIZE, CHECKED, SELECTEDINDEX, IMAGE, SOUND, GRIDCOLUMNS, AUTOCOMPLETE,
+    '''   FILE=ext?content, WEBNAVIGATE, WEBDOCUMENT, SETFOCUS; CLOSE= on the form itself closes it;
+    ''' - "form|instance|grid|" followed by ConstSession.BreakNotifyKey and a 5-character batch
+    '''   code, then #ROW/#CELL/#DELROW/#CLEARROW: rows for SetDataInGrid;
+    ''' - "form|instance|tree|INSERT?…" (RENAME, CHANGEICON, DELETE, #CLEARROW): SetDataInTreeView;
+    ''' - a layout starting with "CTRL=FORM": a new screen for CreaChild;
+    ''' - "MSG=text", or Chr(5) followed by an error: a message shown to the user.
+    ''' </summary>
+    Public Sub ProcessServerMessage(ByVal strMessage As String)
+        If strMessage Is Nothing OrElse strMessage.Trim = "" Then Exit Sub
+        Dim strLines() As String = strMessage.Split(Chr(10))
+        For nItem As Integer = 0 To strLines.Length - 1
+            Dim strLine As String = strLines(nItem).TrimEnd(Chr(13))
+            Try
+                If strLine.Trim = "" Then Continue For
+                If strLine.StartsWith("CTRL=FORM") Then
+                    CreaChild(strLine, Nothing, False, Nothing)
+                    Continue For
+                End If
+                If strLine.StartsWith("MSG=") Or strLine.StartsWith(Chr(5)) Then
+                    MessageBox.Show(Me, strLine.Substring(If(strLine.StartsWith(Chr(5)), 1, 4)), TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    Continue For
+                End If
+                Dim strParts() As String = strLine.Split(New Char() {"|"c}, 4)
+                If strParts.Length < 4 OrElse Not IsNumeric(strParts(1)) Then Continue For
+                Dim oForm As NTSUIFORM = Nothing
+                If Not TrovaFormAperto(strParts(0), CInt(strParts(1)), oForm) Then Continue For
+                Dim ctrl As Control = SOLNONEXFindControlByName(oForm, strParts(2))
+                If ctrl Is Nothing Then Continue For
+                Dim strValue As String = strParts(3)
+                If strValue.StartsWith(ConstSession.BreakNotifyKey) Then
+                    SetDataInGrid(ctrl, strValue, strLines, nItem)
+                    Continue For
+                End If
+                If TypeOf ctrl Is ZALLAVEXTreeView AndAlso strValue.IndexOf("="c) = -1 Then
+                    SetDataInTreeView(ctrl, strValue)
+                    Continue For
+                End If
+                If strValue.IndexOf("="c) = -1 Then Continue For
+                Dim strKey As String = strValue.Substring(0, strValue.IndexOf("="c)).Trim.ToUpper
+                strValue = strValue.Substring(strValue.IndexOf("="c) + 1)
+                Select Case strKey
+                    Case "TEXT" : SetText(ctrl, strValue)
+                    Case "VISIBLE" : SetVisible(ctrl, strValue)
+                    Case "ENABLED" : SetEnable(ctrl, strValue = cTRUE)
+                    Case "BACKCOLOR" : setBackColor(ctrl, strValue)
+                    Case "FORECOLOR" : setForeColor(ctrl, strValue)
+                    Case "SIZE" : SetSize(ctrl, strValue)
+                    Case "LOCATION" : SetLocation(ctrl, strValue)
+                    Case "AUTOSIZE" : SetAutoSize(ctrl, strValue)
+                    Case "CHECKED" : SetChecked(ctrl, strValue)
+                    Case "SELECTEDINDEX" : SetSelectedIndex(ctrl, strValue)
+                    Case "IMAGE" : SetImage(oForm, ctrl, strValue, False)
+                    Case "SOUND" : PlaySound(oForm, ctrl, strValue)
+                    Case "GRIDCOLUMNS" : SetGridColumns(ctrl, strValue)
+                    Case "AUTOCOMPLETE" : ShowAutocomplete(ctrl, strValue)
+                    Case "FILE" : ShowFile(oForm, ctrl, strValue.Substring(strValue.IndexOf("?"c) + 1), strValue.Substring(0, Math.Max(strValue.IndexOf("?"c), 0)), False, False, False)
+                    Case "WEBNAVIGATE" : WebNavigate(ctrl, strValue)
+                    Case "WEBDOCUMENT" : WebDocText(ctrl, strValue)
+                    Case "SETFOCUS" : ctrl.Focus()
+                    Case "CLOSE" : ChiudiChild(oForm, True, False)
+                End Select
+            Catch ex As Exception
+                MessageBox.Show(Me, ex.ToString, TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            End Try
+        Next
+    End Sub
+
     Public Sub SetDataInGrid(ByVal ctrl As System.Windows.Forms.Control, _
                              ByVal strValue As String, _
                              ByRef strMsg() As String, _

@@ -29,7 +29,7 @@ Partial Public Class frmMain
 
 #Region "Variables"
     Dim GrigliaColorRowSelected As Color
-    Private SKCodeList As List(Of String)
+    Private SKCodeList As New List(Of String)
 #End Region
 
 #Region "GRID Column Creation"
@@ -110,8 +110,8 @@ Partial Public Class frmMain
                 myRepository.AutoHeight = False
                 myRepository.Appearance.BackColor = GrigliaColorRowSelected
                 .ColumnEdit = myRepository
-                AddHandler myRepository.KeyDown, AddressOf CTRL_MemoKeyDown
-                AddHandler myRepository.KeyPress, AddressOf CTRL_MemoKeyPress
+                AddHandler myRepository.KeyDown, AddressOf GridMemoEdit_KeyDown
+                AddHandler myRepository.KeyPress, AddressOf GridMemoEdit_KeyPress
             Else
                 Dim myRepository As New DevExpress.XtraEditors.Repository.RepositoryItemButtonEdit
                 myRepository.AutoHeight = False
@@ -127,11 +127,11 @@ Partial Public Class frmMain
                 myRepository.Buttons(0).Width = NN(18)
                 myRepository.Appearance.BackColor = GrigliaColorRowSelected
 
-                AddHandler myRepository.KeyPress, AddressOf CTRL_GridKeyPress
-                AddHandler myRepository.Enter, AddressOf FGR_FieldSetFocus
-                AddHandler myRepository.MouseUp, AddressOf FGR_FieldMouseClick
-                AddHandler myRepository.Validating, AddressOf FGR_ValidateDataCol
-                AddHandler myRepository.KeyDown, AddressOf FGR_pressKey
+                AddHandler myRepository.KeyPress, AddressOf GridButtonEdit_KeyPress
+                AddHandler myRepository.Enter, AddressOf GridButtonEdit_Enter
+                AddHandler myRepository.MouseUp, AddressOf GridButtonEdit_MouseUp
+                AddHandler myRepository.Validating, AddressOf GridButtonEdit_Validating
+                AddHandler myRepository.KeyDown, AddressOf GridButtonEdit_KeyDown
                 ' The art letter after "-" picks the smart-button kind. The -n/-o/-t/-m flags may
                 ' appear anywhere and switch single options off.
                 If strNewValue(7).Substring(5).StartsWith(NTSCLNVariable.varSmartBtnAll) Then
@@ -146,8 +146,8 @@ Partial Public Class frmMain
                     If strNewValue(7).Substring(5).Contains("-t") Then .SOLNONEXSmartArt_Recent = False
                     If strNewValue(7).Substring(5).Contains("-m") Then .SOLNONEXSmartArt_Menu = False
 
-                    AddHandler myRepository.KeyUp, AddressOf FGR_ItemKeyUp
-                    AddHandler myRepository.ButtonClick, AddressOf FGR_ButtonEditClick
+                    AddHandler myRepository.KeyUp, AddressOf GridButtonEdit_KeyUp
+                    AddHandler myRepository.ButtonClick, AddressOf GridButtonEdit_ButtonClick
                 End If
 
                 If .SOLNONEXTipoColonna = NTSCLNField.Field_Date Then ' Field_Date
@@ -213,7 +213,7 @@ Partial Public Class frmMain
             ' Menus are created only when missing, so an existing menu is kept.
             If NewColumn.ColumnEdit.ContextMenu Is Nothing Then NewColumn.ColumnEdit.ContextMenu = New ContextMenu
             If NewColumn.ColumnEdit.ContextMenuStrip Is Nothing Then NewColumn.ColumnEdit.ContextMenuStrip = New ContextMenuStrip
-            AddHandler NewColumn.ColumnEdit.MouseUp, AddressOf GRD_MouseUp
+            AddHandler NewColumn.ColumnEdit.MouseUp, AddressOf GridContext_MouseDown
         End If
 
         ' The DataColumn name equals FieldName, so the grid binds to it. Types other than number
@@ -266,7 +266,7 @@ Partial Public Class frmMain
                 fsSource.Close()
                 fsSource = Nothing
 
-                UploadJob(sender, strFile, strDir__)
+                DownloadChunkFileToDB(sender, strFile, strDir__)
                 ' Exit Sub still runs Finally, but the operations request below is not sent on
                 ' this path.
                 Exit Sub
@@ -290,16 +290,16 @@ Partial Public Class frmMain
                 ' left as it is here.
                 SKCodeList.Clear()
                 For i As Integer = 1 To oFileDialog.FileNames.Length - 1
-                    SKCodeList.Add(oFileDialog.FileNames.Item(i))
+                    SKCodeList.Add(oFileDialog.FileNames(i))
                 Next
 
-                strFile = oFileDialog.FileNames.Item(0)
+                strFile = oFileDialog.FileNames(0)
                 strFileName = CopyFile(sender, strFile, strDirSBS, nMaxMbSize)
 
                 If strFileName.Trim = "" Then
 
                 Else
-                    UploadJob(sender, strFile, strFileName)
+                    DownloadChunkFileToDB(sender, strFile, strFileName)
                 End If
             End If
 
@@ -392,7 +392,7 @@ NextFile:
                 ' Queued files are checked against a fixed 10 MB limit, not the caller's
                 ' nMaxMbSize. Each run of skipped files nests one more call deep.
                 Dim strNextFileName As String = CopyFile(FORM, strNextFile, Directory, 10)
-                If strNextFileName.Trim <> "" Then UploadJob(FORM, strNextFile, strNextFileName)
+                If strNextFileName.Trim <> "" Then DownloadChunkFileToDB(FORM, strNextFile, strNextFileName)
             Else
                 strRequest = FORM.Name & NTSCLNMask.varSep & FORM.nIstanceID.ToString & NTSCLNVariable.varModule_GrpBox_Operations
                 strResult = InviaRicevi(strRequest)

@@ -56,12 +56,12 @@ Partial Public Class frmMain
             fs.Close()
             fs = Nothing
 
-            If SJOrTpI2QK.Count > 0 Then
+            If SKCodeList.Count > 0 Then
                 Dim strfileDB As String
                 Dim strOutDir As String = System.IO.Path.GetDirectoryName(o)
-                strfileDB = SJOrTpI2QK(0)
-                SJOrTpI2QK.RemoveAt(0)
-                Dim strfilDir As String = EGASyHmns0(otility, strfileDB, strOutDir, 10)
+                strfileDB = SKCodeList(0)
+                SKCodeList.RemoveAt(0)
+                Dim strfilDir As String = CopyFile(otility, strfileDB, strOutDir, 10)
                 If strfilDir.Trim <> "" Then
                     DownloadChunkFileToDB(otility, strfileDB, strfilDir)
                 End If
@@ -121,13 +121,13 @@ Partial Public Class frmMain
     Public Sub DisponiComandiToolbar(ByRef oToolbar As System.Windows.Forms.Control)
         If oUYsOfyCgf Then Exit Sub
         If pnChild.Visible = False Then
-            If pnChildNoEsiste().Tag Is Nothing Then
+            If Timer3.Tag Is Nothing Then
                 Dim aNewArray As New ArrayList
                 aNewArray.Add(oToolbar)
-                pnChildNoEsiste().Tag = aNewArray
+                Timer3.Tag = aNewArray
             Else
-                If Not CType(pnChildNoEsiste().Tag, ArrayList).Contains(oToolbar) Then
-                    CType(pnChildNoEsiste().Tag, ArrayList).Add(oToolbar)
+                If Not CType(Timer3.Tag, ArrayList).Contains(oToolbar) Then
+                    CType(Timer3.Tag, ArrayList).Add(oToolbar)
                 End If
             End If
         Else
@@ -341,6 +341,14 @@ Partial Public Class frmMain
                 MessageBox.Show(Me, ex.ToString, TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             End If
         End Try
+    End Sub
+
+    ''' <summary>An information popup in the corner of the screen, like the label's copy notice.</summary>
+    Public Sub MsgBoxInfoPopUp(ByVal strTesto As String)
+        Dim oInfo As New DevExpress.XtraBars.Alerter.AlertInfo(TTLMSG, strTesto)
+        Dim oAlert As New ZALLAVEXAlertPopUp
+        oAlert.ShowCloseButton = True
+        oAlert.Show(Me, oInfo)
     End Sub
 
     Private Function IsInsideStartupPath(ByVal strPath As String) As Boolean

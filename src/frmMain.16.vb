@@ -288,7 +288,7 @@ Partial Public Class frmMain
                 lvMenuPopup.Name = trd_T40.prm_100
                 lvMenuPopup.HeaderStyle = ColumnHeaderStyle.None
                 AddHandler lvMenuPopup.MouseMove, AddressOf lvMenuPopup_MouseMove
-                AddHandler lvMenuPopup.MouseUp, AddressOf lvMenuPopup_MouseUp
+                AddHandler lvMenuPopup.MouseUp, AddressOf ToolbarMenu_MouseUp
                 lvMenuPopup.View = View.Details
                 lvMenuPopup.Columns.Add(New ColumnHeader)
                 lvMenuPopup.Columns(0).Width = NN(480)

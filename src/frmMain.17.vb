@@ -42,7 +42,7 @@ Partial Public Class frmMain
             ' An item whose Tag matches this message is handled locally by dvw6BCu8Uv, and nothing
             ' is sent.
             If CType(sender, ListView).SelectedItems(0).Tag.ToString = SOLNONEXCore.mdl_Language.TranslateMSG(28898) Then
-                dvw6BCu8Uv(sender, Nothing)
+                Controllo_MouseClick(sender, Nothing)
             Else
                 Dim strCmd As String = SOLNONEXCore.mdl_Language.TranslateMSG(14782)
 
@@ -72,7 +72,7 @@ Partial Public Class frmMain
         VZHrWnKtTL.Items.Clear()
         VZHrWnKtTL.Parent = Nothing
 
-        RemoveHandler VZHrWnKtTL.MouseMove, AddressOf zm06SQ5Xvu
+        RemoveHandler VZHrWnKtTL.MouseMove, AddressOf lvMenuPopup_MouseMove
         RemoveHandler VZHrWnKtTL.MouseUp, AddressOf ToolbarMenu_MouseUp
 
         VZHrWnKtTL.Dispose()
@@ -147,7 +147,7 @@ Partial Public Class frmMain
                 ' values in columns with nMaxLen 0 or over 100 reach UFO67hEyVC.
                 If SOLNONEXCore.mdl_Language.TranslateMSG(28964).Contains(CType(e.Column, ZALLAVEXGridColumn).SOLNONEXTipoColonna) Then
                     If CType(e.Column, ZALLAVEXGridColumn).nMaxLen = 0 Or CType(e.Column, ZALLAVEXGridColumn).nMaxLen > 100 Then
-                        UFO67hEyVC(lstrValueToSend)
+                        MemorizzaTestoMemo(lstrValueToSend)
                     End If
                 End If
             End If
@@ -272,7 +272,7 @@ Partial Public Class frmMain
 
                 ' If the list would end within 40 of the form's bottom, it opens above the editor
                 ' instead: the list height and the editor height are both subtracted from Top.
-                If b35sL71tM3.Top + b35sL71tM3.Height + 40 > formBounds.Height Then
+                If b35sL71tM3.Top + b35sL71tM3.Height + 40 > Me.ClientSize.Height Then
                     b35sL71tM3.Top = b35sL71tM3.Top - (b35sL71tM3.Height) - (CType(sender, Control).Height)
                 End If
 
@@ -330,9 +330,9 @@ Partial Public Class frmMain
         ' no editor is opened. MNZ6A4kKV4 is detached meanwhile so the focus move doesn't reach
         ' it.
         If GriRowHandle(CType(oListView.Tag, ZALLAVEXGrid).oView, False, 0) < 0 Then
-            RemoveHandler CType(CType(b35sL71tM3.Tag, ZALLAVEXGrid).oView, DevExpress.XtraGrid.Views.Base.ColumnView).FocusedRowChanged, AddressOf MNZ6A4kKV4
+            RemoveHandler CType(CType(b35sL71tM3.Tag, ZALLAVEXGrid).oView, DevExpress.XtraGrid.Views.Base.ColumnView).FocusedRowChanged, AddressOf mEventGridViewFocusedRowChanged
             CTRL_ColAttivaNuovaRiga(CType(oListView.Tag, ZALLAVEXGrid), Nothing)
-            AddHandler CType(CType(oLVTemp.Tag, ZALLAVEXGrid).oView, DevExpress.XtraGrid.Views.Base.ColumnView).FocusedRowChanged, AddressOf MNZ6A4kKV4
+            AddHandler CType(CType(oLVTemp.Tag, ZALLAVEXGrid).oView, DevExpress.XtraGrid.Views.Base.ColumnView).FocusedRowChanged, AddressOf mEventGridViewFocusedRowChanged
         End If
         oGrid = CType(oLVTemp.Tag, ZALLAVEXGrid)
 
@@ -466,7 +466,7 @@ Partial Public Class frmMain
         ' msWSMjxwyT gets a synthetic single left click at (0,0).
         objButtonEdit.Name = SOLNONEXCore.mdl_Language.TranslateMSG(28552) & CType(CType(objButtonEdit.Parent, ZALLAVEXGrid).oView, DevExpress.XtraGrid.Views.Base.ColumnView).FocusedColumn.Name
 
-        msWSMjxwyT(sender, New System.Windows.Forms.MouseEventArgs(Windows.Forms.MouseButtons.Left, 1, 0, 0, 0))
+        frmMain_MouseUP(sender, New System.Windows.Forms.MouseEventArgs(Windows.Forms.MouseButtons.Left, 1, 0, 0, 0))
 
     End Sub
 
@@ -562,7 +562,7 @@ Partial Public Class frmMain
                 Exit Sub
             End If
 
-            Call yQv6jChmTK(sender, Nothing)
+            Call mEventTextBoxEnter(sender, Nothing)
         End If
     End Sub
 

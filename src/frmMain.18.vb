@@ -209,7 +209,7 @@ Partial Public Class frmMain
                                 ' The exact type name matters: derived editors such as ButtonEdit
                                 ' do not get the TAB.
                                 If sender.GetType().ToString = "DevExpress.XtraEditors.TextEdit" Then Windows.Forms.SendKeys.Send("{TAB}")
-                                dvw6BCu8Uv(ocnt2, Nothing)
+                                Controllo_MouseClick(ocnt2, Nothing)
                                 Exit Sub
                             End If
                         Next

@@ -254,7 +254,7 @@ Partial Public Class frmMain
             MessageBox.Show(Me, ex.ToString, TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
     End Sub
-    Private Sub GridFilter(e As Object, m As DevExpress.XtraGrid.Views.Base.ColumnEventArgs)
+    Private Sub GridFilter(e As Object, m As System.EventArgs)
         ChiudiMenuToolbar()
         NascondiComboGrid()
         If oUYsOfyCgf Then Exit Sub

@@ -10,7 +10,6 @@ Partial Public Class frmMain
     Dim dFFont As Decimal
     Dim DRateo As Decimal
     Dim bDrawingSuspended As Boolean
-    Declare Function SendMessage Lib "user32.dll" Alias "SendMessage" (ByVal hWnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As Boolean, ByVal lParam As Integer) As Integer
 
     Public Sub SuspendDrawing()
         bDrawingSuspended = True

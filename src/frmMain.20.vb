@@ -76,7 +76,7 @@ Partial Public Class frmMain
                 If IsNumeric(ovRow(ovRow.Table.Columns(nCnt).ColumnName)) Then
                     ' The values -1 and 0 mean no colour, so the grid's default background stays.
                     If CType(ovRow(ovRow.Table.Columns(nCnt).ColumnName), Integer) <> -1 AndAlso CType(ovRow(ovRow.Table.Columns(nCnt).ColumnName), Integer) <> 0 Then
-                        e.Appearance.BackColor = Drawing.Color.FromArgb(CType(ovRow(ovRow.Table.Columns(nCnt).ColumnName), Integer))
+                        e.Appearance.BackColor = System.Drawing.Color.FromArgb(CType(ovRow(ovRow.Table.Columns(nCnt).ColumnName), Integer))
                         e.Appearance.BackColor2 = e.Appearance.BackColor
                         bFound = True
                         Exit For
@@ -94,7 +94,7 @@ Partial Public Class frmMain
             If Not ovRow(ovRow.Table.Columns(FirstColorCol).ColumnName) Is Nothing Then
                 If IsNumeric(ovRow(ovRow.Table.Columns(FirstColorCol).ColumnName).ToString) Then
                     If CType(ovRow(ovRow.Table.Columns(FirstColorCol).ColumnName), Integer) <> -1 AndAlso CType(ovRow(ovRow.Table.Columns(FirstColorCol).ColumnName), Integer) <> 0 Then
-                        e.Appearance.BackColor = Drawing.Color.FromArgb(CType(ovRow(ovRow.Table.Columns(FirstColorCol).ColumnName), Integer))
+                        e.Appearance.BackColor = System.Drawing.Color.FromArgb(CType(ovRow(ovRow.Table.Columns(FirstColorCol).ColumnName), Integer))
                         e.Appearance.BackColor2 = e.Appearance.BackColor
                         ' Only the fallback colour forces black text, and only for light
                         ' backgrounds. One channel must be over 200 and the sum over 400.
@@ -103,7 +103,7 @@ Partial Public Class frmMain
                         If e.Appearance.BackColor.R > 200 OrElse e.Appearance.BackColor.G > 200 OrElse e.Appearance.BackColor.B > 200 Then
                             If (CInt(e.Appearance.BackColor.R) + e.Appearance.BackColor.G + e.Appearance.BackColor.B) > 400 Then
                                 e.Appearance.Options.UseForeColor = True
-                                e.Appearance.ForeColor = Drawing.Color.Black
+                                e.Appearance.ForeColor = System.Drawing.Color.Black
                             End If
                         End If
                     End If
@@ -298,18 +298,18 @@ post:
                 Exit Sub
             End If
             gForm = FindFormFromControl(CType(sender, Control))
-            PrepareFileUpload(gForm, strFiles.Length)
+            SetQueueFile(gForm, strFiles.Length)
             ' The first file is handled at once. The rest are kept in FilesToUpload, starting from
             ' index 1.
-            FilesToUpload.Clear()
+            SKCodeList.Clear()
             For i = 1 To strFiles.Length - 1
-                FilesToUpload.Add(strFiles(i))
+                SKCodeList.Add(strFiles(i))
             Next
             If strFiles.Length > 0 Then
-                Dim strResult As String = AskUploadDestination(gForm, strFiles(0), strContextMenu, 10)
+                Dim strResult As String = CopyFile(gForm, strFiles(0), strContextMenu, 10)
                 ' A blank answer from the destination prompt cancels the upload of the first file.
                 If strResult.Trim <> "" Then
-                    UploadFile(gForm, strFiles(0), strResult)
+                    DownloadChunkFileToDB(gForm, strFiles(0), strResult)
                 End If
             End If
         Catch ex As Exception

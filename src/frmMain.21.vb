@@ -176,6 +176,17 @@ Partial Public Class frmMain
         Next
     End Sub
 
+    ''' <summary>
+    ''' Keeps a copy of the last long memo text sent to the server (Report\UltimoMemo.txt), so
+    ''' the user can recover it if the server refuses it.
+    ''' </summary>
+    Public Sub MemorizzaTestoMemo(ByVal strTesto As String)
+        Try
+            IO.File.WriteAllText(Application.StartupPath & "\Report\UltimoMemo.txt", strTesto)
+        Catch ex As Exception
+        End Try
+    End Sub
+
     Public Sub MemorizzaControlloFocus(ByVal sender As Object)
         ' A grid view is not a Control, so its GridControl stands in for it before the cast.
         If sender.GetType().ToString() = "SytaVan.ZALLAVEXGridView" Then
@@ -245,15 +256,15 @@ Partial Public Class frmMain
     Public Sub Timer3_Tick(ByVal sender As Object, ByVal e As System.EventArgs)
         ' Stopped at once so the queued controls are handled in one pass. The Tag is cleared at
         ' the end so they are not handled again.
-        tmRefreshToolbar.Stop()
+        Timer3.Stop()
         Dim oCtrlTmp As Control = Nothing
         pnChildVisualizza(oCtrlTmp)
-        If tmRefreshToolbar.Tag Is Nothing Then Exit Sub
-        For i As Integer = 0 To CType(tmRefreshToolbar.Tag, ArrayList).Count - 1
-            oCtrlTmp = CType(CType(tmRefreshToolbar.Tag, ArrayList)(i), Control)
+        If Timer3.Tag Is Nothing Then Exit Sub
+        For i As Integer = 0 To CType(Timer3.Tag, ArrayList).Count - 1
+            oCtrlTmp = CType(CType(Timer3.Tag, ArrayList)(i), Control)
             DisponiComandiToolbar(oCtrlTmp)
         Next
-        tmRefreshToolbar.Tag = Nothing
+        Timer3.Tag = Nothing
         Exit Sub
     End Sub
 
@@ -262,9 +273,9 @@ Partial Public Class frmMain
         Try
             ' The timer is stopped first so the posted command runs once per start. A Nothing Tag
             ' throws and ends up in the message box.
-            tmSolnonexPosting.Stop()
+            Timer2.Stop()
             Me.Enabled = True
-            Dim strCommand As String = tmSolnonexPosting.Tag.ToString
+            Dim strCommand As String = Timer2.Tag.ToString
             bCedNonRipeti = False ' disabilita l'uso che ne fa CedNonRipetiCallback ma non è post action, è effettivamente interattivo
             Dim strErr As String = InviaRicevi(strCommand)
             ProcessServerMessage(strErr)

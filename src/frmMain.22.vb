@@ -202,7 +202,7 @@ Partial Public Class frmMain
             Me.Focus()
             ctrlIn.Focus()
             If ctrlIn.GetType().ToString = "SytaVan.ZALLAVEXGrid" Then
-                If (CType(ctrlIn, ZALLAVEXGrid)).oView.ActiveEditor Is Nothing Then CType(ctrlIn, ZALLAVEXGrid).oView.VisualizzaEditor() Else CType(ctrlIn, ZALLAVEXGrid).oView.ActiveEditor.Focus()
+                If (CType(ctrlIn, ZALLAVEXGrid)).oView.ActiveEditor Is Nothing Then CType(ctrlIn, ZALLAVEXGrid).oView.VisualizzaEditor(CType(CType(ctrlIn, ZALLAVEXGrid).oView.FocusedColumn, ZALLAVEXGridColumn).SOLNONEXTipoColonna) Else CType(ctrlIn, ZALLAVEXGrid).oView.ActiveEditor.Focus()
             End If
         Catch ex As Exception
             MessageBox.Show(Me, ex.ToString(), TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -294,7 +294,7 @@ Partial Public Class frmMain
 
             ' The random padding makes the output differ on every call for the same input. Only
             ' the positions of the padding characters are fixed.
-            Return Text.Encoding.UTF8.GetBytes(encrypted.ToString())
+            Return System.Text.Encoding.UTF8.GetBytes(encrypted.ToString())
         Catch ex As Exception
             MessageBox.Show(Me, ex.Message & vbCrLf & ex.StackTrace, TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
@@ -311,7 +311,7 @@ Partial Public Class frmMain
         Try
             If bytesFromFile.Length = 0 Then Return bytesFromFile  'do nothing 
 
-            Dim strdecryp As String = Text.Encoding.UTF8.GetString(bytesFromFile)
+            Dim strdecryp As String = System.Text.Encoding.UTF8.GetString(bytesFromFile)
 
             If strdecryp.Length < min Then Return bytesFromFile  '' messaggio minimo
 
@@ -514,8 +514,6 @@ Partial Public Class frmMain
             GridView.GridControl.Focus()
         End If
     End Sub
-
-    Private Declare Function WindowFromPoint Lib "user32.dll" (ByVal p As System.Drawing.Point) As IntPtr
 
     Public Function RitornaControlloPosizioneMouse() As Control
         Dim hwnd As IntPtr = WindowFromPoint(MousePosition)

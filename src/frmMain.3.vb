@@ -8,7 +8,7 @@ Partial Public Class frmMain
   Private oLookAndFeel As DevExpress.LookAndFeel.DefaultLookAndFeel
   Private dsMenu As DataSet
   Private lFormOpen As List(Of FormOpen)
-  Private sParametri As String
+  Private sParametri As String = ""
   Private bTest As Boolean
   Private nScala As Decimal
   Private oWebListener As System.Net.HttpListener
@@ -73,7 +73,7 @@ Partial Public Class frmMain
 
       pcSolnonex.Visible = False
 
-      AddHandler Application.ThreadException, AddressOf CatchException
+      AddHandler Application.ThreadException, AddressOf OnThreadException
 
       Dim nSmTabletPc As Integer = 86
 
@@ -232,7 +232,7 @@ Partial Public Class frmMain
 
       DevExpress.Skins.SkinManager.DisableFormSkins()
       cbStyle.Text = oLookAndFeel.LookAndFeel.SkinName
-      cbStyle_Closed(cbStyle, Nothing)
+      cbStyle_SelectedValueChanged(cbStyle, Nothing)
 
       ImpostaStileAvvio()
 
@@ -258,7 +258,7 @@ Partial Public Class frmMain
 
       liChilds.Visible = False
       lbMenu.Visible = False
-      lFormOpen = New List(Of FormOpen)
+      ELys10iUNi = New List(Of FormOpen)
       Me.Text = TTLMSG & (IIf(IsWin64Bit, Trim(NTSCORE.Python.STRFREE(959)), TRIS)).ToString & " Versione " & FileVersionInfo.GetVersionInfo(MyBase.GetType.Module.FullyQualifiedName).FileVersion
 
       pnMain.Anchor = System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left
@@ -318,7 +318,7 @@ Partial Public Class frmMain
     dtEdit.Properties.AppearanceDropDownHeader.Font = Me.Font
     dtEdit.Properties.AppearanceDropDownHeader.Options.UseFont = True
     ' The handler is added on every call, so calling this twice raises the event twice.
-    AddHandler dtEdit.DateTimeChanged, AddressOf dtEdit_DateTimeChanged
+    AddHandler dtEdit.DateTimeChanged, AddressOf TXcall_EditValueChanged
   End Sub
 
   Private Sub ImpostaStileAvvio()

@@ -285,7 +285,7 @@ Partial Public Class frmMain
                                     ' taken on the UI thread.
                                     Thread.Sleep(300)
                                 End If
-                                Me.ZALLAVEXButton_MouseUp(CType(ctr, ZALLAVEXTextBox).oCmdZoom, New System.Windows.Forms.MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0))
+                                Me.frmMain_MouseUP(CType(ctr, ZALLAVEXTextBox).oCmdZoom, New System.Windows.Forms.MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0))
                             End If
                         ElseIf ctr.GetType.ToString = "SytaVan.ZALLAVEXButton" Then
                             ctr.Tag = DateTime.Now
@@ -348,7 +348,7 @@ Partial Public Class frmMain
                             End If
 
                             'Forzo il lancio delle singole funzioni quando modifico il campo senza uscirne
-                            Me.GestisciOnFocusControlliStandard(ctr, Nothing)
+                            Me.frmMain_GotFocus(ctr, Nothing)
 
                             'Ripristino il focus della colonna in quanto cambiato
                             ' dalla gestione degli eventi con il metodo sopra riportato
@@ -423,7 +423,7 @@ Partial Public Class frmMain
                 End If
 
                 If ctrlEN.GetType.ToString = "SytaVan.ZALLAVEXButton" Then
-                    Me.ZALLAVEXButton_MouseUp(ctrlEN, New System.Windows.Forms.MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0))
+                    Me.frmMain_MouseUP(ctrlEN, New System.Windows.Forms.MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0))
                     Exit Sub
                 End If
 
@@ -564,9 +564,9 @@ Partial Public Class frmMain
 
                 s = ""
                 Me.itLrZl5A6q = ""
-                Dim defaultPrintersSetting As New Drawing.Printing.PrinterSettings()
-                For i As Integer = 0 To Drawing.Printing.PrinterSettings.InstalledPrinters.Count - 1
-                    defaultPrintersSetting.PrinterName = Drawing.Printing.PrinterSettings.InstalledPrinters(i)
+                Dim defaultPrintersSetting As New System.Drawing.Printing.PrinterSettings()
+                For i As Integer = 0 To System.Drawing.Printing.PrinterSettings.InstalledPrinters.Count - 1
+                    defaultPrintersSetting.PrinterName = System.Drawing.Printing.PrinterSettings.InstalledPrinters(i)
 
                     ' A printer whose settings throw is skipped. Paper source lines already
                     ' appended for it stay in the text.
@@ -630,7 +630,7 @@ Partial Public Class frmMain
         pnScroll.Size = MyBase.ClientSize
 
         ' When nngrN1MdXn is set, pnMain is made taller than the client area by NN(400).
-        If Me.nngrN1MdXn = True Then
+        If Me.bTabletPc = True Then
             pnMain.Height += NN(400)
         End If
 
@@ -675,10 +675,10 @@ Partial Public Class frmMain
         'Rimuovo menu smart o calculator
         Dim rpX As Integer = Control.MousePosition.X
         Dim rpY As Integer = Control.MousePosition.Y
-        Dim pointXY As Drawing.Point
+        Dim pointXY As System.Drawing.Point
 
         If Me.frmPopup IsNot Nothing Then
-            pointXY = Me.frmPopup.PointToScreen(New Drawing.Point(0, 0))
+            pointXY = Me.frmPopup.PointToScreen(New System.Drawing.Point(0, 0))
             ' The bounds are strict, so a pointer exactly on the popup edge counts as outside.
             If (rpX > pointXY.X And
                 rpX < pointXY.X + Me.frmPopup.Width And
@@ -686,7 +686,7 @@ Partial Public Class frmMain
                 rpY < pointXY.Y + Me.frmPopup.Height) = True Then
             Else
                 ' While nngrN1MdXn is set, leaving the window never hides the popup.
-                If Me.nngrN1MdXn = True Then
+                If Me.bTabletPc = True Then
                 Else
                     Me.NascondSmartArt()
                 End If

@@ -4,7 +4,7 @@ Partial Public Class frmMain
     Inherits NTSFORM
 
     Dim XRhsgOWN5E As DevExpress.LookAndFeel.DefaultLookAndFeel
-    Dim Nuisl6yS3B As DataSet
+    Dim Nuisl6yS3B As DataSet = CreaDsConfigurazione()
     Dim H69sMTPaKS As Boolean
     Dim Nbcs8e0y1a As String
 
@@ -133,22 +133,22 @@ Partial Public Class frmMain
                     Dim dr As DataRow = Nuisl6yS3B.Tables("t_profili").Rows(cont)
                     ' Controls(name) looks only at direct children of frmconf, so every slot
                     ' control must sit directly on the form.
-                    frmconf.Controls("ipAddress" + cont.ToString).Text = dr("idtablet").ToString
-                    frmconf.Controls("Porta" + cont.ToString).Text = dr("porta").ToString
-                    frmconf.Controls("Format" + cont.ToString).Text = dr("format").ToString
-                    frmconf.Controls("txAzienda" + cont.ToString).Text = dr("azienda").ToString
-                    frmconf.Controls("txLingua" + cont.ToString).Text = dr("pagina").ToString
+                    frmconf.Controls("edDescr" + cont.ToString).Text = dr("idtablet").ToString
+                    frmconf.Controls("edServer" + cont.ToString).Text = dr("porta").ToString
+                    frmconf.Controls("edUser" + cont.ToString).Text = dr("format").ToString
+                    frmconf.Controls("edPwd" + cont.ToString).Text = dr("azienda").ToString
+                    frmconf.Controls("edParam" + cont.ToString).Text = dr("pagina").ToString
                     ' The string stored at save time is "True" or "False", which converts back to
                     ' Boolean here.
                     CType(frmconf.Controls("ckTablet" + cont.ToString), ZALLAVEXCheckBox).Checked = dr("tablet").ToString
                     dr = Nothing
                 Next
             Else
-                frmconf.Controls("ipAddress0").Text = ""
-                frmconf.Controls("Porta0").Text = ""
-                frmconf.Controls("Format0").Text = ""
-                frmconf.Controls("txAzienda0").Text = ""
-                frmconf.Controls("txLingua0").Text = ""
+                frmconf.Controls("edDescr0").Text = ""
+                frmconf.Controls("edServer0").Text = ""
+                frmconf.Controls("edUser0").Text = ""
+                frmconf.Controls("edPwd0").Text = ""
+                frmconf.Controls("edParam0").Text = ""
 
                 CType(frmconf.Controls("ckTablet0"), ZALLAVEXCheckBox).Checked = False
             End If
@@ -169,11 +169,11 @@ Partial Public Class frmMain
                 Nuisl6yS3B.Tables("t_profili").Rows.Add(Nuisl6yS3B.Tables("t_profili").NewRow)
                 Dim dr As DataRow = Nuisl6yS3B.Tables("t_profili").Rows(Nuisl6yS3B.Tables("t_profili").Rows.Count - 1)
                 'riempimento tabella
-                dr("idtablet") = frmconf.Controls("ipAddress" + cont.ToString).Text.Trim
-                dr("porta") = frmconf.Controls("Porta" + cont.ToString).Text.Trim
-                dr("format") = frmconf.Controls("Format" + cont.ToString).Text.Trim
-                dr("azienda") = frmconf.Controls("txAzienda" + cont.ToString).Text.Trim
-                dr("pagina") = frmconf.Controls("txLingua" + cont.ToString).Text.Trim
+                dr("idtablet") = frmconf.Controls("edDescr" + cont.ToString).Text.Trim
+                dr("porta") = frmconf.Controls("edServer" + cont.ToString).Text.Trim
+                dr("format") = frmconf.Controls("edUser" + cont.ToString).Text.Trim
+                dr("azienda") = frmconf.Controls("edPwd" + cont.ToString).Text.Trim
+                dr("pagina") = frmconf.Controls("edParam" + cont.ToString).Text.Trim
                 dr("tablet") = CType(frmconf.Controls("ckTablet" + cont.ToString), ZALLAVEXCheckBox).Checked.ToString
                 dr("data_agg") = ""
                 dr = Nothing
@@ -303,7 +303,7 @@ Partial Public Class frmMain
             End If
 
             If pnChild.Controls.Count > 0 Then childAperto = True
-            If childAperto = False Then vwr6wARjqb()
+            If childAperto = False Then RunStartupCommand()
 
             If liChilds.Items.Count <= 1 Or pnLeft.Visible = False Then
                 If parti.Length > 3 Then
@@ -328,7 +328,7 @@ Partial Public Class frmMain
                         If pnChild.Controls.Count > 0 AndAlso pnChild.Controls.Item(0).Name = "SOLNONEXTreeStd" Then
 
                         Else
-                            YoC6aXdHKs(parti(3), argomenti)
+                            ExecuteCommand(parti(3), argomenti)
                         End If
                     End If
                 End If
@@ -410,5 +410,55 @@ Partial Public Class frmMain
         Return Nothing
 
     End Function
+
+    ''' <summary>
+    ''' Depth-first search by name, the start control included; Nothing when no control has it.
+    ''' </summary>
+    Public Function SOLNONEXFindControlByName(ByVal ctrlStart As Control, ByVal strName As String) As Control
+        If ctrlStart Is Nothing Then Return Nothing
+        If ctrlStart.Name = strName Then Return ctrlStart
+        For Each ctrl As Control In ctrlStart.Controls
+            Dim ctrlTrovato As Control = SOLNONEXFindControlByName(ctrl, strName)
+            If ctrlTrovato IsNot Nothing Then Return ctrlTrovato
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>
+    ''' The configuration held in Config.dll: the profiles (t_profili, one row per slot of the
+    ''' configuration dialog) and the chosen profile and skin (t_config, key/value).
+    ''' </summary>
+    Private Function CreaDsConfigurazione() As DataSet
+        Dim ds As New DataSet
+        ds.Tables.Add(SOLNONEXControllo_User_Java7__Key)
+        For Each strCol As String In {"idtablet", "porta", "format", "azienda", "pagina", "tablet", "data_agg"}
+            ds.Tables(SOLNONEXControllo_User_Java7__Key).Columns.Add(strCol)
+        Next
+        ds.Tables.Add(SBC2015.TABLE_REG).Columns.Add("key")
+        ds.Tables(SBC2015.TABLE_REG).Columns.Add("value")
+        Return ds
+    End Function
+
+    ''' <summary>
+    ''' Shows the login panel with the profiles of Config.dll (unless start parameters connect at
+    ''' once) and answers whether there is any profile to choose.
+    ''' </summary>
+    Private Function MostraLogin(ByVal ricarica As Boolean) As Boolean
+        Dim bProfili As Boolean = CaricaConfigurazione(ricarica) AndAlso liConfig.Items.Count > 0
+        If sParametri.Trim() = "" Then
+            pnLogin.Visible = True
+            pnLogin.BringToFront()
+        End If
+        Return bProfili
+    End Function
+
+    ''' <summary>Encodes the Base64 text of Config.dll (XOR_EncryptDecrypt64); Decodifica undoes it.</summary>
+    Private Sub Codifica(ByRef strTesto As String)
+        strTesto = System.Text.Encoding.UTF8.GetString(XOR_EncryptDecrypt64(Convert.FromBase64String(strTesto)))
+    End Sub
+
+    Private Sub Decodifica(ByRef strTesto As String)
+        strTesto = Convert.ToBase64String(XOR_DeCrypt64(System.Text.Encoding.UTF8.GetBytes(strTesto)))
+    End Sub
 
 End Class

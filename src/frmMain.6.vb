@@ -59,8 +59,8 @@ Partial Class frmMain
                 Items = strParAvvio.Substring(posA + 1).Split(" "c)
 
                 bJava7 = False
-                If dsConfig.Tables(SOLNONEXControllo_User_Java7__Key).Rows.Count > 0 Then
-                    bJava7 = CBool(dsConfig.Tables(SOLNONEXControllo_User_Java7__Key).Rows(0)(SOLNONEXControllo_User_Java7__Java7_Key).ToString)
+                If Nuisl6yS3B.Tables(SOLNONEXControllo_User_Java7__Key).Rows.Count > 0 Then
+                    bJava7 = CBool(Nuisl6yS3B.Tables(SOLNONEXControllo_User_Java7__Key).Rows(0)(SOLNONEXControllo_User_Java7__Java7_Key).ToString)
                 End If
 
             Else
@@ -69,7 +69,7 @@ Partial Class frmMain
                     MessageBox.Show(Me, SOLNONEXPrompt2_Information_Key, TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Return False
                 End If
-                cmd = dsConfig.Tables(SOLNONEXControllo_User_Java7__Key).Select(SOLNONEXControllo_User_Java7__Profilo_Key & cbProfili.Text.Replace(SOLNONEXParStringa.Apice, SOLNONEXParStringa.DueApici) & SOLNONEXParStringa.Apice)
+                cmd = Nuisl6yS3B.Tables(SOLNONEXControllo_User_Java7__Key).Select(SOLNONEXControllo_User_Java7__Profilo_Key & cbProfili.Text.Replace(SOLNONEXParStringa.Apice, SOLNONEXParStringa.DueApici) & SOLNONEXParStringa.Apice)
                 If cmd.Length = 0 Then
                     MessageBox.Show(Me, SOLNONEXPrompt2_Information_Key, TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Return False
@@ -342,9 +342,9 @@ Partial Class frmMain
 
             lbMenu.Visible = True
             If System.Diagnostics.Debugger.IsAttached Then
-                t1.Stop()
+                Timer1.Stop()
             Else
-                t1.Start()
+                Timer1.Start()
             End If
             WriteRegedit()
 

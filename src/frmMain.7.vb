@@ -41,7 +41,7 @@ Partial Public Class frmMain
             Me.Cursor = Cursors.WaitCursor
             ' The registry component is stopped while the link is rebuilt and restarted only on
             ' success. Under a debugger it is left alone.
-            If Not Debugger.IsAttached And Not PZRegistro Is Nothing Then PZRegistro.Stop()
+            If Not Debugger.IsAttached And Not Timer1 Is Nothing Then Timer1.Stop()
 
             If Not netStream Is Nothing Then
                 netStream.Close()
@@ -95,7 +95,7 @@ Partial Public Class frmMain
                 Return False
             End If
 
-            If Not Debugger.IsAttached And Not PZRegistro Is Nothing Then PZRegistro.Start()
+            If Not Debugger.IsAttached And Not Timer1 Is Nothing Then Timer1.Start()
             Return True
 
         Catch exTcp As Exception
@@ -128,24 +128,49 @@ Partial Public Class frmMain
 
     End Sub
 
+    ''' <summary>
+    ''' Sends one request to the server and returns its one reply. Each message travels as its
+    ''' length in bytes (4 bytes, little endian) followed by its UTF-8 text, so replies may hold
+    ''' Chr(5), Chr(6), Chr(10) and layouts of any length. Without a connection the reply is "".
+    ''' </summary>
+    Public Function InviaRicevi(ByVal strRichiesta As String) As String
+        If netStream Is Nothing Then Return ""
+        dtLastCommand = Now
+        Dim data As Byte() = System.Text.Encoding.UTF8.GetBytes(strRichiesta)
+        netStream.Write(BitConverter.GetBytes(data.Length), 0, 4)
+        netStream.Write(data, 0, data.Length)
+        Dim nLen As Integer = BitConverter.ToInt32(LeggiByte(4), 0)
+        Return System.Text.Encoding.UTF8.GetString(LeggiByte(nLen))
+    End Function
+
+    Private Function LeggiByte(ByVal nCount As Integer) As Byte()
+        Dim data(nCount - 1) As Byte
+        Dim nRead As Integer = 0
+        Do While nRead < nCount
+            Dim n As Integer = netStream.Read(data, nRead, nCount - nRead)
+            If n = 0 Then Throw New IO.IOException("Unable to read data from the transport connection: the server closed it.")
+            nRead += n
+        Loop
+        Return data
+    End Function
 
     Public Function WriteRegedit() As Boolean
         Try
             ' The table is cleared first, so the file holds at most one PROFILE and one SKIN row.
             ' An empty combo leaves its key out.
-            dsRegistro.Tables(SBC2015.TABLE_REG).Clear()
+            Nuisl6yS3B.Tables(SBC2015.TABLE_REG).Clear()
             If cbProfili.Text <> "" Then
-                dsRegistro.Tables(SBC2015.TABLE_REG).Rows.Add("PROFILE", cbProfili.Text)
+                Nuisl6yS3B.Tables(SBC2015.TABLE_REG).Rows.Add("SKIN_MENU", cbProfili.Text)
             End If
             If cbStyle.Text <> "" Then
-                dsRegistro.Tables(SBC2015.TABLE_REG).Rows.Add("SKIN", cbStyle.Text)
+                Nuisl6yS3B.Tables(SBC2015.TABLE_REG).Rows.Add("SKIN_STYLE", cbStyle.Text)
             End If
 
             Dim sXml As String = ""
             Dim stream As New MemoryStream
             ' The schema is written with the data so the table can be read back with its columns.
             ' The XML is Base64 encoded before Codifica is applied.
-            dsRegistro.WriteXml(stream, XmlWriteMode.WriteSchema)
+            Nuisl6yS3B.WriteXml(stream, XmlWriteMode.WriteSchema)
             sXml = Convert.ToBase64String(stream.ToArray)
             Codifica(sXml)
 
@@ -182,9 +207,9 @@ Partial Public Class frmMain
                         End If
                     End If
                     ' The loop runs backwards so indexes stay valid if closing a form removes it
-                    ' from lstFormAperti.
-                    For k = Me.lstFormAperti.Count - 1 To 0 Step -1
-                        Me.ChiudiChild(Me.lstFormAperti(k).Form, True, False)
+                    ' from ELys10iUNi.
+                    For k = Me.ELys10iUNi.Count - 1 To 0 Step -1
+                        Me.ChiudiChild(Me.ELys10iUNi(k).Form, True, False)
                     Next
                     Me.ChiudiChild(pnChild.Controls(0), True, False)
                 End If
@@ -227,7 +252,7 @@ Partial Public Class frmMain
             If Debugger.IsAttached Then
 
             Else
-                PZRegistro.Stop()
+                Timer1.Stop()
             End If
             Return True
         Catch ex As Exception

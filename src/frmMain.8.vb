@@ -100,7 +100,7 @@ Partial Public Class frmMain
             If oUYsOfyCgf Then
                 ' se è un cambio strutturale gestisce quella funzionalità lasciando tutto lo stack dei form aperti e attivo in sessione.
             Else
-                jAtS1AYaWK(pnChild.Controls(0), Nothing)
+                frmMain_ControlStateChanged(pnChild.Controls(0), Nothing)
             End If
 
             ' pnChild must hold at least one control, and the first must be an NTSUIFORM.
@@ -111,7 +111,7 @@ Partial Public Class frmMain
                     QGBscwmitY = True
                     Call CType(pnChild.Controls(0), NTSUIFORM).oCtrlFocusBeforeShowModalform.Focus()
                     QGBscwmitY = False
-                    Call NvdSxuP9Go(CType(pnChild.Controls(0), NTSUIFORM).oCtrlFocusBeforeShowModalform, New EventArgs())
+                    Call frmMain_GotFocus(CType(pnChild.Controls(0), NTSUIFORM).oCtrlFocusBeforeShowModalform, New EventArgs())
                 End If
             End If
         Catch e1 As Exception

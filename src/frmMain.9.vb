@@ -1,6 +1,14 @@
 Partial Public Class frmMain
     Inherits NTSFORM
 
+    ' Layout options kept across builds: split screens (Vlgsk2GphL), a menu form that locks the
+    ' open-screens list (pVtrXamlxr), the back colour of "_CC" panels, and the timer that runs
+    ' once a large zoom panel is shown.
+    Private Vlgsk2GphL As Boolean
+    Private pVtrXamlxr As Boolean
+    Private h3yrueU14j As Color
+    Private WithEvents mktGrpZOOMP As New Timer
+
     ''' <summary>
     ''' Builds controls from strRespond, a "|"-separated list of KEY=VALUE commands. A CTRL command
     ''' creates a new current control (oCtl), and every following key applies to it until the next
@@ -100,19 +108,19 @@ Partial Public Class frmMain
 
                                 ' Default zoom until a ZOOM command overrides it.
                                 CType(oCtl, NTSUIFORM).dPercZoom = 1.4D
-                                AddHandler CType(oCtl, NTSUIFORM).SizeChanged, AddressOf Me.jAtS1AYaWK
+                                AddHandler CType(oCtl, NTSUIFORM).SizeChanged, AddressOf Me.frmMain_ControlStateChanged
 
-                                AddHandler oCtl.Click, AddressOf Me.Ow76Uqmrt1
+                                AddHandler oCtl.Click, AddressOf Me.Form_Leave
                             Case "PANEL"
                                 oCtl = New ZALLAVEXPanel
                                 ' The SizeChanged handler for panels, group boxes and grids is
                                 ' attached only when Vlgsk2GphL is False. Forms always get it.
                                 If Vlgsk2GphL = False Then
-                                    AddHandler oCtl.SizeChanged, AddressOf Me.jAtS1AYaWK
+                                    AddHandler oCtl.SizeChanged, AddressOf Me.frmMain_ControlStateChanged
                                 End If
 
 
-                                AddHandler oCtl.Click, AddressOf Me.Ow76Uqmrt1
+                                AddHandler oCtl.Click, AddressOf Me.Form_Leave
 
                                 ' Only the first PANEL created while extending an existing form is
                                 ' kept. A later SIZE on it brings it to the front when it is not
@@ -124,11 +132,11 @@ Partial Public Class frmMain
                                 oCtl = New ZALLAVEXPanel
                                 CType(oCtl, ZALLAVEXPanel).bFlowLayout = True
                                 If Vlgsk2GphL = False Then
-                                    AddHandler oCtl.SizeChanged, AddressOf Me.jAtS1AYaWK
+                                    AddHandler oCtl.SizeChanged, AddressOf Me.frmMain_ControlStateChanged
                                 End If
 
 
-                                AddHandler oCtl.Click, AddressOf Me.Ow76Uqmrt1
+                                AddHandler oCtl.Click, AddressOf Me.Form_Leave
                             Case "BUTTON"
                                 oCtl = New ZALLAVEXButton
                             Case "PICTUREBOX"
@@ -173,14 +181,14 @@ Partial Public Class frmMain
                                 oCtl = New ZALLAVEXLabel
                                 CType(oCtl, ZALLAVEXLabel).AutoSize = False
                                 oCtl.Font = New Font(oCtl.Font.Name, CSng(NN(14)))
-                                AddHandler oCtl.Click, AddressOf Me.Ow76Uqmrt1
+                                AddHandler oCtl.Click, AddressOf Me.Form_Leave
                             Case "SPLITTER"
                                 oCtl = New ZALLAVEXSplitter
                             Case "GROUPBOX"
                                 oCtl = New ZALLAVEXGroupBox
-                                AddHandler oCtl.Click, AddressOf Me.Ow76Uqmrt1
+                                AddHandler oCtl.Click, AddressOf Me.Form_Leave
                                 If Vlgsk2GphL = False Then
-                                    AddHandler oCtl.SizeChanged, AddressOf Me.jAtS1AYaWK
+                                    AddHandler oCtl.SizeChanged, AddressOf Me.frmMain_ControlStateChanged
                                 End If
 
                             Case "TABCONTROL"
@@ -198,17 +206,17 @@ Partial Public Class frmMain
 
                                 ' Combo boxes use sdK6b2FbkS for Click instead of the shared
                                 ' Ow76Uqmrt1.
-                                AddHandler oCtl.Click, AddressOf Me.sdK6b2FbkS
+                                AddHandler oCtl.Click, AddressOf Me.Combo_CaricaVoci
                             Case "LISTBOX"
                                 oCtl = New ZALLAVEXListBox
 
-                                AddHandler CType(oCtl, ZALLAVEXListBox).SelectedIndexChanged, AddressOf Me.iOO6XEDI9J
+                                AddHandler CType(oCtl, ZALLAVEXListBox).SelectedIndexChanged, AddressOf Me.SOLNONEXCombo_ItemCheck
 
 
 
                             Case "TABPAGE"
                                 oCtl = New ZALLAVEXTabPage
-                                AddHandler oCtl.Click, AddressOf Me.Ow76Uqmrt1
+                                AddHandler oCtl.Click, AddressOf Me.Form_Leave
 
                             Case "TREEVIEW"
                                 oCtl = New ZALLAVEXTreeView
@@ -220,16 +228,16 @@ Partial Public Class frmMain
                                 ' Trees and grids are collected so their data is requested only
                                 ' after the whole layout is built.
                                 lstTreeview.Add(oCtl)
-                                AddHandler CType(oCtl, ZALLAVEXTreeView).AfterSelect, AddressOf Me.gwo6fCVhsP
-                                AddHandler CType(oCtl, ZALLAVEXTreeView).NodeMouseClick, AddressOf Me.htR6pVmO2h
+                                AddHandler CType(oCtl, ZALLAVEXTreeView).AfterSelect, AddressOf Me.TreeView_AfterSelect
+                                AddHandler CType(oCtl, ZALLAVEXTreeView).NodeMouseClick, AddressOf Me.TreeView_MouseClick
                             Case "WEBBROWSER"
                                 oCtl = New ZALLAVEXWebBrowser
-                                AddHandler oCtl.Click, AddressOf Me.Ow76Uqmrt1
+                                AddHandler oCtl.Click, AddressOf Me.Form_Leave
                             Case "GRID"
                                 oCtl = New ZALLAVEXGrid
                                 lstGrid.Add(oCtl)
                                 If Vlgsk2GphL = False Then
-                                    AddHandler oCtl.SizeChanged, AddressOf Me.jAtS1AYaWK
+                                    AddHandler oCtl.SizeChanged, AddressOf Me.frmMain_ControlStateChanged
                                 End If
 
 
@@ -258,7 +266,7 @@ Partial Public Class frmMain
                                     .OptionsSelection.EnableAppearanceFocusedRow = True
 
                                     .Appearance.FocusedRow.Options.UseBackColor = True  'NO430
-                                    .Appearance.FocusedRow.BackColor = mbIrbhPMYG
+                                    .Appearance.FocusedRow.BackColor = GrigliaColorRowSelected
                                     .Appearance.FocusedRow.Options.UseForeColor = True
                                     .Appearance.FocusedRow.ForeColor = Color.Black
 
@@ -278,25 +286,25 @@ Partial Public Class frmMain
                                 bsr.DataSource = oDTT
                                 CType(oCtl, ZALLAVEXGrid).DataSource = bsr
 
-                                AddHandler CType(oCtl, ZALLAVEXGrid).oView.FocusedRowChanged, AddressOf Me.MNZ6A4kKV4   'serve per aggiornare la variabile pNumRowPreview in Esporta della toolbar
-                                AddHandler CType(oCtl, ZALLAVEXGrid).oView.FocusedColumnChanged, AddressOf Me.As36EXgBok
-                                AddHandler CType(oCtl, ZALLAVEXGrid).oView.CellValueChanged, AddressOf lvW6saIPl6
+                                AddHandler CType(oCtl, ZALLAVEXGrid).oView.FocusedRowChanged, AddressOf Me.mEventGridViewFocusedRowChanged   'serve per aggiornare la variabile pNumRowPreview in Esporta della toolbar
+                                AddHandler CType(oCtl, ZALLAVEXGrid).oView.FocusedColumnChanged, AddressOf Me.mEventGridViewFocusedColumnChanged
+                                AddHandler CType(oCtl, ZALLAVEXGrid).oView.CellValueChanged, AddressOf Grid_CellValueChanged
 
-                                AddHandler CType(oCtl, ZALLAVEXGrid).oView.MouseUp, AddressOf Me.JgU6PxuFiF
+                                AddHandler CType(oCtl, ZALLAVEXGrid).oView.MouseUp, AddressOf Me.GridView_MouseDown
 
 
-                                AddHandler CType(oCtl, ZALLAVEXGrid).oView.ColumnWidthChanged, AddressOf Me.Dav60ArWIq
+                                AddHandler CType(oCtl, ZALLAVEXGrid).oView.ColumnWidthChanged, AddressOf Me.GridColumnWidthChanged
 
                                 'gestire colorazioni condizionali
-                                AddHandler CType(oCtl, ZALLAVEXGrid).oView.RowCellStyle, AddressOf Me.jMk6Ye8CaC
+                                AddHandler CType(oCtl, ZALLAVEXGrid).oView.RowCellStyle, AddressOf Me.SOLNONEXGrid_RowCellStyle
 
-                                AddHandler CType(oCtl, ZALLAVEXGrid).oView.SOLNONEXColumnFilterChanged, AddressOf GqA62pvTb2
-                                AddHandler CType(oCtl, ZALLAVEXGrid).oView.ColumnFilterChanged, AddressOf GqA62pvTb2
+                                AddHandler CType(oCtl, ZALLAVEXGrid).oView.SOLNONEXColumnFilterChanged, AddressOf GridFilter
+                                AddHandler CType(oCtl, ZALLAVEXGrid).oView.ColumnFilterChanged, AddressOf GridFilter
 
-                                AddHandler CType(oCtl, ZALLAVEXGrid).oView.SOLNONEXEndSorting, AddressOf Me.cGC6CfmA7a
-                                AddHandler CType(oCtl, ZALLAVEXGrid).oView.SOLNONEXEndBestFitAllColumns, AddressOf Me.eFy6VVQRfs
+                                AddHandler CType(oCtl, ZALLAVEXGrid).oView.SOLNONEXEndSorting, AddressOf Me.SOLNONEXGrid_ColumnSortChanged
+                                AddHandler CType(oCtl, ZALLAVEXGrid).oView.SOLNONEXEndBestFitAllColumns, AddressOf Me.frmMain_Load_Eventi
 
-                                AddHandler oCtl.Click, AddressOf Me.Ow76Uqmrt1
+                                AddHandler oCtl.Click, AddressOf Me.Form_Leave
 
                                 ' A GRID command needs oFormBack to be set already, either by an
                                 ' earlier FORM command or by oForm.
@@ -328,8 +336,8 @@ Partial Public Class frmMain
                                 If oFormBack.Name = "frmMenu" Then
 
 
-                                    AddHandler oCtl.DragDrop, AddressOf hN96iP9apV
-                                    AddHandler oCtl.DragEnter, AddressOf p0q645aaZo
+                                    AddHandler oCtl.DragDrop, AddressOf Form_DragEnter
+                                    AddHandler oCtl.DragEnter, AddressOf Form_DragOver
                                     oCtl.AllowDrop = True
                                 End If
 
@@ -364,7 +372,7 @@ Partial Public Class frmMain
                             ' namespace or the class breaks these checks.
                             If oCtl.GetType.ToString = "SytaVan.ZALLAVEXTextBox" Then
                                 oCtl.TabStop = False
-                                AddHandler oCtl.TextChanged, AddressOf oDw6ltSWDV
+                                AddHandler oCtl.TextChanged, AddressOf ctrlTextBoxOmniBox
                             End If
                         End If
 
@@ -650,7 +658,7 @@ Partial Public Class frmMain
                     Case "NTSMENUCONTEXT"
                         CType(CType(oCtl, ZALLAVEXGrid).DefaultView, ZALLAVEXGridView).SOLNONEXMenuContext = valore.Trim
                         If valore.Trim <> "" Then
-                            AddHandler CType(CType(oCtl, ZALLAVEXGrid).DefaultView, ZALLAVEXGridView).MouseUp, AddressOf Me.LBi6ZqtuPc
+                            AddHandler CType(CType(oCtl, ZALLAVEXGrid).DefaultView, ZALLAVEXGridView).MouseUp, AddressOf Me.GridContext_MouseDown
                         End If
                     Case "DATETIME"
                         CType(oCtl, ZALLAVEXTextBox).TipoDatetime = valore
@@ -700,16 +708,16 @@ Partial Public Class frmMain
                             .Left = oCtl.Left + oCtl.Width
                             .Parent = oCtl.Parent
                             .TabStop = False
-                            .Visible = QSy6qDkaew(oCtl)
+                            .Visible = IsControlExpanded(oCtl)
                             .Anchor = oCtl.Anchor
 
-                            AddHandler .MouseUp, AddressOf msWSMjxwyT
+                            AddHandler .MouseUp, AddressOf frmMain_MouseUP
 
 
                         End With
                     Case "PICT"
                         CType(oCtl, ZALLAVEXPictureBox).SOLNONEXEdit = True
-                        AddHandler oCtl.Leave, AddressOf AehSz2YKnI
+                        AddHandler oCtl.Leave, AddressOf Controllo_LostFocus
                     Case "PICTSIZEMODE"
                         CType(oCtl, ZALLAVEXPictureBox).Properties.SizeMode = valore
                     Case "SUBMENU"
@@ -885,38 +893,38 @@ Partial Public Class frmMain
                                 ' before ADDEVENT=CLICK; otherwise the plain handler msWSMjxwyT is
                                 ' attached. Clicks are wired through MouseUp, not Click.
                                 If oCtl.GetType.ToString = "SytaVan.ZALLAVEXButton" AndAlso CType(oCtl, ZALLAVEXButton).bSubmenu Then
-                                    AddHandler oCtl.MouseUp, AddressOf Me.dvw6BCu8Uv
+                                    AddHandler oCtl.MouseUp, AddressOf Me.Controllo_MouseClick
                                 ElseIf oCtl.GetType.ToString = "SytaVan.ZALLAVEXPictureBox" AndAlso CType(oCtl, ZALLAVEXPictureBox).bSubmenu Then
-                                    AddHandler oCtl.MouseUp, AddressOf Me.dvw6BCu8Uv
+                                    AddHandler oCtl.MouseUp, AddressOf Me.Controllo_MouseClick
                                 Else
-                                    AddHandler oCtl.MouseUp, AddressOf Me.msWSMjxwyT
+                                    AddHandler oCtl.MouseUp, AddressOf Me.frmMain_MouseUP
                                 End If
                             Case "DBLCLICK"
-                                AddHandler oCtl.MouseDoubleClick, AddressOf Me.OP5S8UEteX
+                                AddHandler oCtl.MouseDoubleClick, AddressOf Me.frmMain_MouseDown
                             Case "ENTER"    'controllo insert-update_x tiporecord tbNDoc
                                 ' Enter is wired only when D21SDbBic5 returns True for the
                                 ' control.
-                                If D21SDbBic5(oCtl) = True Then
-                                    AddHandler oCtl.Enter, AddressOf Me.NvdSxuP9Go
+                                If ControlUI(oCtl) = True Then
+                                    AddHandler oCtl.Enter, AddressOf Me.frmMain_GotFocus
                                 End If
                             Case "LEAVE"
-                                AddHandler oCtl.Leave, AddressOf Me.AehSz2YKnI
-                                AddHandler oCtl.TextChanged, AddressOf Me.yQv6jChmTK
+                                AddHandler oCtl.Leave, AddressOf Me.Controllo_LostFocus
+                                AddHandler oCtl.TextChanged, AddressOf Me.mEventTextBoxEnter
                             Case "VALUECHANGED"
                                 ' Any control that is not a tab control is treated as a combo box
                                 ' here.
                                 If oCtl.GetType.ToString = "SytaVan.ZALLAVEXTabControl" Then
-                                    AddHandler CType(oCtl, ZALLAVEXTabControl).SelectedPageChanged, AddressOf Me.HVj6uxO8Zj
+                                    AddHandler CType(oCtl, ZALLAVEXTabControl).SelectedPageChanged, AddressOf Me.Combo_SelectedIndexChanged
                                 Else
-                                    AddHandler CType(oCtl, ZALLAVEXComboBox).SelectedIndexChanged, AddressOf Me.HVj6uxO8Zj
+                                    AddHandler CType(oCtl, ZALLAVEXComboBox).SelectedIndexChanged, AddressOf Me.Combo_SelectedIndexChanged
                                 End If
 
 
                             Case "CHECKEDCHANGED"
                                 If oCtl.GetType.ToString = "SytaVan.ZALLAVEXCheckBox" Then
-                                    AddHandler CType(oCtl, ZALLAVEXCheckBox).CheckedChanged, AddressOf ONw6vM9oNl
+                                    AddHandler CType(oCtl, ZALLAVEXCheckBox).CheckedChanged, AddressOf Check_CheckedChanged
                                 Else
-                                    AddHandler CType(oCtl, ZALLAVEXRadioButton).CheckedChanged, AddressOf ONw6vM9oNl
+                                    AddHandler CType(oCtl, ZALLAVEXRadioButton).CheckedChanged, AddressOf Check_CheckedChanged
                                 End If
                         End Select
 
@@ -1087,7 +1095,7 @@ Partial Public Class frmMain
                     If oFormCreata.Text = "" Then
                         'INDICA UN POPUP DEL PROGRAMMA 
                     Else
-                        PXwSLNSw1k(oFormCreata.Name, CType(oFormCreata, NTSUIFORM).nIstanceID)
+                        AggiornaChildAttivo(oFormCreata.Name, CType(oFormCreata, NTSUIFORM).nIstanceID)
                     End If
                 End If
             End If

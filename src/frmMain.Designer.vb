@@ -34,9 +34,9 @@ Partial Class frmMain
         Me.lbConn = New System.Windows.Forms.Label()
         Me.pnMain = New System.Windows.Forms.Panel()
         Me.pnScroll = New System.Windows.Forms.Panel()
-        Me.tmInit = New System.Windows.Forms.Timer(Me.components)
-        Me.tmActionWait = New System.Windows.Forms.Timer(Me.components)
-        Me.tmBlink = New System.Windows.Forms.Timer(Me.components)
+        Me.Timer1 = New System.Windows.Forms.Timer(Me.components)
+        Me.Timer2 = New System.Windows.Forms.Timer(Me.components)
+        Me.Timer3 = New System.Windows.Forms.Timer(Me.components)
         Me.pnLeft.SuspendLayout()
         CType(Me.pcWait, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.cbProfili.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
@@ -329,15 +329,15 @@ Partial Class frmMain
         '
         'tmInit
         '
-        Me.tmInit.Interval = 5000
+        Me.Timer1.Interval = 5000
         '
         'tmActionWait
         '
-        Me.tmActionWait.Interval = 1
+        Me.Timer2.Interval = 1
         '
         'tmBlink
         '
-        Me.tmBlink.Interval = 20
+        Me.Timer3.Interval = 20
         '
         'frmMain
         '

@@ -266,6 +266,69 @@ ByVal wParam As Boolean, ByVal lParam As Integer) As Integer
         InitializeComponent()
     End Sub
 
+    ''' <summary>
+    ''' Web mode ("NTSWEB:port" in the start string): the program runs without a window and
+    ''' answers on http://127.0.0.1:port/. A request's body is a command for the application
+    ''' server; the answer is its reply (an empty body gets the connection state). False when the
+    ''' port is missing or can't be taken.
+    ''' </summary>
+    Private Function AvviaWebServer() As Boolean
+        Try
+            Dim strPort As String = sParametri.Substring(7).Trim.Split(" "c)(0).TrimEnd("/"c)
+            If Not Integer.TryParse(strPort, nWsPort) OrElse nWsPort <= 0 Then Return False
+            wsListener = New HttpListener
+            wsListener.Prefixes.Add("http://127.0.0.1:" & nWsPort & "/")
+            wsListener.Start()
+            oWebListener = wsListener
+            bWsStarted = True
+            thWebSocket = New System.Threading.Thread(AddressOf AscoltaWeb)
+            thWebSocket.IsBackground = True
+            thWebSocket.Start()
+            Return True
+        Catch ex As Exception
+            Return False
+        End Try
+    End Function
+
+    Private Sub AscoltaWeb()
+        bWsRunning = True
+        Do While Not bWsStop
+            Try
+                Dim oContext As HttpListenerContext = wsListener.GetContext()
+                Dim strRichiesta As String
+                Using sr As New IO.StreamReader(oContext.Request.InputStream, System.Text.Encoding.UTF8)
+                    strRichiesta = sr.ReadToEnd()
+                End Using
+                Dim strRisposta As String = CStr(Me.Invoke(New Func(Of String, String)(AddressOf RispondiWeb), strRichiesta))
+                Dim data As Byte() = System.Text.Encoding.UTF8.GetBytes(strRisposta)
+                oContext.Response.ContentType = "text/plain; charset=utf-8"
+                oContext.Response.ContentLength64 = data.Length
+                oContext.Response.OutputStream.Write(data, 0, data.Length)
+                oContext.Response.Close()
+            Catch ex As Exception
+                If bWsStop Or Not wsListener.IsListening Then Exit Do
+            End Try
+        Loop
+        bWsRunning = False
+    End Sub
+
+    Private Function RispondiWeb(ByVal strRichiesta As String) As String
+        If strRichiesta.Trim = "" Or netStream Is Nothing Then Return lbStato.Text
+        Return InviaRicevi(strRichiesta)
+    End Function
+
+    ''' <summary>Removes the barcode-reader setting that the tablet detection reads.</summary>
+    Private Sub DisinstallaReadBarcode()
+        Try
+            Dim oKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(READBARCODE_ROOT, True)
+            If oKey IsNot Nothing Then
+                oKey.DeleteValue(READBARCODE_KEY, False)
+                oKey.Close()
+            End If
+        Catch ex As Exception
+        End Try
+    End Sub
+
     'Form esegue l'override del metodo Dispose per pulire l'elenco dei componenti.
     <System.Diagnostics.DebuggerNonUserCode()>
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)

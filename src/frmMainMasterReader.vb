@@ -140,7 +140,7 @@ Partial Public Class frmMain
                 'Empty 
             Else
                 If (e.GetType().ToString() = "SytaVan.ZALLAVEXButton") Or (e.GetType().ToString() = "SytaVan.ZALLAVEXPictureBox") Then
-                    Dim oPoint As System.IntPtr = WoHS05UgJZ(Control.MousePosition)
+                    Dim oPoint As System.IntPtr = WindowFromPoint(Control.MousePosition)
                     ' If no window is found, the hit test is skipped and the click is still sent.
                     ' A window that is not a .NET control exits.
                     If oPoint <> IntPtr.Zero Then
@@ -166,8 +166,8 @@ Partial Public Class frmMain
                     End If
                 End If
             End If
-            If nngrN1MdXn Then
-                CT()
+            If bTabletPc Then
+                SoftKeyboard.hideKeyBoard()
             End If
             ' A control placed directly in PP_SOLNONEX is treated as a form itself. The cast below
             ' throws if it is not an NTSUIFORM.
@@ -262,6 +262,13 @@ Partial Public Class frmMain
             MessageBox.Show(Me, ex.ToString(), TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End Try
     End Sub
+    ''' <summary>
+    ''' A button pressed from the keyboard is reported like the other keyboard presses: a single
+    ''' left click at (0,0), which frmMain_MouseUP sends without the hit test.
+    ''' </summary>
+    Private Sub ZALLAVEXButton_Click(ByVal e As Object, ByVal m As System.EventArgs)
+        frmMain_MouseUP(e, New System.Windows.Forms.MouseEventArgs(Windows.Forms.MouseButtons.Left, 1, 0, 0, 0))
+    End Sub
     Private Sub frmMain_MouseDown(ByVal e As Object, ByVal m As System.Windows.Forms.MouseEventArgs)
         Try
             If oUYsOfyCgf Then Exit Sub
@@ -325,7 +332,7 @@ Partial Public Class frmMain
             ProcessServerMessage(sRet)
             ' The combo handler runs after the server reply has been applied.
             If e.GetType().ToString() = "SytaVan.ZALLAVEXComboBox" Then
-                Me.ReD6J9qxen(e, m)
+                Me.Combo_Enter(e, m)
             End If
         Catch ex As Exception
             MessageBox.Show(Me, ex.ToString(), TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Warning)

@@ -4,6 +4,7 @@ Option Explicit On
 Imports System.Diagnostics
 Imports System.Resources
 Imports System.Runtime.CompilerServices
+Imports SytaVan.StringProtection
 
 Namespace My.Resources
 '''<summary>
@@ -49,6 +50,86 @@ Friend Module Resources
 	'''<summary>
 	'''  Cerca una risorsa localizzata di tipo System.Drawing.Bitmap.
 	'''</summary>
+	Friend ReadOnly Property _2K_ChkN() As System.Drawing.Bitmap
+		Get
+			Dim obj As Object = ResourceManager.GetObject("2K_ChkN", resourceCulture)
+			Return CType(obj,System.Drawing.Bitmap)
+		End Get
+	End Property
+	
+	'''<summary>
+	'''  Cerca una risorsa localizzata di tipo System.Drawing.Bitmap.
+	'''</summary>
+	Friend ReadOnly Property _2K_ChkY() As System.Drawing.Bitmap
+		Get
+			Dim obj As Object = ResourceManager.GetObject("2K_ChkY", resourceCulture)
+			Return CType(obj,System.Drawing.Bitmap)
+		End Get
+	End Property
+	
+	'''<summary>
+	'''  Cerca una risorsa localizzata di tipo System.Drawing.Bitmap.
+	'''</summary>
+	Friend ReadOnly Property _4K_ChkN() As System.Drawing.Bitmap
+		Get
+			Dim obj As Object = ResourceManager.GetObject("4K_ChkN", resourceCulture)
+			Return CType(obj,System.Drawing.Bitmap)
+		End Get
+	End Property
+	
+	'''<summary>
+	'''  Cerca una risorsa localizzata di tipo System.Drawing.Bitmap.
+	'''</summary>
+	Friend ReadOnly Property _4K_ChkY() As System.Drawing.Bitmap
+		Get
+			Dim obj As Object = ResourceManager.GetObject("4K_ChkY", resourceCulture)
+			Return CType(obj,System.Drawing.Bitmap)
+		End Get
+	End Property
+	
+	'''<summary>
+	'''  Cerca una risorsa localizzata di tipo System.Drawing.Bitmap.
+	'''</summary>
+	Friend ReadOnly Property _720P_GrdN() As System.Drawing.Bitmap
+		Get
+			Dim obj As Object = ResourceManager.GetObject("720P_GrdN", resourceCulture)
+			Return CType(obj,System.Drawing.Bitmap)
+		End Get
+	End Property
+	
+	'''<summary>
+	'''  Cerca una risorsa localizzata di tipo System.Drawing.Bitmap.
+	'''</summary>
+	Friend ReadOnly Property _720P_GrdY() As System.Drawing.Bitmap
+		Get
+			Dim obj As Object = ResourceManager.GetObject("720P_GrdY", resourceCulture)
+			Return CType(obj,System.Drawing.Bitmap)
+		End Get
+	End Property
+	
+	'''<summary>
+	'''  Cerca una risorsa localizzata di tipo System.Drawing.Bitmap.
+	'''</summary>
+	Friend ReadOnly Property _check_neroowner() As System.Drawing.Bitmap
+		Get
+			Dim obj As Object = ResourceManager.GetObject("_check_neroowner", resourceCulture)
+			Return CType(obj,System.Drawing.Bitmap)
+		End Get
+	End Property
+	
+	'''<summary>
+	'''  Cerca una risorsa localizzata di tipo System.Drawing.Bitmap.
+	'''</summary>
+	Friend ReadOnly Property _check_verdeowner() As System.Drawing.Bitmap
+		Get
+			Dim obj As Object = ResourceManager.GetObject("_check_verdeowner", resourceCulture)
+			Return CType(obj,System.Drawing.Bitmap)
+		End Get
+	End Property
+	
+	'''<summary>
+	'''  Cerca una risorsa localizzata di tipo System.Drawing.Bitmap.
+	'''</summary>
 	Friend ReadOnly Property ambiente_32x32_png() As System.Drawing.Bitmap
 		Get
 			Dim obj As Object = ResourceManager.GetObject(StringTable.Decoder.Lookup(52), resourceCulture)
@@ -62,6 +143,16 @@ Friend Module Resources
 	Friend ReadOnly Property arrow_white() As System.Drawing.Bitmap
 		Get
 			Dim obj As Object = ResourceManager.GetObject(StringTable.Decoder.Lookup(76), resourceCulture)
+			Return CType(obj,System.Drawing.Bitmap)
+		End Get
+	End Property
+	
+	'''<summary>
+	'''  Cerca una risorsa localizzata di tipo System.Drawing.Bitmap.
+	'''</summary>
+	Friend ReadOnly Property Attesa() As System.Drawing.Bitmap
+		Get
+			Dim obj As Object = ResourceManager.GetObject("Attesa", resourceCulture)
 			Return CType(obj,System.Drawing.Bitmap)
 		End Get
 	End Property
@@ -99,6 +190,36 @@ Friend Module Resources
 	'''<summary>
 	'''  Cerca una risorsa localizzata di tipo System.Drawing.Bitmap.
 	'''</summary>
+	Friend ReadOnly Property BlackChangeConditions() As System.Drawing.Bitmap
+		Get
+			Dim obj As Object = ResourceManager.GetObject("BlackChangeConditions", resourceCulture)
+			Return CType(obj,System.Drawing.Bitmap)
+		End Get
+	End Property
+	
+	'''<summary>
+	'''  Cerca una risorsa localizzata di tipo System.Drawing.Bitmap.
+	'''</summary>
+	Friend ReadOnly Property CHECK_ICO_BIG() As System.Drawing.Bitmap
+		Get
+			Dim obj As Object = ResourceManager.GetObject("CHECK_ICO_BIG", resourceCulture)
+			Return CType(obj,System.Drawing.Bitmap)
+		End Get
+	End Property
+	
+	'''<summary>
+	'''  Cerca una risorsa localizzata di tipo System.Drawing.Bitmap.
+	'''</summary>
+	Friend ReadOnly Property CHECK_ICO_SMALL() As System.Drawing.Bitmap
+		Get
+			Dim obj As Object = ResourceManager.GetObject("CHECK_ICO_SMALL", resourceCulture)
+			Return CType(obj,System.Drawing.Bitmap)
+		End Get
+	End Property
+	
+	'''<summary>
+	'''  Cerca una risorsa localizzata di tipo System.Drawing.Bitmap.
+	'''</summary>
 	Friend ReadOnly Property eml_16x16_png() As System.Drawing.Bitmap
 		Get
 			Dim obj As Object = ResourceManager.GetObject(StringTable.Decoder.Lookup(150), resourceCulture)
@@ -112,6 +233,26 @@ Friend Module Resources
 	Friend ReadOnly Property Emoticons_16x16() As System.Drawing.Bitmap
 		Get
 			Dim obj As Object = ResourceManager.GetObject(StringTable.Decoder.Lookup(162), resourceCulture)
+			Return CType(obj,System.Drawing.Bitmap)
+		End Get
+	End Property
+	
+	'''<summary>
+	'''  Cerca una risorsa localizzata di tipo System.Drawing.Bitmap.
+	'''</summary>
+	Friend ReadOnly Property iconfinder_Sort_Ascending_64() As System.Drawing.Bitmap
+		Get
+			Dim obj As Object = ResourceManager.GetObject("iconfinder_Sort_Ascending_64", resourceCulture)
+			Return CType(obj,System.Drawing.Bitmap)
+		End Get
+	End Property
+	
+	'''<summary>
+	'''  Cerca una risorsa localizzata di tipo System.Drawing.Bitmap.
+	'''</summary>
+	Friend ReadOnly Property iconfinder_Sort_Descending_64() As System.Drawing.Bitmap
+		Get
+			Dim obj As Object = ResourceManager.GetObject("iconfinder_Sort_Descending_64", resourceCulture)
 			Return CType(obj,System.Drawing.Bitmap)
 		End Get
 	End Property
@@ -137,6 +278,15 @@ Friend Module Resources
 	End Property
 	
 	'''<summary>
+	'''  Cerca una stringa localizzata simile a Errore.
+	'''</summary>
+	Friend ReadOnly Property menuErrore() As String
+		Get
+			Return ResourceManager.GetString("menuErrore", resourceCulture)
+		End Get
+	End Property
+	
+	'''<summary>
 	'''  Cerca una stringa localizzata.
 	'''</summary>
 	Friend ReadOnly Property no_wrap() As String
@@ -151,6 +301,36 @@ Friend Module Resources
 	Friend ReadOnly Property pdf_reader() As System.Drawing.Bitmap
 		Get
 			Dim obj As Object = ResourceManager.GetObject(StringTable.Decoder.Lookup(250), resourceCulture)
+			Return CType(obj,System.Drawing.Bitmap)
+		End Get
+	End Property
+	
+	'''<summary>
+	'''  Cerca una risorsa localizzata di tipo System.Drawing.Bitmap.
+	'''</summary>
+	Friend ReadOnly Property quadrato_qd_ms() As System.Drawing.Bitmap
+		Get
+			Dim obj As Object = ResourceManager.GetObject("quadrato_qd_ms", resourceCulture)
+			Return CType(obj,System.Drawing.Bitmap)
+		End Get
+	End Property
+	
+	'''<summary>
+	'''  Cerca una risorsa localizzata di tipo System.Drawing.Bitmap.
+	'''</summary>
+	Friend ReadOnly Property quadrato_sq_ms() As System.Drawing.Bitmap
+		Get
+			Dim obj As Object = ResourceManager.GetObject("quadrato_sq_ms", resourceCulture)
+			Return CType(obj,System.Drawing.Bitmap)
+		End Get
+	End Property
+	
+	'''<summary>
+	'''  Cerca una risorsa localizzata di tipo System.Drawing.Bitmap.
+	'''</summary>
+	Friend ReadOnly Property Sfondo() As System.Drawing.Bitmap
+		Get
+			Dim obj As Object = ResourceManager.GetObject("Sfondo", resourceCulture)
 			Return CType(obj,System.Drawing.Bitmap)
 		End Get
 	End Property
