@@ -35,8 +35,8 @@ Public Class frmConfig
 							  MessageBoxIcon.Error)
 				Return
 			End If
-			' The executable path is quoted because it contains spaces.
-			Process.Start("""C:\Program Files (x86)\Common Files\IntegraNT\Shared\Library2017\SBSADMIN.exe""" & " " & dbctrl.Text & "")
+			' The server in the box is the program's argument.
+			Process.Start("C:\Program Files (x86)\Common Files\IntegraNT\Shared\Library2017\SBSADMIN.exe", dbctrl.Text)
 		Catch ex As Exception
 			MessageBox.Show(CType(Me, IWin32Window), ex.ToString, My.Resources.menuErrore, MessageBoxButtons.OK, MessageBoxIcon.Error)
 		End Try

@@ -6,14 +6,14 @@ Partial Public Class frmMain
     Inherits NTSFORM
 
   Private oLookAndFeel As DevExpress.LookAndFeel.DefaultLookAndFeel
-  Private dsMenu As DataSet
+  Private dsMenu As New DataSet
   Private lFormOpen As List(Of FormOpen)
   Private sParametri As String = ""
   Private bTest As Boolean
   Private nScala As Decimal
   Private oWebListener As System.Net.HttpListener
 
-  Private Sub frmMain_Shown(ByVal e As Object, ByVal m As EventArgs)
+  Private Sub frmMain_Shown(ByVal e As Object, ByVal m As EventArgs) Handles Me.Shown
     ' Every exception is swallowed here, so any failure silently skips all the remaining start-up
     ' steps.
     Try
@@ -135,7 +135,6 @@ Partial Public Class frmMain
 
       frmAuto = New FRM__AUTO
       frmAuto.Name = "Automatismi"
-      frmAuto.InitializeComponent()
       frmAuto.Visible = False
       frmAuto.Parent = Me
 
@@ -236,8 +235,7 @@ Partial Public Class frmMain
 
       ImpostaStileAvvio()
 
-      ' dsMenu is not created in this method. If it is Nothing, the outer Catch ends start-up at
-      ' this point.
+      ' The menu tables are rebuilt from scratch on every start.
       dsMenu.Tables.Clear()
       dsMenu.Tables.Add(New DataTable)
       dsMenu.Tables(0).TableName = "FOGLIA"
@@ -368,7 +366,7 @@ Partial Public Class frmMain
   Dim bTabletPc As Boolean
 
 
-  Private Sub frmMain_Activated(ByVal e As Object, ByVal m As EventArgs)
+  Private Sub frmMain_Activated(ByVal e As Object, ByVal m As EventArgs) Handles Me.Activated
     Try
       ' A running web listener means headless mode, so the window stays hidden and out of the
       ' taskbar.

@@ -26,7 +26,7 @@ Partial Public Class frmMain
     Private uS2rfhQcv7 As Integer
     Private PAnramR8Uq As Boolean
 
-    Private Sub frmMain_KeyDown(ByVal e As Object, ByVal m As KeyEventArgs)
+    Private Sub frmMain_KeyDown(ByVal e As Object, ByVal m As KeyEventArgs) Handles Me.KeyDown
         Dim s As String
         Dim txt As String
         Dim dblTempo As Double
@@ -374,7 +374,7 @@ Partial Public Class frmMain
             MessageBox.Show(Me, exc.ToString, Me.TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End Try
     End Sub
-    Private Sub frmMain_KeyPress(ByVal e As Object, ByVal m As KeyEventArgs)
+    Private Sub frmMain_KeyPress(ByVal e As Object, ByVal m As KeyEventArgs) Handles Me.KeyUp
         ' Taken before anything else runs. During a barcode burst, Enter selects the field text
         ' instead of moving to the next control.
         Dim bDoFastEnter As Boolean = Me.bInReadBarcode
@@ -493,13 +493,13 @@ Partial Public Class frmMain
         ' Reached on every path except the two early exits, so KsprEK2wg8 can stay set after them.
         Me.KsprEK2wg8 = False
     End Sub
-    Private Sub frmMain_Click(ByVal e As Object, ByVal m As EventArgs)
+    Private Sub frmMain_Click(ByVal e As Object, ByVal m As EventArgs) Handles Me.Click
         If (Control.ModifierKeys And Keys.Control) = Keys.Control AndAlso
            (Control.ModifierKeys And Keys.Shift) = Keys.Shift AndAlso
            Not ((Control.ModifierKeys And Keys.Alt) = Keys.Alt) Then
         End If
     End Sub
-    Private Sub frmMain_FormClosing(ByVal e As Object, ByVal m As FormClosingEventArgs)
+    Private Sub frmMain_FormClosing(ByVal e As Object, ByVal m As FormClosingEventArgs) Handles Me.FormClosing
         Try
             ' EXIT_PROGRAM
             If Me.lbStato.Text.Contains("Non Connesso") Then
@@ -615,7 +615,7 @@ Partial Public Class frmMain
     End Sub
 
     'Adeguo le dimensioni dei pannelli alla form
-    Private Sub frmMain_SizeChanged(ByVal e As Object, ByVal m As EventArgs)
+    Private Sub frmMain_SizeChanged(ByVal e As Object, ByVal m As EventArgs) Handles Me.SizeChanged
         ' Floating panels are hidden before resizing, because their positions belong to the old
         ' layout.
         If Me.frmAuto IsNot Nothing AndAlso Me.frmAuto.Visible = True Then
@@ -629,7 +629,7 @@ Partial Public Class frmMain
         pnMain.Size = MyBase.ClientSize
         pnScroll.Size = MyBase.ClientSize
 
-        ' When nngrN1MdXn is set, pnMain is made taller than the client area by NN(400).
+        ' On a tablet, pnMain is made taller than the client area by NN(400).
         If Me.bTabletPc = True Then
             pnMain.Height += NN(400)
         End If
@@ -642,11 +642,11 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub frmMain_Move(ByVal e As Object, ByVal m As EventArgs)
+    Private Sub frmMain_Move(ByVal e As Object, ByVal m As EventArgs) Handles Me.Move
         ' Stays True from the first move until ResizeEnd clears it.
         Me.c4brFuxikV = True
     End Sub
-    Private Sub frmMain_ResizeEnd(ByVal e As Object, ByVal m As EventArgs)
+    Private Sub frmMain_ResizeEnd(ByVal e As Object, ByVal m As EventArgs) Handles Me.ResizeEnd
         Dim ctr As Control
 
         Me.c4brFuxikV = False
@@ -660,7 +660,7 @@ Partial Public Class frmMain
         End If
         ResumeDrawing()
     End Sub
-    Private Sub frmMain_ResizeBegin(ByVal e As Object, ByVal m As EventArgs)
+    Private Sub frmMain_ResizeBegin(ByVal e As Object, ByVal m As EventArgs) Handles Me.ResizeBegin
 
         If Me.frmAuto IsNot Nothing AndAlso Me.frmAuto.Visible = True Then
             Me.frmAuto.Nascondi()
@@ -671,7 +671,7 @@ Partial Public Class frmMain
         'Rimuovo la tendina in edit di grid
         Me.NascondiComboGrid()
     End Sub
-    Private Sub frmMain_MouseLeave(ByVal e As Object, ByVal m As EventArgs)
+    Private Sub frmMain_MouseLeave(ByVal e As Object, ByVal m As EventArgs) Handles Me.MouseLeave
         'Rimuovo menu smart o calculator
         Dim rpX As Integer = Control.MousePosition.X
         Dim rpY As Integer = Control.MousePosition.Y
@@ -685,7 +685,7 @@ Partial Public Class frmMain
                 rpY > pointXY.Y And
                 rpY < pointXY.Y + Me.frmPopup.Height) = True Then
             Else
-                ' While nngrN1MdXn is set, leaving the window never hides the popup.
+                ' On a tablet, leaving the window never hides the popup.
                 If Me.bTabletPc = True Then
                 Else
                     Me.NascondSmartArt()

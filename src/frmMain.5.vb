@@ -79,7 +79,7 @@ Partial Public Class frmMain
 
     Private Sub cbStyle_SelectedValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cbStyle.SelectedValueChanged
 
-        XRhsgOWN5E.LookAndFeel.SkinName = cbStyle.Text
+        oLookAndFeel.LookAndFeel.SkinName = cbStyle.Text
         ' Each channel is darkened by 30 and clamped at 0, so pnLeft is darker than the form.
         ' (40,20,100) gives (10,0,70).
         Dim dum1 As Integer = BackColor.R - 30
