@@ -186,7 +186,7 @@ Public NotInheritable Class Messaggi
     Public Const NTSGRV_XLSMODEERROR As String = "La griglia ha troppe righe per il formato Excel: usare l'esportazione CSV."
 End Class
 
-''' <summary>The columns of a screen's shortcut table (NTSUIFORM.dttShortCuts).</summary>
+''' <summary>Another naming of the shortcut table's columns (NTSUIFORM.dttShortCuts names them CTL, ALT, SHIFT, CODICE, TESTO, as NTSD writes them).</summary>
 Public Enum eTranslateCode
     sct_Usa_CancelButton
     sct_AcceptButton
@@ -252,8 +252,9 @@ Public Module CostantiProgramma
     Public Const SOLNONEXPrompt2_Java7__Monitor_MC_Key As String = ",PC="
     Public Const SOLNONEXDebug_F_Key As String = ",DEBUG"
     Public Const SOLNONEXPromptConnessione_E17_21_Key_I As String = "Connesso: "
-    ' Texts of the exceptions that mean the server can't be reached (host, port, no reply).
-    Public Const SOLNONEXPrompt2_Server_Key As String = "No such host is known"
+    ' Texts of the exceptions that mean the server can't be reached (host, port, no reply), as
+    ' Mono words them.
+    Public Const SOLNONEXPrompt2_Server_Key As String = "Could not resolve host"
     Public Const SOLNONEXPrompt2_Porta_Key As String = "Connection refused"
     Public Const SOLNONEXPrompt2_Risposta_Key As String = "Unable to read data from the transport connection"
     Public Const NTSVERIFICA_LAVORO_ONLINE As String = "Impossibile contattare il server"
@@ -318,6 +319,17 @@ Public Module CostantiProgramma
     ''' <summary>The name suffix of the toolbar panels.</summary>
     Public Const csBar As String = "csBar"
     Public Const csXForceDialog As String = "frmXForceDialog"
+
+    ' Pictures (SetImage): an IMAGE value that starts with cIMMAGINE names a picture, kept beside
+    ' the program as csSOLNONEXPath & name & cIMMAGINE_EXT once the server has sent it. The request
+    ' is "form|id|control" & cIMMAGINE_RICHIESTA & state & "|" (a tree adds its node index).
+    Public Const cIMMAGINE As String = "@"
+    Public Const cIMMAGINE_EXT As String = ".png"
+    Public Const cIMMAGINE_RICHIESTA As String = "|IMAGE?"
+    ''' <summary>Seven characters before a picture's data in the server's reply.</summary>
+    Public Const cIMMAGINE_DATI As String = "#IMAGE#"
+    ''' <summary>The text of a picture box or button whose first picture is stretched to its size.</summary>
+    Public Const cIMMAGINE_ADATTA As String = "#FIT#"
 
     ' Grid column types (ZALLAVEXGridColumn.SOLNONEXTipoColonna) and the grid's inner type names.
     Public Const SOLNONEX_TEXT As String = "S"

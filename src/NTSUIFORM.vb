@@ -3,11 +3,11 @@ Public Class NTSUIFORM
 
     Sub New()
         'setting per shortcuts() 
-        dttShortCuts.Columns.Add(CStr(eTranslateCode.sct_Usa_CancelButton), GetType(Boolean))
-        dttShortCuts.Columns.Add(CStr(eTranslateCode.sct_AcceptButton), GetType(Boolean))
-        dttShortCuts.Columns.Add(CStr(eTranslateCode.sct_KeyPreview), GetType(Boolean))
-        dttShortCuts.Columns.Add(CStr(eTranslateCode.sct_ctrl_button_name), GetType(String))
-        dttShortCuts.Columns.Add(CStr(eTranslateCode.sct_ctrl_Text), GetType(String))
+        dttShortCuts.Columns.Add("CTL", GetType(Boolean))
+        dttShortCuts.Columns.Add("ALT", GetType(Boolean))
+        dttShortCuts.Columns.Add("SHIFT", GetType(Boolean))
+        dttShortCuts.Columns.Add("CODICE", GetType(String))
+        dttShortCuts.Columns.Add("TESTO", GetType(String))
         dttShortCuts.AcceptChanges()
 
     End Sub

@@ -40,10 +40,10 @@ Public Class ZALLAVEXTextBox
     Public Sub setType(ByVal strTipo As String)
         Me.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Select Case strTipo
-            Case "NTSNUMBER"
+            Case "NTSNUMBER", "NUMERIC"
                 _strtipo = "NTSNUMBER"
                 Me.TextAlign = HorizontalAlignment.Right
-            Case "NTSDATETIME"
+            Case "NTSDATETIME", "DATE"
                 ' Date fields store "-" as their type, and KeyPress tests for "-" to enable the
                 ' date keys, so SOLNONEXTipo returns "-" for them.
                 _strtipo = "-"

@@ -4,8 +4,8 @@ Partial Public Class frmMain
     Dim RBnsdObHSY As Boolean
     Dim Ae6sh1n7Av As Boolean
     ''' <summary>
-    ''' Scale factor applied only to vertical values: Height in SetSize and Top in SetLocation.
-    ''' Widths and lefts are used as received.
+    ''' Another name of nScala, the scale factor applied only to vertical values (Height in SetSize
+    ''' and Top in SetLocation; widths and lefts are used as received). Nothing uses it.
     ''' </summary>
     Dim S85r9WTGIw As Decimal
 
@@ -86,7 +86,7 @@ Partial Public Class frmMain
                 If Not bFormModale Then
                     ' When the last screen closes, the session disconnects. The window itself
                     ' closes only if the left panel is hidden or H69sMTPaKS is set.
-                    If (H69sMTPaKS And pnMenu.Visible And liChilds.Items.Count = 1) Or ((Not pnMenu.Visible Or H69sMTPaKS) And liChilds.Items.Count = 0) Then
+                    If (H69sMTPaKS And pnMenu.Visible And liChilds.Items.Count = 1) Or liChilds.Items.Count = 0 Then
                         DISCONNETTI(False)
                         If Not pnLeft.Visible Or H69sMTPaKS Then
                             Me.Close()
@@ -242,7 +242,7 @@ Partial Public Class frmMain
     Public Sub SetSize(oCtrl As Control, strValue As String)
         oCtrl.Height = NN(strValue.Split(";")(0))
         oCtrl.Width = NN(strValue.Split(";")(1))
-        oCtrl.Height = oCtrl.Height * S85r9WTGIw
+        oCtrl.Height = oCtrl.Height * nScala
         ' Matches the exact type name, so subclasses of these controls are not handled.
         If oCtrl.GetType().ToString = "SytaVan.ZALLAVEXTextBox" Then
             If Not CType(oCtrl, ZALLAVEXTextBox).oCmdZoom Is Nothing Then
@@ -292,7 +292,7 @@ Partial Public Class frmMain
         End If
         oCtrl.Top = NN(strValue.Split(";")(0))
         oCtrl.Left = NN(strValue.Split(";")(1))
-        oCtrl.Top = oCtrl.Top * S85r9WTGIw
+        oCtrl.Top = oCtrl.Top * nScala
         If oCtrl.GetType().ToString = "SytaVan.ZALLAVEXTextBox" Then
             If Not CType(oCtrl, ZALLAVEXTextBox).oCmdZoom Is Nothing Then
                 CType(oCtrl, ZALLAVEXTextBox).oCmdZoom.Top = oCtrl.Top

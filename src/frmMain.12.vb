@@ -28,15 +28,16 @@ Partial Public Class frmMain
             strImage = strImage.Substring(strImage.IndexOf(Chr(185) + "") + 1)
         End If
 
-        If strImage.StartsWith(CType("" + "", String)) Then
+        If strImage.StartsWith(cIMMAGINE) Then
             strImgName = strImage.Substring(1)
-            strImgName = strImgName.Replace(CType("" + "", String), CType("" + "", String)).Replace(CType("" + "", String), CType("" + "", String)).Replace(CType("" + "", String), CType("" + "", String)).Replace(CType("" + "", String), CType("" + "", String)).Replace(CType("" + "", String), CType("" + "", String)).Replace(CType("" + "", String), CType("" + "", String)).Replace(CType("" + "", String), CType("" + "", String)).Replace(CType("" + "", String), CType("" + "", String)).Replace(CType("" + "", String), CType("" + "", String)).Replace(CType("" + "", String), "")
+            ' Characters a file name may not hold become "_", and spaces are dropped.
+            strImgName = strImgName.Replace("\", "_").Replace("/", "_").Replace(":", "_").Replace("*", "_").Replace("?", "_").Replace("""", "_").Replace("<", "_").Replace(">", "_").Replace("|", "_").Replace(" ", "")
             strImage = ""
-            If File.Exists(Application.StartupPath + CType("" + "", String) + strImgName + CType("" + "", String)) Then
+            If File.Exists(Application.StartupPath + csSOLNONEXPath + strImgName + cIMMAGINE_EXT) Then
                 'Verifica data ultimo accesso
                 Try
                     Dim fInf As FileInfo
-                    fInf = New FileInfo(Application.StartupPath + CType("" + "", String) + strImgName + CType("" + "", String))
+                    fInf = New FileInfo(Application.StartupPath + csSOLNONEXPath + strImgName + cIMMAGINE_EXT)
                     ' The cached file's last-access time is rewritten at most once a day. Failures
                     ' are ignored so the picture still loads from the cache.
                     If fInf.LastAccessTime < Date.Now.AddDays(-1) Then
@@ -48,7 +49,7 @@ Partial Public Class frmMain
 
                 ' Image.FromFile keeps the file open while the image lives, so this cache file
                 ' cannot be overwritten while the control shows it.
-                img = Image.FromFile(Application.StartupPath + CType("" + "", String) + strImgName + CType("" + "", String))
+                img = Image.FromFile(Application.StartupPath + csSOLNONEXPath + strImgName + cIMMAGINE_EXT)
             Else
                 'Ricevo dal server web...
                 strTVImg = ""
@@ -71,10 +72,10 @@ Partial Public Class frmMain
                 End If
 
                 Dim strFX As String = ""
-                If ctrl.GetType().ToString().EndsWith(CType("" + "", String)) Then
-                    strFX = oFrm.Name + CType("" + "", String) + CType(oFrm.nIstanceID, String) + CType("" + "", String) + oFrm.Name + CType("" + "", String) + ctrl.Name
+                If ctrl.GetType().ToString().EndsWith("NTSUIFORM") Then
+                    strFX = oFrm.Name + cSH + CType(oFrm.nIstanceID, String) + cSH + oFrm.Name + cIMMAGINE_RICHIESTA + ctrl.Name
                 Else
-                    strFX = oFrm.Name + CType("" + "", String) + CType(oFrm.nIstanceID, String) + CType("" + "", String) + ctrl.Name + CType("" + "", String) + strTVImg + CType("" + "", String)
+                    strFX = oFrm.Name + cSH + CType(oFrm.nIstanceID, String) + cSH + ctrl.Name + cIMMAGINE_RICHIESTA + strTVImg + cSH
                 End If
 
                 If ctrl.GetType().ToString() = "SytaVan.ZALLAVEXTreeView" Then
@@ -87,7 +88,7 @@ Partial Public Class frmMain
                 strImage = InviaRicevi(strFX)
                 ' Image data starts 7 characters past the marker; with no marker an empty string
                 ' goes to the conversion.
-                indRow = strImage.IndexOf(CType("" + "", String))
+                indRow = strImage.IndexOf(cIMMAGINE_DATI)
                 If indRow > -1 Then
                     strImage = strImage.Substring(indRow + 7)
                 Else
@@ -100,12 +101,12 @@ Partial Public Class frmMain
                     Dim bmpImg As New System.Drawing.Bitmap(img)
                     ' The cache file is always written as PNG, whatever format came from the
                     ' server. An error while saving is not caught here and leaves SetImage.
-                    bmpImg.Save(Application.StartupPath + CType("" + "", String) + strImgName + CType("" + "", String), System.Drawing.Imaging.ImageFormat.Png)
+                    bmpImg.Save(Application.StartupPath + csSOLNONEXPath + strImgName + cIMMAGINE_EXT, System.Drawing.Imaging.ImageFormat.Png)
                     bmpImg.Dispose()
                     bmpImg = Nothing
                     Try
                         Dim fInf As FileInfo
-                        fInf = New FileInfo(Application.StartupPath + CType("" + "", String) + strImgName + CType("" + "", String))
+                        fInf = New FileInfo(Application.StartupPath + csSOLNONEXPath + strImgName + cIMMAGINE_EXT)
                         fInf.LastAccessTime = Date.Now    'setto data ultimo Accesso
                     Catch ex As Exception
                     End Try
@@ -115,7 +116,7 @@ Partial Public Class frmMain
 
         If Not img Is Nothing Then
             'Bisogna amorevolmente spacchettare
-            If ctrl.Parent.Name.EndsWith(CType("" + "", String)) Then
+            If ctrl.Parent.Name.EndsWith(csBar) Then
                 ctrl.BackgroundImage = img
 
                 CType(ctrl, ZALLAVEXButton).Image = img
@@ -162,7 +163,7 @@ Partial Public Class frmMain
                                 If ctrl.GetType().ToString() = "SytaVan.ZALLAVEXPictureBox" Then
                                     ' The text is cleared, so only the first call takes this
                                     ' branch and later calls fall to the size test below.
-                                    If ctrl.Text = CType("" + "", String) Then
+                                    If ctrl.Text = cIMMAGINE_ADATTA Then
                                         'questo è + grande: non proporzionato... va riscalata
                                         ctrl.Text = ""
                                         If CType(ctrl, ZALLAVEXPictureBox).SOLNONEXEdit Then
@@ -193,7 +194,7 @@ Partial Public Class frmMain
                                     If ctrl.GetType().ToString() = "SytaVan.ZALLAVEXButton" Then
                                         CType(ctrl, ZALLAVEXButton).Appearance.Options.UseTextOptions = True
                                         CType(ctrl, ZALLAVEXButton).Appearance.Options.UseImage = True
-                                        If ctrl.Text = CType("" + "", String) Then
+                                        If ctrl.Text = cIMMAGINE_ADATTA Then
                                             'questo è + grande: non proporzionato... va riscalata
                                             ctrl.Text = ""
                                             CType(ctrl, ZALLAVEXButton).Image = New System.Drawing.Bitmap(img, ctrl.Width, ctrl.Height)
@@ -249,7 +250,7 @@ Partial Public Class frmMain
                                                 End If
                                             Next
                                         Else
-                                            If ctrl.GetType().ToString().EndsWith(CType("" + "", String)) Then
+                                            If ctrl.GetType().ToString().EndsWith("Label") Then
                                                 'ho meno altezza
                                                 If img.Height = 20 And ctrl.Height = 26 Then
                                                     CType(ctrl, Label).Image = img
@@ -331,7 +332,7 @@ Partial Public Class frmMain
             Else
                 ' Only absolute addresses are accepted; a relative one throws UriFormatException,
                 ' which is shown in the message box below.
-                CType(ctrl, ZALLAVEXWebBrowser).Url = New System.Uri(strValue.Replace(CType("" + "", String), CType("" + "", String)).Replace(CType("" + "", String), CType("" + "", String)), UriKind.Absolute)
+                CType(ctrl, ZALLAVEXWebBrowser).Url = New System.Uri(strValue.Replace(csSlash, csAND).Replace(csEnterBase64, csPlus), UriKind.Absolute)
             End If
         Catch ex As Exception
             ' Errors are shown with their full text under the TTLMSG caption and are not rethrown.
@@ -341,11 +342,11 @@ Partial Public Class frmMain
     Public Sub WebDocText(ByVal ctrl As Control, ByVal strValue As String)
         Try
             CType(ctrl, ZALLAVEXWebBrowser).Stop()
-            strValue = strValue.Replace(CType("" + "", String), CType("" + "", String)).Replace(CType("" + "", String), CType("" + "", String))
+            strValue = strValue.Replace(csSlash, csAND).Replace(csEnterBase64, csPlus)
             ' Without a Document there is nothing to write into, so a navigation is started first
             ' to create one.
             If CType(ctrl, ZALLAVEXWebBrowser).Document Is Nothing Then
-                CType(ctrl, ZALLAVEXWebBrowser).Url = New System.Uri(CType("" + "", String))
+                CType(ctrl, ZALLAVEXWebBrowser).Url = New System.Uri("about:blank")
             End If
             ' OpenNew clears the page; the HTML is written whole when there is no body, otherwise
             ' it replaces the body contents.

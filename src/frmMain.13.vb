@@ -239,13 +239,13 @@ Partial Public Class frmMain
                         newDocDetail.ColumnEdit.DisplayFormat.FormatType = DevExpress.Utils.FormatType.Custom
                         Dim nNumCifreDecimali As Integer = 0
                         ' Counts the digits after the part Val can read, minus the separator. For
-                        ' "3,25", Val reads 3 and leaves ",25", giving 2 and format "n00". With
+                        ' "3,25", Val reads 3 and leaves ",25", giving 2 and format "n2". With
                         ' nothing left the result is -1, giving "n0".
                         nNumCifreDecimali = oValore.ToString.Substring(Val(oValore.ToString).ToString.Length).Length - 1
                         If nNumCifreDecimali <= 0 Then
                             newDocDetail.ColumnEdit.DisplayFormat.FormatString = "n0"
                         Else
-                            newDocDetail.ColumnEdit.DisplayFormat.FormatString = "n" & "".PadLeft(nNumCifreDecimali, "0"c)
+                            newDocDetail.ColumnEdit.DisplayFormat.FormatString = "n" & nNumCifreDecimali
                         End If
                     End If
                 End If

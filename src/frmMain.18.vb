@@ -23,7 +23,7 @@ Partial Public Class frmMain
         Try
             ' Alt+F1 without Ctrl opens the big box. The key is marked handled so the editor does
             ' not act on it.
-            If e.Alt And Not e.Control And CInt(e.KeyValue) = Windows.Forms.Keys.F1 Then
+            If e.Alt And Not e.Control And e.KeyCode = Windows.Forms.Keys.F1 Then
                 e.Handled = True
                 value = memo.EditValue
                 ' Falls back to Text, then to an empty string, so SOLNONEXBigBox never gets Nothing.

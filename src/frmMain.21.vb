@@ -9,7 +9,7 @@ Partial Public Class frmMain
     Private bCedNonRipeti As Boolean
 
 
-    Private sbLog As StringBuilder
+    Private sbLog As New StringBuilder
     Private dtLastCommand As Date
     Private bConnError As Boolean
 
@@ -244,12 +244,24 @@ Partial Public Class frmMain
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Hides pnChild, or the container oCtrlIn, while screens are built or swapped, so they are
+    ''' drawn once complete; pnChildVisualizza shows it again. While pnChild is hidden,
+    ''' DisponiComandiToolbar queues its toolbars for Timer3.
+    ''' </summary>
     Public Sub pnChildNascondi(ByRef oCtrlIn As Control)
-
+        If oCtrlIn Is Nothing Then pnChild.Visible = False Else oCtrlIn.Visible = False
     End Sub
 
     Public Sub pnChildVisualizza(ByRef oCtrlIn As Control)
+        If oCtrlIn Is Nothing Then pnChild.Visible = True Else oCtrlIn.Visible = True
+    End Sub
 
+    ''' <summary>Runs once after SetVisible has shown a large zoom panel: shows what its Tag names (pnChild when Nothing).</summary>
+    Private Sub mktGrpZOOMP_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles mktGrpZOOMP.Tick
+        mktGrpZOOMP.Stop()
+        Dim oCtrlTmp As Control = CType(mktGrpZOOMP.Tag, Control)
+        pnChildVisualizza(oCtrlTmp)
     End Sub
 
 

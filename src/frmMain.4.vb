@@ -308,11 +308,11 @@ Partial Public Class frmMain
                 If ctrMouse.GetType.ToString.Contains("ZALLAVEXGrid") Then
 
                     ' Booleans concatenate as True/False and the key as its enum name, e.g.
-                    ' "Control = False AND Alt = True AND Shift = False AND KeyCode = 'F5'".
-                    Dim elencoShortCut() As DataRow = CType(ctrMouse, NTSUIFORM).dttShortCuts.Select("Control = " & m.Control &
-                                                                                                     " AND Alt = " & m.Alt &
-                                                                                                     " AND Shift = " & m.Shift &
-                                                                                                     " AND KeyCode = '" & m.KeyCode.ToString & "'")
+                    ' "CTL = False AND ALT = True AND SHIFT = False AND CODICE = 'F5'".
+                    Dim elencoShortCut() As DataRow = CType(ctrMouse, NTSUIFORM).dttShortCuts.Select("CTL = " & m.Control &
+                                                                                                     " AND ALT = " & m.Alt &
+                                                                                                     " AND SHIFT = " & m.Shift &
+                                                                                                     " AND CODICE = '" & m.KeyCode.ToString & "'")
                     If elencoShortCut.Length <> 0 Then
                         If ctr IsNot Nothing Then
                             Dim frmGrid As NTSUIFORM = FindFormFromControl(ctr)
@@ -502,7 +502,7 @@ Partial Public Class frmMain
     Private Sub frmMain_FormClosing(ByVal e As Object, ByVal m As FormClosingEventArgs) Handles Me.FormClosing
         Try
             ' EXIT_PROGRAM
-            If Me.lbStato.Text.Contains("Non Connesso") Then
+            If Me.lbStato.Text.Contains("Connesso") Then
 
                 If Me.netStream IsNot Nothing Then
                     ' A lone first window disconnects without asking.

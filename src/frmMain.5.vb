@@ -247,7 +247,7 @@ Partial Public Class frmMain
 
             ' When the connection fails, the login panel is shown, and the form closes if pnLeft
             ' is hidden.
-            If CONNETTI(Nbcs8e0y1a, annullato) = False Then
+            If CONNETTI(sParametri, annullato) = False Then
                 pnLogin.Visible = True
                 If pnLeft.Visible = False Then Me.Close()
                 Exit Sub
@@ -259,9 +259,9 @@ Partial Public Class frmMain
 
             ckReset.Checked = False
 
-            Nbcs8e0y1a = Nbcs8e0y1a.Trim
+            sParametri = sParametri.Trim
 
-            If Nbcs8e0y1a = "" Or Nbcs8e0y1a.StartsWith("Dossier:") Then
+            If sParametri = "" Or sParametri.StartsWith("Dossier:") Then
                 ' Single quotes are doubled so the profile name stays one literal inside the
                 ' filter expression.
                 righe = Nuisl6yS3B.Tables("t_profili").Select("idtablet='" + cbProfili.Text.Replace("'", "''") + "'")
@@ -270,12 +270,12 @@ Partial Public Class frmMain
                 ' Each step drops one space-separated token, so three steps keep everything after
                 ' the third space. "a b c d e" gives "d e". With no space left, IndexOf returns -1
                 ' and the string is kept whole.
-                pagina = Nbcs8e0y1a.Substring(Nbcs8e0y1a.IndexOf(" ") + 1)
+                pagina = sParametri.Substring(sParametri.IndexOf(" ") + 1)
                 pagina = pagina.Substring(pagina.IndexOf(" ") + 1)
                 pagina = pagina.Substring(pagina.IndexOf(" ") + 1)
             End If
 
-            If Nbcs8e0y1a = ".../2015" Then pagina = ""
+            If sParametri = ".../2015" Then pagina = ""
 
             ' Split on single spaces means consecutive spaces produce empty tokens, which shift
             ' the positions of tokens 3 and 4.

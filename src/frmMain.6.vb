@@ -194,7 +194,7 @@ Partial Class frmMain
 
                         Dim objCI As New Globalization.CultureInfo(strItemsSet(0))
                         objCI.DateTimeFormat.FullDateTimePattern = strItemsSet(1)
-                        objCI.DateTimeFormat.LongTimePattern = strItemsSet(2)
+                        objCI.DateTimeFormat.LongDatePattern = strItemsSet(2)
                         objCI.DateTimeFormat.ShortDatePattern = strItemsSet(3)
                         objCI.DateTimeFormat.LongTimePattern = strItemsSet(4)
                         objCI.DateTimeFormat.ShortTimePattern = strItemsSet(5)
@@ -282,8 +282,8 @@ Partial Class frmMain
                     cmdBarLogin.BringToFront()
                     cmdBarLogin.Left = pnLeft.Width - cmdBarLogin.Width
 
-                    thPrinters = New Threading.Thread(AddressOf GetPrinters)
-                    thPrinters.Start()
+                    hOYrjRgO7d = New Threading.Thread(AddressOf GetPrinters)
+                    hOYrjRgO7d.Start()
 
                     Exit Do
 

@@ -288,7 +288,7 @@ Partial Public Class frmMain
                     Return False
                 Else
                     If sResp.StartsWith("OK " + Chr(6) + Chr(6)) Then
-                        sSession = InputBox("Seleziona il numero della sessione da connettere." & vbCrLf & vbCrLf + sResp.Substring(2) & vbCrLf, "", "")
+                        sSession = InputBox("Seleziona il numero della sessione da connettere." & vbCrLf & vbCrLf + sResp.Substring(5) & vbCrLf, "", "")
                     Else
                         MessageBox.Show(Me, sResp, TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     End If

@@ -174,7 +174,7 @@ Partial Public Class frmMain
                                 oCtl = New ZALLAVEXTextBox
                                 oCtl.Font = New Font(oCtl.Font.Name, CSng(NN(14)))
                                 CType(oCtl, ZALLAVEXTextBox).setType(oNewComand(0))
-                                CType(oCtl, ZALLAVEXTextBox).Multiline = True
+                                CType(oCtl, ZALLAVEXTextBox).Multiline = False
                                 CType(oCtl, ZALLAVEXTextBox).bMemo = True
                                 CType(oCtl, ZALLAVEXTextBox).ScrollBars = ScrollBars.Vertical
                             Case "LABEL"
@@ -783,7 +783,7 @@ Partial Public Class frmMain
                     Case "GRIDSHOWINDICATOR"
                         CType(CType(oCtl, ZALLAVEXGrid).DefaultView, ZALLAVEXGridView).OptionsView.ShowIndicator = CBool(valore)
                         'NO214
-                        CType(oCtl, ZALLAVEXGrid).xxMenu.Visible = CBool(valore)
+                        If CType(oCtl, ZALLAVEXGrid).xxMenu IsNot Nothing Then CType(oCtl, ZALLAVEXGrid).xxMenu.Visible = CBool(valore)
 
                     Case "GRIDSHOWCOLUMNHEADER"
                         CType(CType(oCtl, ZALLAVEXGrid).DefaultView, ZALLAVEXGridView).OptionsView.ShowColumnHeaders = CBool(valore)
@@ -842,8 +842,8 @@ Partial Public Class frmMain
                             If pnChild.Controls(0).Name <> valore Then
                                 Try
                                     oOld = CType(oFormBack, NTSUIFORM).Controls.Find(valore, True)(0)
-                                    If oOld.GetType.ToString.Contains("SytaVan.ZALLAVEXTabControl") Then
-                                        CType(oOld, ZALLAVEXTabControl).SelectedTabPage = CType(oOld, ZALLAVEXTabPage)
+                                    If oOld.GetType.ToString.Contains("SytaVan.ZALLAVEXTabPage") Then
+                                        CType(oOld, ZALLAVEXTabPage).TabControl.SelectedTabPage = CType(oOld, ZALLAVEXTabPage)
                                     Else
                                         oOld.Focus()
                                     End If
