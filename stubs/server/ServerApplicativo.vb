@@ -10,7 +10,7 @@ Imports System.Net.Sockets
 Imports System.Text
 Imports System.Threading
 
-Public Class ServerApplicativo
+Partial Public Class ServerApplicativo
 
     ''' <summary>"OK " and two Chr(6): the head of a good SESELENCO or CONNETTI reply.</summary>
     Public Shared ReadOnly OK6 As String = "OK " & Chr(6) & Chr(6)
@@ -22,8 +22,9 @@ Public Class ServerApplicativo
     Private ReadOnly oLog As TextWriter
     Private ReadOnly lstRichieste As New List(Of String)
     Private ReadOnly lstClient As New List(Of TcpClient)
-    ' Answers by the start of the request, tried in order. Answers to the screens' events are
-    ' added here as further entries.
+    ' Answers by the start of the request, tried in order; an answer of Nothing passes the request
+    ' on to the next entry. The answers to the screens' events are registered by the other parts
+    ' of this class (Registra* below), each in its own file.
     Private ReadOnly lstGestori As New List(Of KeyValuePair(Of String, Func(Of Connessione, String, String)))
     Private oListener As TcpListener
 
@@ -51,6 +52,30 @@ Public Class ServerApplicativo
         lstGestori.Add(Gestore("LAYOUT? ", AddressOf Layout))
         lstGestori.Add(Gestore("CONCONNETTI ", Function(c, r) "NOSESSION"))
         lstGestori.Add(Gestore("CONDISCONNETTI", AddressOf Disconnetti))
+        RegistraEventi()
+        RegistraTesti()
+        RegistraAccessoNCT()
+        RegistraMenu()
+        RegistraFile()
+        RegistraAvvio()
+        RegistraAmministrazione()
+    End Sub
+
+    ' The parts that add answers: screen events, text entry (autocomplete, smart art), the NCT
+    ' DataCenter login, menus and toolbars, files, start modes, administration.
+    Partial Private Sub RegistraEventi()
+    End Sub
+    Partial Private Sub RegistraTesti()
+    End Sub
+    Partial Private Sub RegistraAccessoNCT()
+    End Sub
+    Partial Private Sub RegistraMenu()
+    End Sub
+    Partial Private Sub RegistraFile()
+    End Sub
+    Partial Private Sub RegistraAvvio()
+    End Sub
+    Partial Private Sub RegistraAmministrazione()
     End Sub
 
     Private Shared Function Gestore(strInizio As String, f As Func(Of Connessione, String, String)) As KeyValuePair(Of String, Func(Of Connessione, String, String))
@@ -146,10 +171,14 @@ Public Class ServerApplicativo
         Return data
     End Function
 
-    ''' <summary>The reply to one request: the first entry whose start it matches, or "".</summary>
+    ''' <summary>The reply to one request: that of the first entry whose start it matches and that
+    ''' answers (not Nothing), or "".</summary>
     Public Function Rispondi(oConn As Connessione, strRichiesta As String) As String
         For Each g In lstGestori
-            If strRichiesta.StartsWith(g.Key) Then Return g.Value(oConn, strRichiesta)
+            If strRichiesta.StartsWith(g.Key) Then
+                Dim strRisposta As String = g.Value(oConn, strRichiesta)
+                If strRisposta IsNot Nothing Then Return strRisposta
+            End If
         Next
         Return ""
     End Function
