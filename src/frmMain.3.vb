@@ -369,10 +369,11 @@ Partial Public Class frmMain
   Private Sub frmMain_Activated(ByVal e As Object, ByVal m As EventArgs) Handles Me.Activated
     Try
       ' A running web listener means headless mode, so the window stays hidden and out of the
-      ' taskbar.
+      ' taskbar. ShowInTaskbar comes first: changing it recreates the window, which would show it
+      ' again.
       If Not oWebListener Is Nothing Then
-        Me.Visible = False
         Me.ShowInTaskbar = False
+        Me.Visible = False
         Exit Sub
       End If
       Dim hmenu As IntPtr

@@ -134,6 +134,7 @@ Partial Class frmMain
                 Me.Cursor = Cursors.WaitCursor
 
                 strServerIp = strAddressIp
+                sUtente = strUser
                 iServerPort = iPort
 
                 server = New System.Net.Sockets.TcpClient(strAddressIp, iPort)
@@ -220,6 +221,7 @@ Partial Class frmMain
                     ckReset.Enabled = False
 
                     cmdDisconnetti.Enabled = True
+                    bConnesso = True
                     cmdDisconnetti.Visible = True
                     pnMenu.Enabled = True
 

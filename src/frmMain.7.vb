@@ -52,7 +52,7 @@ Partial Public Class frmMain
             netStream = Nothing
             server = Nothing
             Try
-                server = New TcpClient(sServerHost, nServerPort)
+                server = New TcpClient(strServerIp, iServerPort)
             Catch exSck As Exception
                 ' Errors are classified by looking for Winsock code names in the exception text.
                 If exSck.ToString.Contains("WSAETIMEDOUT") Or exSck.ToString.Contains("WSAECONNREFUSED") Or exSck.ToString.Contains("WSAEPROCLIM") Then
@@ -69,12 +69,12 @@ Partial Public Class frmMain
             netStream = server.GetStream
             SetNetStreamTimeOut()
 
-            ' The session title is the status text after the first "/", trimmed. With no "/",
-            ' IndexOf gives -1, so the whole text is used.
-            sTitle = Me.lbStato.Text.Substring(Me.lbStato.Text.IndexOf("/") + 1).Trim
+            ' The session title is the status text after the first ":" ("Connesso a: <session>"),
+            ' trimmed.
+            sTitle = Me.lbStato.Text.Substring(Me.lbStato.Text.IndexOf(":") + 1).Trim
             ' Fields are separated by Chr(6). The server gets the user, the title and the previous
             ' session id so it can reattach the old session.
-            sCmd = "CONCONNETTI " & sUtente & Chr(6) & sTitle & Chr(6) & nIdSessione
+            sCmd = "CONCONNETTI " & sUtente & Chr(6) & sTitle & Chr(6) & strIdSessione
             sRis = InviaRicevi(sCmd)
             ' Only a NOSESSION reply leads to a fresh CONNETTI on the same title. Any other reply
             ' is shown as an error and the method returns False.
@@ -132,15 +132,25 @@ Partial Public Class frmMain
     ''' Sends one request to the server and returns its one reply. Each message travels as its
     ''' length in bytes (4 bytes, little endian) followed by its UTF-8 text, so replies may hold
     ''' Chr(5), Chr(6), Chr(10) and layouts of any length. Without a connection the reply is "".
+    ''' When the link of a connected session drops, RICONNETTI rebuilds it and the request is sent
+    ''' again.
     ''' </summary>
     Public Function InviaRicevi(ByVal strRichiesta As String) As String
         If netStream Is Nothing Then Return ""
         dtLastCommand = Now
-        Dim data As Byte() = System.Text.Encoding.UTF8.GetBytes(strRichiesta)
-        netStream.Write(BitConverter.GetBytes(data.Length), 0, 4)
-        netStream.Write(data, 0, data.Length)
-        Dim nLen As Integer = BitConverter.ToInt32(LeggiByte(4), 0)
-        Return System.Text.Encoding.UTF8.GetString(LeggiByte(nLen))
+        Try
+            Dim data As Byte() = System.Text.Encoding.UTF8.GetBytes(strRichiesta)
+            netStream.Write(BitConverter.GetBytes(data.Length), 0, 4)
+            netStream.Write(data, 0, data.Length)
+            Dim nLen As Integer = BitConverter.ToInt32(LeggiByte(4), 0)
+            Return System.Text.Encoding.UTF8.GetString(LeggiByte(nLen))
+        Catch ex As IO.IOException When bConnesso And Not bInReconnect
+            bInReconnect = True
+            Dim bRiconnesso As Boolean = RICONNETTI()
+            bInReconnect = False
+            If Not bRiconnesso Then Throw
+            Return InviaRicevi(strRichiesta)
+        End Try
     End Function
 
     Private Function LeggiByte(ByVal nCount As Integer) As Byte()

@@ -1,6 +1,7 @@
 ' SytaVanServer: a stand-in for the application server, not the real one. It serves the layout
 ' files of a folder to the SytaVan client on 127.0.0.1 and logs each request it receives.
 '     mono SytaVanServer.exe <port> [<layout folder>] <user:password> [<user:password> …]
+'                            [versione=<lowest client version> aggiorna=<file sent to upgrade>]
 ' Without a folder argument it uses the "layouts" folder beside the program.
 Imports System.IO
 
@@ -18,7 +19,12 @@ Module Programma
             strCartella = args(1)
             nUtenti = 2
         End If
-        Dim oServer As New ServerApplicativo(strCartella, args.Skip(nUtenti))
+        Dim lstOpzioni = args.Skip(nUtenti).Where(Function(a) a.StartsWith("versione=") Or a.StartsWith("aggiorna="))
+        Dim oServer As New ServerApplicativo(strCartella, args.Skip(nUtenti).Except(lstOpzioni))
+        For Each strOpzione As String In lstOpzioni
+            If strOpzione.StartsWith("versione=") Then oServer.VersioneMinima = New Version(strOpzione.Substring(9))
+            If strOpzione.StartsWith("aggiorna=") Then oServer.FileAggiornamento = strOpzione.Substring(9)
+        Next
         oServer.Avvia(nPorta)
         Console.WriteLine("Listening on 127.0.0.1:" & oServer.Porta & ", layouts from " & Path.GetFullPath(strCartella) & ". Ctrl+C stops it.")
         Threading.Thread.Sleep(Threading.Timeout.Infinite)

@@ -1,0 +1,53 @@
+Imports SytaVan
+Imports SytaVanServer
+
+''' <summary>Start modes (issue 13): the start string and the reconnection of a dropped session.</summary>
+Public Class AvvioTests
+    ''' <summary>Starts frmMain again with strAvvio as its start parameters.</summary>
+    Private Sub AvviaCon(b As Banco, strAvvio As String)
+        b.Frm.GetType().GetField("sParametri", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(b.Frm, strAvvio)
+        Chiama(b.Frm, "frmMain_Activated", b.Frm, EventArgs.Empty)
+    End Sub
+
+    <Fact>
+    Public Sub AStartStringLogsInWithItsPasswordUserAndApplications()
+        Using b As New Banco
+            b.Risposte.Enqueue("No")
+            AvviaCon(b, "127.0.0.1:" & b.Server.Porta & " secret demo APP1 APP2 ")
+            Assert.EndsWith(";secret;demo;APP1;APP2;", b.Server.Richieste(0))
+            Assert.Equal("Connesso: demo - server di prova", b.Frm.lbStato.Text)
+            Assert.False(Banco.Visibile(b.Frm.pnLogin))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ABadPortInTheStartStringGivesTheErrorAndTheLoginPanel()
+        Using b As New Banco
+            Dim nPorta As Integer = b.Server.Porta
+            b.Server.Ferma()
+            AvviaCon(b, "127.0.0.1:" & nPorta & " secret demo APP1")
+            Assert.StartsWith("MSG:" & NTSVERIFICA_LAVORO_ONLINE, b.Dialoghi.Single)
+            Assert.True(Banco.Visibile(b.Frm.pnLogin))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ADroppedSessionIsReconnectedAndTheRequestSentAgain()
+        Using b As New Banco
+            b.Risposte.Enqueue("Sì")
+            b.Risposte.Enqueue("1")
+            b.Scegli(0)
+            Assert.Equal("Connesso a: Demo", b.Frm.lbStato.Text)
+            Dim nPorta As Integer = b.Server.Porta
+            b.Server.Ferma()
+            Dim oNuovo As New ServerApplicativo(IO.Path.Combine(Application.StartupPath, "layouts"), {"demo:secret"}, IO.TextWriter.Null)
+            oNuovo.Avvia(nPorta)
+            Try
+                b.Frm.InviaRicevi("frmDemo|1|frmDemo|ACTIVATED")
+                Assert.Equal({"CONCONNETTI demo" & Chr(6) & "Demo" & Chr(6) & "1", "CONNETTI Demo", "frmDemo|1|frmDemo|ACTIVATED"}, oNuovo.Richieste)
+            Finally
+                oNuovo.Ferma()
+            End Try
+        End Using
+    End Sub
+End Class
