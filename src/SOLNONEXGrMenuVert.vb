@@ -76,6 +76,8 @@ Public Class SOLNONEXGrMenuVert
     ''' grvParent must be set before this is called. nHeight is the height of each button.
     ''' </summary>
     Public Sub RiposizionaControlli(nHeight As Integer)
+        ' Tag keeps the menu's base Top, from which EndGrouping moves it below the group panel.
+        Me.Tag = Me.Top
         lbMn.Left = 1
         lbVc.Left = 1
         lbSf.Left = 1

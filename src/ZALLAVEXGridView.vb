@@ -249,9 +249,9 @@ Public Class ZALLAVEXGridView
                 Exit Sub
             End If
         Next
-        ' Focus wraps to the first column when the next index passes the last column index. With 4
-        ' columns all visible and focus on index 3, 4 > 3, so focus returns to index 0.
-        If lCurrIndex + lStep > Me.Columns.Count - 1 Then
+        ' Focus wraps to the first column when the next index passes the last visible index. With 4
+        ' visible columns and focus on index 3, 4 > 3, so focus returns to index 0.
+        If lCurrIndex + lStep > Me.VisibleColumns.Count - 1 Then
             SOLNONEXMoveFirstColunn()
         Else
             If Me.FocusedColumn.VisibleIndex = lCurrIndex Then lStep = lStep + 1
@@ -857,6 +857,7 @@ Public Class ZALLAVEXGridView
         Dim lSmall As Integer = -1
 
         Try
+            System.IO.Directory.CreateDirectory(System.Environment.GetFolderPath(Environment.SpecialFolder.Desktop))
 
             ' Export codes: 3 is xls, 4 is html, 9 is rtf, 10 is pdf, 12 is csv.
             Select Case lTipo

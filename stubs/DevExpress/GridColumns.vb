@@ -50,7 +50,7 @@ Namespace DevExpress.XtraGrid.Columns
             End Set
         End Property
 
-        ''' <summary>Whether the user may sort by this column (the sorting UI comes later).</summary>
+        ''' <summary>Whether a click on the header sorts by this column (False: it does not).</summary>
         Public Property AllowSort As DefaultBoolean = DefaultBoolean.Default
     End Class
 
@@ -60,7 +60,7 @@ Namespace DevExpress.XtraGrid.Columns
         Public Property AutoFilterCondition As AutoFilterCondition = AutoFilterCondition.Default
     End Class
 
-    ''' <summary>Total shown in the footer for this column (the footer comes later).</summary>
+    ''' <summary>Total shown in the footer for this column.</summary>
     Public Class GridSummaryItem
         Public Property DisplayFormat As String = ""
         Public Property SummaryType As SummaryItemType = SummaryItemType.None
@@ -257,8 +257,9 @@ Namespace DevExpress.XtraGrid.Columns
             End Get
         End Property
 
-        ''' <summary>Groups the rows by this column (grouping comes in a later version; no effect yet).</summary>
+        ''' <summary>Groups the rows by this column, after the columns already grouped.</summary>
         Public Sub Group()
+            _view?.GroupColumn(Me, True)
         End Sub
 
         ''' <summary>Type of the bound field (String when the field is unknown).</summary>

@@ -1,7 +1,8 @@
 ' Stand-in for DevExpress built on plain Windows Forms: the grid control. It hosts a real
-' DataGridView bound to DataSource, its own horizontal and vertical scroll bars, an optional record
-' navigator at the bottom and, while a cell is edited, the in-place editor. The main view (a
-' GridView component) decides which columns the DataGridView shows and how.
+' DataGridView bound to DataSource, its own horizontal and vertical scroll bars, the group panel at
+' the top, the footer with the column totals, the filter panel, an optional record navigator at the
+' bottom and, while a cell is edited, the in-place editor. The main view (a GridView component)
+' decides which columns the DataGridView shows and how.
 Imports System.ComponentModel
 Imports DevExpress.XtraGrid.Views.Base
 
@@ -66,6 +67,11 @@ Namespace DevExpress.XtraGrid
             End If
             Return MyBase.ProcessDialogKey(keyData)
         End Function
+
+        ' The new-item row stays empty until a value is stored in it (the view adds the record
+        ' then): entering it does not add a record to the data source.
+        Protected Overrides Sub OnUserAddedRow(e As DataGridViewRowEventArgs)
+        End Sub
 
         Protected Overrides Function ProcessDataGridViewKey(e As KeyEventArgs) As Boolean
             If e.KeyCode = Keys.Enter Then
@@ -219,6 +225,9 @@ Namespace DevExpress.XtraGrid
         Friend ReadOnly HBar As New Scrolling.HCrkScrollBar
         Friend ReadOnly VBar As New Scrolling.VCrkScrollBar
         Private ReadOnly _navigator As ControlNavigator
+        Friend ReadOnly GroupPanel As New GroupPanelControl(Me)
+        Friend ReadOnly Footer As New FooterControl(Me)
+        Friend ReadOnly FilterPanel As New FilterPanelControl(Me)
         Private ReadOnly _views As New ViewCollection
         Private _dataSource As Object
         Private _mainView As BaseView
@@ -233,6 +242,9 @@ Namespace DevExpress.XtraGrid
             Controls.Add(VBar)
             Controls.Add(HBar)
             Controls.Add(_navigator)
+            Controls.Add(GroupPanel)
+            Controls.Add(Footer)
+            Controls.Add(FilterPanel)
             Grid.ScrollBars = ScrollBars.None
             AddHandler Grid.Scroll, Sub() SyncScrollBars()
             AddHandler Grid.RowsAdded, Sub() PerformLayout()
@@ -322,12 +334,19 @@ Namespace DevExpress.XtraGrid
             End Get
         End Property
 
-        ''' <summary>Printing comes in a later version of the stand-in.</summary>
+        ''' <summary>Printing goes through System.Drawing.Printing, always at hand.</summary>
         Public ReadOnly Property IsPrintingAvailable As Boolean
             Get
-                Return False
+                Return True
             End Get
         End Property
+
+        ' Controls that the application puts on the grid (a side menu ...) stay above the rows.
+        Protected Overrides Sub OnControlAdded(e As ControlEventArgs)
+            MyBase.OnControlAdded(e)
+            If e.Control IsNot Grid AndAlso e.Control IsNot VBar AndAlso e.Control IsNot HBar AndAlso e.Control IsNot _navigator AndAlso
+               e.Control IsNot GroupPanel AndAlso e.Control IsNot Footer AndAlso e.Control IsNot FilterPanel Then e.Control.BringToFront()
+        End Sub
 
         Friend ReadOnly Property IsInitializing As Boolean
             Get
@@ -365,9 +384,16 @@ Namespace DevExpress.XtraGrid
             Dim w = ClientSize.Width
             Dim h = ClientSize.Height
             Dim navH = If(_useNavigator, _navigator.PreferredHeight, 0)
+            Dim view = DefaultView
+            Dim groupH = If(view IsNot Nothing AndAlso view.OptionsView.ShowGroupPanel, GroupPanel.PreferredHeight, 0)
+            Dim footH = If(view IsNot Nothing AndAlso view.OptionsView.ShowFooter, Footer.PreferredHeight, 0)
+            Dim filterH = If(view IsNot Nothing AndAlso view.IsFilterPanelShown, FilterPanel.PreferredHeight, 0)
+            GroupPanel.Visible = groupH > 0
+            Footer.Visible = footH > 0
+            FilterPanel.Visible = filterH > 0
+            h -= groupH + footH + filterH
             Dim vw = SystemInformation.VerticalScrollBarWidth
             Dim hh = SystemInformation.HorizontalScrollBarHeight
-            Dim view = DefaultView
             Dim hMode = If(view Is Nothing, ScrollVisibility.Auto, view.HorzScrollVisibility)
             Dim rowsHeight = Grid.Rows.GetRowsHeight(DataGridViewElementStates.Visible) + If(Grid.ColumnHeadersVisible, Grid.ColumnHeadersHeight, 0)
             Dim colsWidth = Grid.Columns.GetColumnsWidth(DataGridViewElementStates.Visible) + If(Grid.RowHeadersVisible, Grid.RowHeadersWidth, 0)
@@ -380,12 +406,15 @@ Namespace DevExpress.XtraGrid
             Next
             Dim gw = Math.Max(0, w - If(needV, vw, 0))
             Dim gh = Math.Max(0, h - navH - If(needH, hh, 0))
-            Grid.SetBounds(0, 0, gw, gh)
+            Grid.SetBounds(0, groupH, gw, gh)
             VBar.Visible = needV
             HBar.Visible = needH
-            If needV Then VBar.SetBounds(gw, 0, vw, gh)
-            If needH Then HBar.SetBounds(0, gh, gw, hh)
-            If _useNavigator Then _navigator.SetBounds(0, h - navH, w, navH)
+            If needV Then VBar.SetBounds(gw, groupH, vw, gh)
+            If groupH > 0 Then GroupPanel.SetBounds(0, 0, w, groupH)
+            If footH > 0 Then Footer.SetBounds(0, groupH + gh, gw, footH)
+            If needH Then HBar.SetBounds(0, groupH + gh + footH, gw, hh)
+            If filterH > 0 Then FilterPanel.SetBounds(0, groupH + gh + footH + If(needH, hh, 0), w, filterH)
+            If _useNavigator Then _navigator.SetBounds(0, h + groupH + footH + filterH - navH, w, navH)
             SyncScrollBars()
         End Sub
 

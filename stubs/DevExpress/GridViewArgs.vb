@@ -233,11 +233,56 @@ Namespace DevExpress.XtraGrid.Views.Grid
             End Set
         End Property
 
-        ' Grouping, footers and the filter row and panel come in a later version of the stand-in.
-        Public Property ShowGroupPanel As Boolean = True
+        Private _showGroupPanel As Boolean = True
+        Private _showAutoFilterRow As Boolean
+        Private _filterPanelMode As Views.Base.ShowFilterPanelMode = Views.Base.ShowFilterPanelMode.Default
+        Private _showFooter As Boolean
+
+        ''' <summary>The panel above the headers onto which a header is dragged to group by it.</summary>
+        Public Property ShowGroupPanel As Boolean
+            Get
+                Return _showGroupPanel
+            End Get
+            Set(value As Boolean)
+                _showGroupPanel = value
+                Changed()
+            End Set
+        End Property
+
+        ''' <summary>The row of text boxes under the headers that filters each column.</summary>
         Public Property ShowAutoFilterRow As Boolean
-        Public Property ShowFilterPanelMode As Views.Base.ShowFilterPanelMode = Views.Base.ShowFilterPanelMode.Default
+            Get
+                Return _showAutoFilterRow
+            End Get
+            Set(value As Boolean)
+                _showAutoFilterRow = value
+                Changed()
+            End Set
+        End Property
+
+        ''' <summary>Default shows the filter panel at the bottom while a filter is set.</summary>
+        Public Property ShowFilterPanelMode As Views.Base.ShowFilterPanelMode
+            Get
+                Return _filterPanelMode
+            End Get
+            Set(value As Views.Base.ShowFilterPanelMode)
+                _filterPanelMode = value
+                Changed()
+            End Set
+        End Property
+
+        ''' <summary>The footer under the rows with the column totals (GridColumn.SummaryItem).</summary>
         Public Property ShowFooter As Boolean
+            Get
+                Return _showFooter
+            End Get
+            Set(value As Boolean)
+                _showFooter = value
+                Changed()
+            End Set
+        End Property
+
+        ''' <summary>Group footers: the stand-in shows none.</summary>
         Public Property GroupFooterShowMode As GroupFooterShowMode = GroupFooterShowMode.VisibleIfExpanded
     End Class
 
@@ -405,6 +450,8 @@ Namespace DevExpress.XtraGrid.Views.Grid
         Inherits GraphicsInfoArgs
 
         Friend Cell As DataGridViewCellPaintingEventArgs
+        ''' <summary>Where the caption goes when the header also holds the auto-filter box; else empty.</summary>
+        Friend TextBounds As Rectangle
 
         Public ReadOnly Property InnerElements As New List(Of DrawElementInfo)
     End Class
@@ -415,7 +462,14 @@ Namespace DevExpress.XtraGrid.Views.Grid
 
         Public Overrides Sub DrawObject(info As GraphicsInfoArgs)
             Dim h = TryCast(info, HeaderObjectInfoArgs)
-            If h?.Cell IsNot Nothing Then h.Cell.Paint(h.Cell.ClipBounds, DataGridViewPaintParts.All)
+            If h?.Cell Is Nothing Then Return
+            If h.TextBounds.IsEmpty Then
+                h.Cell.Paint(h.Cell.ClipBounds, DataGridViewPaintParts.All)
+            Else
+                h.Cell.Paint(h.Cell.ClipBounds, DataGridViewPaintParts.All And Not DataGridViewPaintParts.ContentForeground)
+                TextRenderer.DrawText(h.Cell.Graphics, Convert.ToString(h.Cell.FormattedValue), h.Cell.CellStyle.Font, h.TextBounds, h.Cell.CellStyle.ForeColor,
+                                      TextFormatFlags.Left Or TextFormatFlags.VerticalCenter Or TextFormatFlags.SingleLine Or TextFormatFlags.EndEllipsis)
+            End If
         End Sub
     End Class
 
@@ -468,6 +522,18 @@ Namespace DevExpress.XtraGrid.Localization
 
     Public Enum GridStringId
         MenuColumnBestFit = 0
+        MenuColumnBestFitAllColumns = 1
+        MenuColumnSortAscending = 2
+        MenuColumnSortDescending = 3
+        MenuColumnClearSorting = 4
+        MenuColumnGroup = 5
+        MenuColumnUnGroup = 6
+        MenuColumnShowGroupPanel = 7
+        MenuColumnHideGroupPanel = 8
+        MenuGroupPanelClearGrouping = 9
+        GridGroupPanelText = 10
+        PopupFilterAll = 11
+        PopupFilterBlanks = 12
     End Enum
 
     Public Class GridLocalizer
@@ -482,6 +548,18 @@ Namespace DevExpress.XtraGrid.Localization
         Public Overridable Function GetLocalizedString(id As GridStringId) As String
             Select Case id
                 Case GridStringId.MenuColumnBestFit : Return "Best Fit"
+                Case GridStringId.MenuColumnBestFitAllColumns : Return "Best Fit (all columns)"
+                Case GridStringId.MenuColumnSortAscending : Return "Sort Ascending"
+                Case GridStringId.MenuColumnSortDescending : Return "Sort Descending"
+                Case GridStringId.MenuColumnClearSorting : Return "Clear Sorting"
+                Case GridStringId.MenuColumnGroup : Return "Group By This Column"
+                Case GridStringId.MenuColumnUnGroup : Return "UnGroup"
+                Case GridStringId.MenuColumnShowGroupPanel : Return "Show Group By Box"
+                Case GridStringId.MenuColumnHideGroupPanel : Return "Hide Group By Box"
+                Case GridStringId.MenuGroupPanelClearGrouping : Return "Clear Grouping"
+                Case GridStringId.GridGroupPanelText : Return "Drag a column header here to group by that column"
+                Case GridStringId.PopupFilterAll : Return "(Select All)"
+                Case GridStringId.PopupFilterBlanks : Return "(Blanks)"
                 Case Else : Return id.ToString()
             End Select
         End Function

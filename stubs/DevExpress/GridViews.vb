@@ -1,7 +1,8 @@
 ' Stand-in for DevExpress built on plain Windows Forms: grid views. A view is a component that
 ' describes how its GridControl shows the data (columns, focus, editing, options) and drives the
 ' GridControl's DataGridView accordingly. Rows are identified by row handles: the index of the row
-' in the DataGridView, or GridControl.NewItemRowHandle for the new-item row.
+' in the DataGridView, or GridControl.NewItemRowHandle for the new-item row. Sorting by header,
+' filtering, totals, grouping and the column menu are in GridFeatures.vb.
 Imports System.ComponentModel
 Imports DevExpress.Utils
 Imports DevExpress.Data
@@ -65,7 +66,7 @@ Namespace DevExpress.XtraGrid.Views.Base
         End Sub
     End Class
 
-    Public Class ColumnView
+    Partial Public Class ColumnView
         Inherits BaseView
         Implements IInplaceEditorHost
 
@@ -84,7 +85,6 @@ Namespace DevExpress.XtraGrid.Views.Base
         Public Event EndSorting As EventHandler
         Public Event RowCellStyle As EventHandler(Of RowCellStyleEventArgs)
         Public Event CustomDrawColumnHeader As EventHandler(Of ColumnHeaderCustomDrawEventArgs)
-        ' Raised by the grouping, footer, menu and filter features of a later version.
         Public Event PopupMenuShowing As EventHandler(Of PopupMenuShowingEventArgs)
         Public Event ShowGridMenu As EventHandler(Of GridMenuEventArgs)
         Public Event CustomDrawFooterCell As EventHandler(Of FooterCellCustomDrawEventArgs)
@@ -253,7 +253,9 @@ Namespace DevExpress.XtraGrid.Views.Base
                 g.AlternatingRowsDefaultCellStyle.BackColor = Color.Empty
             End If
             ApplyRowHeight()
+            UpdateAutoFilterRow()
             GridControl.PerformLayout()
+            InvalidateParts()
         End Sub
 
         Private Shared Sub ApplyStyle(style As DataGridViewCellStyle, app As AppearanceObject)
@@ -280,6 +282,7 @@ Namespace DevExpress.XtraGrid.Views.Base
             For Each r As DataGridViewRow In g.Rows
                 If r.Height <> h.Value Then r.Height = h.Value
             Next
+            If _grouped.Count > 0 Then UpdateGroupRows()
         End Sub
 #End Region
 
@@ -301,6 +304,7 @@ Namespace DevExpress.XtraGrid.Views.Base
                 RemoveHandler g.RowsRemoved, AddressOf GridRowsChanged
                 RemoveHandler g.DataBindingComplete, AddressOf GridRowsChanged
                 RemoveHandler g.DataError, AddressOf GridDataError
+                DetachFeatures(g)
                 For Each ed In _editors.Values
                     oldGrid.Controls.Remove(DirectCast(ed, Control))
                 Next
@@ -320,6 +324,7 @@ Namespace DevExpress.XtraGrid.Views.Base
                 AddHandler g.RowsRemoved, AddressOf GridRowsChanged
                 AddHandler g.DataBindingComplete, AddressOf GridRowsChanged
                 AddHandler g.DataError, AddressOf GridDataError
+                AttachFeatures(g)
                 For Each ed In _editors.Values
                     newGrid.Controls.Add(DirectCast(ed, Control))
                 Next
@@ -355,13 +360,29 @@ Namespace DevExpress.XtraGrid.Views.Base
             ApplyFilter(False)
         End Sub
 
-        ' Fields added to or removed from the data source: bind the columns again.
+        ' Fields added to or removed from the data source: bind the columns again. Records added,
+        ' removed or changed: once the DataGridView has its rows, count them again (the
+        ' DataGridView does not always raise RowsAdded for them) and lay the grid out.
         Private Sub BoundListChanged(sender As Object, e As ListChangedEventArgs)
             Select Case e.ListChangedType
                 Case ListChangedType.PropertyDescriptorAdded, ListChangedType.PropertyDescriptorDeleted, ListChangedType.PropertyDescriptorChanged
                     If _visibleOrder.Count > 0 Then RefreshColumns()
+                Case Else
+                    Dim g = Grid
+                    If g Is Nothing OrElse _rowsChangedPending Then Return
+                    If Not g.IsHandleCreated Then
+                        GridRowsChanged(g, EventArgs.Empty)
+                        Return
+                    End If
+                    _rowsChangedPending = True
+                    g.BeginInvoke(New Action(Sub()
+                                                 _rowsChangedPending = False
+                                                 If Grid Is g Then GridRowsChanged(g, EventArgs.Empty)
+                                             End Sub))
             End Select
         End Sub
+
+        Private _rowsChangedPending As Boolean
 
         ''' <summary>The list the DataGridView shows (BindingSource or DataView).</summary>
         Private Function ResolveList() As IList
@@ -445,6 +466,7 @@ Namespace DevExpress.XtraGrid.Views.Base
             End Try
             ApplyRowHeight()
             RestoreFocus(focusRow, focusCol)
+            UpdateAutoFilterRow()
             GridControl.PerformLayout()
         End Sub
 
@@ -522,6 +544,9 @@ Namespace DevExpress.XtraGrid.Views.Base
         Friend Sub OnColumnRemoved(col As GridColumn)
             Dim wasVisible = _visibleOrder.Remove(col)
             _sortInfo.RemoveColumn(col, False)
+            _grouped.Remove(col)
+            _columnFilterValues.Remove(col)
+            _autoFilterText.Remove(col)
             If _editColumn Is col Then CloseEditor()
             If _lastColumn Is col Then _lastColumn = Nothing
             If wasVisible Then RefreshColumns()
@@ -617,10 +642,14 @@ Namespace DevExpress.XtraGrid.Views.Base
 
         ''' <summary>Orders the rows of the data source by the sort columns.</summary>
         Friend Sub ApplySort(Optional raiseEndSorting As Boolean = True)
+            If _sortUpdate > 0 Then Return
             Dim list = ResolveList()
             ' BindingSource takes plain property names; DataView also takes [bracketed] names.
             Dim quote = Not TypeOf list Is BindingSource
-            Dim parts = _sortInfo.Where(Function(s) s.Column.FieldName <> "" AndAlso s.SortOrder <> ColumnSortOrder.None).
+            ' Grouped columns come first (ascending unless sorted otherwise), then the sort columns.
+            Dim entries = _grouped.Select(Function(c) New GridColumnSortInfo(c, If(GetColumnSortOrder(c) = ColumnSortOrder.Descending, ColumnSortOrder.Descending, ColumnSortOrder.Ascending))).
+                                   Concat(_sortInfo.Where(Function(s) Not _grouped.Contains(s.Column)))
+            Dim parts = entries.Where(Function(s) s.Column.FieldName <> "" AndAlso s.SortOrder <> ColumnSortOrder.None).
                                   Select(Function(s) If(quote, "[" & s.Column.FieldName & "]", s.Column.FieldName) & If(s.SortOrder = ColumnSortOrder.Descending, " DESC", " ASC"))
             Dim sortText = String.Join(", ", parts)
             Try
@@ -635,6 +664,8 @@ Namespace DevExpress.XtraGrid.Views.Base
                 ' A field missing from the data source leaves the rows unsorted.
             End Try
             Grid?.Invalidate()
+            If _grouped.Count > 0 Then UpdateGroupRows()
+            InvalidateParts()
             If raiseEndSorting Then RaiseEvent EndSorting(Me, EventArgs.Empty)
         End Sub
 
@@ -646,6 +677,8 @@ Namespace DevExpress.XtraGrid.Views.Base
             Set(value As String)
                 value = If(value, "")
                 If value = _filter Then Return
+                ' A filter set as a whole replaces the filters chosen in the columns.
+                If Not _settingColumnFilter Then ClearColumnFilterState()
                 _filter = value
                 ApplyFilter(True)
             End Set
@@ -686,27 +719,12 @@ Namespace DevExpress.XtraGrid.Views.Base
             Catch ex As Exception When TypeOf ex Is EvaluateException OrElse TypeOf ex Is SyntaxErrorException OrElse TypeOf ex Is ArgumentException OrElse TypeOf ex Is NotSupportedException
                 ' An expression the data source cannot evaluate shows all rows.
             End Try
+            If _grouped.Count > 0 Then UpdateGroupRows()
+            InvalidateParts()
+            GridControl?.PerformLayout()
             If raise Then RaiseEvent ColumnFilterChanged(Me, EventArgs.Empty)
         End Sub
 
-        ' Grouping comes in a later version of the stand-in: no row is ever grouped.
-        Public ReadOnly Property GroupCount As Integer
-            Get
-                Return 0
-            End Get
-        End Property
-
-        Public ReadOnly Property GroupedColumns As System.Collections.ObjectModel.ReadOnlyCollection(Of GridColumn)
-            Get
-                Return New List(Of GridColumn)().AsReadOnly()
-            End Get
-        End Property
-
-        Public Sub ClearGrouping()
-        End Sub
-
-        Public Sub ExpandAllGroups()
-        End Sub
 #End Region
 
 #Region "Rows and values"
@@ -852,6 +870,9 @@ Namespace DevExpress.XtraGrid.Views.Base
                 _lastRowCount = count
                 RaiseEvent RowCountChanged(Me, EventArgs.Empty)
             End If
+            If _grouped.Count > 0 Then UpdateGroupRows()
+            InvalidateParts()
+            GridControl?.PerformLayout()
             GridControl?.UpdateNavigator()
         End Sub
 
@@ -1078,6 +1099,7 @@ Namespace DevExpress.XtraGrid.Views.Base
 
         Private Sub GridCellMouseClick(sender As Object, e As DataGridViewCellMouseEventArgs)
             If e.Button <> MouseButtons.Left OrElse e.RowIndex < 0 OrElse e.ColumnIndex < 0 Then Return
+            If e.Y < BandTop(e.RowIndex) Then Return
             ShowEditorByMouse()
             If TypeOf _activeEditor Is CheckEdit Then ToggleActiveCheck()
         End Sub
@@ -1091,6 +1113,8 @@ Namespace DevExpress.XtraGrid.Views.Base
 
         Private Sub GridScroll(sender As Object, e As ScrollEventArgs)
             CloseEditor()
+            PositionAutoFilterBoxes()
+            GridControl?.Footer.Invalidate()
             If e.ScrollOrientation = Windows.Forms.ScrollOrientation.HorizontalScroll Then
                 RaiseEvent LeftCoordChanged(Me, EventArgs.Empty)
             Else
@@ -1112,20 +1136,6 @@ Namespace DevExpress.XtraGrid.Views.Base
             If app.Options.UseBackColor AndAlso Not app.BackColor.IsEmpty Then e.CellStyle.BackColor = app.BackColor
             If app.Options.UseForeColor AndAlso Not app.ForeColor.IsEmpty Then e.CellStyle.ForeColor = app.ForeColor
             If app.FontIsSet Then e.CellStyle.Font = app.Font
-        End Sub
-
-        Private Sub GridCellPainting(sender As Object, e As DataGridViewCellPaintingEventArgs)
-            If e.RowIndex <> -1 OrElse e.ColumnIndex < 0 Then Return
-            Dim col = TryCast(Grid.Columns(e.ColumnIndex).Tag, GridColumn)
-            If col Is Nothing Then Return
-            Dim info As New HeaderObjectInfoArgs With {.Cell = e, .Bounds = e.CellBounds, .Graphics = e.Graphics}
-            Dim args As New ColumnHeaderCustomDrawEventArgs(col, e.Graphics, e.CellBounds, New HeaderPainter, info)
-            Try
-                RaiseEvent CustomDrawColumnHeader(Me, args)
-                If args.Handled Then e.Handled = True
-            Catch ex As Exception
-                ' A failing handler leaves the header to the standard painting.
-            End Try
         End Sub
 
         Public Function CalcHitInfo(pt As Point) As GridHitInfo
@@ -1169,6 +1179,9 @@ Namespace DevExpress.XtraGrid.Views.Base
             Dim rect = g.GetCellDisplayRectangle(g.CurrentCell.ColumnIndex, g.CurrentCell.RowIndex, False)
             If rect.Width <= 0 OrElse rect.Height <= 0 Then Return
             rect.Offset(g.Left, g.Top)
+            ' Below a group band the cell starts lower.
+            Dim band = BandTop(g.CurrentCell.RowIndex)
+            rect = New Rectangle(rect.X, rect.Y + band, rect.Width, rect.Height - band)
             Dim value = GetRowCellValue(FocusedRowHandle, col)
             Dim te = TryCast(editor, TextEdit)
             If te IsNot Nothing Then
@@ -1288,36 +1301,42 @@ Namespace DevExpress.XtraGrid.Views.Base
             Return New DevExpress.XtraGrid.Export.GridViewExportLink(Me, provider)
         End Function
 
-        ''' <summary>Visible columns and the display text of every row, for exports.</summary>
-        Friend Function GetDisplayTable() As (Headers As List(Of String), Rows As List(Of List(Of String)))
-            Dim headers = _visibleOrder.Select(Function(c) c.ToString()).ToList()
-            Dim rows As New List(Of List(Of String))
+        ''' <summary>Visible columns and the rows as shown (sorted and filtered), for exports and printing.</summary>
+        Friend Function GetDisplayTable() As DevExpress.XtraGrid.Export.ExportTable
+            Dim t As New DevExpress.XtraGrid.Export.ExportTable
             Dim g = Grid
-            If g IsNot Nothing Then
-                For Each r As DataGridViewRow In g.Rows
-                    If r.IsNewRow Then Continue For
-                    Dim cells As New List(Of String)
-                    For Each col In _visibleOrder
-                        Dim idx = GridColumnIndex(col)
-                        cells.Add(If(idx >= 0, If(r.Cells(idx).FormattedValue?.ToString(), ""), ""))
-                    Next
-                    rows.Add(cells)
-                Next
+            Dim cols = _visibleOrder.Where(Function(c) GridColumnIndex(c) >= 0).ToList()
+            t.Headers = cols.Select(Function(c) c.ToString()).ToArray()
+            t.Widths = cols.Select(Function(c) g.Columns(GridColumnIndex(c)).Width).ToArray()
+            For Each r As DataGridViewRow In g.Rows
+                If r.IsNewRow Then Continue For
+                ' A check column gives whether the box is checked.
+                Dim values = cols.Select(Function(c) If(TypeOf c.ColumnEdit Is RepositoryItemCheckEdit,
+                                                        DirectCast(c.ColumnEdit, RepositoryItemCheckEdit).IsCheckedValue(GetRowCellValue(r.Index, c)),
+                                                        GetRowCellValue(r.Index, c))).ToArray()
+                t.Values.Add(values)
+                t.Texts.Add(cols.Select(Function(c, i) If(TypeOf values(i) Is Boolean, values(i).ToString(), If(r.Cells(GridColumnIndex(c)).FormattedValue?.ToString(), ""))).ToArray())
+            Next
+            If OptionsView.ShowFooter AndAlso cols.Any(Function(c) c.SummaryItem.SummaryType <> SummaryItemType.None) Then
+                t.FooterTexts = cols.Select(Function(c) If(c.SummaryItem.SummaryType = SummaryItemType.None, "", GetFooterText(c))).ToArray()
+                t.FooterValues = cols.Select(Function(c) If(c.SummaryItem.SummaryType = SummaryItemType.None, Nothing, CObj(ComputeSummary(c).Sum))).ToArray()
             End If
-            Return (headers, rows)
+            Return t
         End Function
 
-        ' Excel, RTF and PDF exports come in a later version of the stand-in.
+        ''' <summary>Writes the rows as an Excel 97-2003 workbook (.xls).</summary>
         Public Sub ExportToXls(filePath As String, options As DevExpress.XtraPrinting.XlsExportOptionsEx)
-            Throw New NotSupportedException("Export to XLS is not available yet.")
+            DevExpress.XtraGrid.Export.ExportWriters.WriteXls(GetDisplayTable(), filePath)
         End Sub
 
+        ''' <summary>Writes the rows as a table in a Rich Text Format document.</summary>
         Public Sub ExportToRtf(filePath As String)
-            Throw New NotSupportedException("Export to RTF is not available yet.")
+            DevExpress.XtraGrid.Export.ExportWriters.WriteRtf(GetDisplayTable(), filePath)
         End Sub
 
+        ''' <summary>Writes the rows as a table in a PDF document.</summary>
         Public Sub ExportToPdf(filePath As String)
-            Throw New NotSupportedException("Export to PDF is not available yet.")
+            DevExpress.XtraGrid.Export.ExportWriters.WritePdf(GetDisplayTable(), filePath, Grid.Font)
         End Sub
 #End Region
 

@@ -315,8 +315,27 @@ Namespace DevExpress.Utils.Drawing
         End Sub
     End Class
 
+    ''' <summary>Paints the sort glyph of a column header: the skin's SortShape image, or an arrow.</summary>
     Public Class SortedShapeObjectPainter
         Inherits ObjectPainter
+
+        Public Overrides Sub DrawObject(info As GraphicsInfoArgs)
+            Dim img = DevExpress.Skins.GridSkins.GetSkin(Nothing).Item(DevExpress.Skins.GridSkins.SkinSortShape).Image
+            If img.DrawTo(info.Graphics, info.Bounds) Then Return
+            Dim up = TypeOf info Is SortedShapeInfoArgs AndAlso DirectCast(info, SortedShapeInfoArgs).Ascending
+            Dim r = info.Bounds
+            Dim cx = r.X + r.Width \ 2, cy = r.Y + r.Height \ 2
+            Dim pts = If(up, {New Point(cx - 4, cy + 2), New Point(cx + 4, cy + 2), New Point(cx, cy - 3)},
+                             {New Point(cx - 4, cy - 2), New Point(cx + 4, cy - 2), New Point(cx, cy + 3)})
+            info.Graphics.FillPolygon(SystemBrushes.ControlDarkDark, pts)
+        End Sub
+    End Class
+
+    ''' <summary>Drawing arguments of a sort glyph.</summary>
+    Friend Class SortedShapeInfoArgs
+        Inherits GraphicsInfoArgs
+
+        Friend Ascending As Boolean
     End Class
 
     ''' <summary>An inner element of a painted object (filter button, sort glyph ...).</summary>
@@ -463,7 +482,20 @@ Namespace DevExpress.Skins
         Public Sub SetImage(image As Image, transparentColor As Color)
             _image = image
             _transparent = transparentColor
+            _custom = True
         End Sub
+
+        Private _custom As Boolean
+
+        ''' <summary>Draws an image given by SetImage (its transparent colour left out); False if none was given.</summary>
+        Friend Function DrawTo(g As Graphics, bounds As Rectangle) As Boolean
+            If Not _custom OrElse _image Is Nothing Then Return False
+            Using attrs As New System.Drawing.Imaging.ImageAttributes
+                If Not _transparent.IsEmpty Then attrs.SetColorKey(_transparent, _transparent)
+                g.DrawImage(_image, bounds, 0, 0, _image.Width, _image.Height, GraphicsUnit.Pixel, attrs)
+            End Using
+            Return True
+        End Function
     End Class
 
     Public Class SkinElement
