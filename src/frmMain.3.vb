@@ -98,6 +98,7 @@ Partial Public Class frmMain
       End If
 
       TTLMSG &= TRIS & FileVersionInfo.GetVersionInfo(MyBase.GetType.Module.FullyQualifiedName).FileMajorPart.ToString
+      X56rQc5Jen = FileVersionInfo.GetVersionInfo(MyBase.GetType.Module.FullyQualifiedName).FileVersion
 
       bTest = False
       Try

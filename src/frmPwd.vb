@@ -102,7 +102,7 @@ Vuoi azzerare la password?", "Dimenticato la password ?", MessageBoxButtons.YesN
                 app = app.Replace("DC.", "Web.")
             End If
         End If
-        Return app
+        Return System.Configuration.ConfigurationManager.AppSettings(app)
     End Function
 
     Private strVerificatore As String = ""
@@ -134,7 +134,8 @@ Vuoi azzerare la password?", "Dimenticato la password ?", MessageBoxButtons.YesN
                     End Function)
 
 
-            System.Diagnostics.Process.Start(url)
+            ' Mono 6.8 finds xdg-open for a URL but never runs it: there the URL goes to xdg-open itself.
+            If Environment.OSVersion.Platform = PlatformID.Unix Then System.Diagnostics.Process.Start("xdg-open", """" + url + """") Else System.Diagnostics.Process.Start(url)
 
 
         Catch ex As Exception
@@ -175,21 +176,17 @@ Vuoi azzerare la password?", "Dimenticato la password ?", MessageBoxButtons.YesN
         ' An error parameter wins even if a token is also present.
         If Not String.IsNullOrWhiteSpace(strError) Then
             RaiseEvent LoginResult("ERROR", "Non sei abilitato ad entrare con le credenziali del tuo account ""NCT Data Center""." + vbCrLf + vbCrLf + " Errore: " + strError)
-            Return
         Else
             If strToken Is Nothing OrElse strVer Is Nothing Then
                 RaiseEvent LoginResult("ERROR", "Si è verificato un errore durante l'elaborazione dello script.")
-                Return
             Else
                 ' Only a reply carrying the verifier sent with this attempt's URL is accepted as a
                 ' login.
                 If strVer <> strVerificatore Then
                     RaiseEvent LoginResult("ERROR", "Verificatore di tentavio di accesso non congruente.")
-                    Return
                 Else
                     RaiseEvent LoginResult("ok", strToken)
-                    ' The output stream and the listener are closed only after this delay, and
-                    ' only on this path.
+                    ' On this path the output stream and the listener are closed only after this delay.
                     Await Task.Delay(TimeSpan.FromSeconds(10))
                 End If
             End If
