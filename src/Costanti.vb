@@ -308,7 +308,9 @@ Public Module CostantiProgramma
     Public Const csNO As String = "0"
     Public Const csZERO As String = "0"
     Public Const csSOLNONEXTextHyperLink As String = "HYPERLINK"
-    Public Const csSOLNONEXPath As String = "\"
+    ''' <summary>Between StartupPath and a kept picture or sound: "/", which Windows takes too, since
+    ''' Mono's native picture loading and saving (Image.FromFile, Bitmap.Save) ignore MONO_IOMAP.</summary>
+    Public Const csSOLNONEXPath As String = "/"
     Public Const csSOLNONEXParam5 As String = "|"
     ''' <summary>Six characters before a file's content in a reply.</summary>
     Public Const csSOLNONEXFileContent As String = "#FILE#"
@@ -316,8 +318,9 @@ Public Module CostantiProgramma
     Public Const csAND As String = "&"
     Public Const csEnterBase64 As String = "%2B"
     Public Const csPlus As String = "+"
-    ''' <summary>The name suffix of the toolbar panels.</summary>
-    Public Const csBar As String = "csBar"
+    ''' <summary>The name suffix of the toolbar panels: the command panels ("_CC") that CreaChild
+    ''' hands to DisponiComandiToolbar.</summary>
+    Public Const csBar As String = "_CC"
     Public Const csXForceDialog As String = "frmXForceDialog"
 
     ' Pictures (SetImage): an IMAGE value that starts with cIMMAGINE names a picture, kept beside

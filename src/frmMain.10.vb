@@ -23,8 +23,8 @@ Partial Public Class frmMain
             If bIsForm Then
                 ' Moves the shared date editor out of the tree before disposal, so disposing the
                 ' closing form does not dispose it too.
-                If Not GdirUCbniA Is Nothing Then
-                    GdirUCbniA.Parent = Me
+                If Not dtEdit Is Nothing Then
+                    dtEdit.Parent = Me
                 End If
 
                 If ctrlStart.Name <> cnMDI Then
@@ -362,10 +362,10 @@ Partial Public Class frmMain
                 If Not bIsPresent Then
                     CType(ctrl, ZALLAVEXComboBox).Properties.Items.Add(strValue)
                 End If
-                ' Raised only while Text is assigned.
-                RBnsdObHSY = True
+                ' Raised only while Text is assigned, so the selection it makes is not sent back.
+                bInRiempimentoCombo = True
                 ctrl.Text = strValue
-                RBnsdObHSY = False
+                bInRiempimentoCombo = False
             Case "SytaVan.ZALLAVEXGroupBox"
                 ctrl.Text = strValue
 

@@ -31,7 +31,7 @@ Partial Public Class frmMain
           Else
             ctrl.Enabled = True
           End If
-          If CType(ctrl, ZALLAVEXTextBox).SOLNONEXTipo() = csSOLNONEXTextHyperLink Then Me.AllowDrop = True
+          If CType(ctrl, ZALLAVEXTextBox).SOLNONEXTipo() = csSOLNONEXTextHyperLink Then ctrl.AllowDrop = True
           If Not CType(ctrl, ZALLAVEXTextBox).oCmdZoom Is Nothing Then CType(ctrl, ZALLAVEXTextBox).oCmdZoom.Enabled = True
         Else
           If CType(ctrl, ZALLAVEXTextBox).bMemo Then
@@ -48,7 +48,7 @@ Partial Public Class frmMain
       Case "SytaVan.ZALLAVEXRichTextBox"
         If bEnable Then
           ctrl.Enabled = True
-          Me.AllowDrop = True
+          ctrl.AllowDrop = True
         Else
           ctrl.Enabled = False
           ctrl.AllowDrop = False

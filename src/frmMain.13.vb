@@ -10,6 +10,7 @@ Imports DevExpress.XtraRichEdit.API.Native
 Partial Public Class frmMain
     Inherits NTSFORM
 
+    ''' <summary>Another name of HaqsTpkdKI, set while a reply refills a grid; nothing uses it.</summary>
     Private kUHrioFw71 As Boolean
 
 #Region "SetDataInControl"
@@ -208,9 +209,9 @@ Partial Public Class frmMain
             ' The scroll position is kept across the rebind, and -1 means there is no scroll bar.
             Dim nScrollV_PreviousValue As Integer = -1
             If grGrid.oView.SOLNONEXVscrollBar IsNot Nothing Then nScrollV_PreviousValue = grGrid.oView.SOLNONEXVscrollBar.Value
-            kUHrioFw71 = True
+            HaqsTpkdKI = True
             grGrid.DataSource.DataSource = dt.Copy()
-            kUHrioFw71 = False
+            HaqsTpkdKI = False
             ' The previous row is restored only if it still exists after the batch.
             If n0 > -1 And n0 < dt.Rows.Count And grGrid.DataSource.Position <> n0 Then grGrid.DataSource.Position = n0
 

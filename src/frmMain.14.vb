@@ -378,7 +378,7 @@ Partial Public Class frmMain
                 Return ""
             End If
 
-            ' The non-empty result has the form "directory<sep>filename" and is what UploadJob
+            ' The non-empty result has the form "directory<sep>filename" and is what DownloadChunkFileToDB
             ' receives.
             Return Directory & NTSCLNMask.varSep & strFileName
 

@@ -58,7 +58,7 @@ Partial Public Class frmMain
 
             If SKCodeList.Count > 0 Then
                 Dim strfileDB As String
-                Dim strOutDir As String = System.IO.Path.GetDirectoryName(o)
+                Dim strOutDir As String = o.Substring(0, Math.Max(o.LastIndexOf(NTSCLNMask.varSep), 0))
                 strfileDB = SKCodeList(0)
                 SKCodeList.RemoveAt(0)
                 Dim strfilDir As String = CopyFile(otility, strfileDB, strOutDir, 10)
@@ -130,6 +130,7 @@ Partial Public Class frmMain
                     CType(Timer3.Tag, ArrayList).Add(oToolbar)
                 End If
             End If
+            Timer3.Start()
         Else
             If CType(oToolbar, ZALLAVEXPanel).arBarCtrl IsNot Nothing Then
                 Dim nCoo As Integer = 0

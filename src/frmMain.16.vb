@@ -12,8 +12,9 @@ Partial Public Class frmMain
 
 #Region "Variabili"
     ''' <summary>
-    ''' While any of these flags is set, the handlers return without contacting the server.
-    ''' bInRiempimentoCombo is checked only on combo selection.
+    ''' bInCaricamento, bInChiusura and bInAggiornamento are other names of oUYsOfyCgf (a layout
+    ''' being built), kgMsaoMf3K and HaqsTpkdKI, which the handlers read; nothing uses these.
+    ''' While bInRiempimentoCombo is set, combo selection is not sent.
     ''' </summary>
     Private bInCaricamento As Boolean
     Private bInChiusura As Boolean
@@ -40,9 +41,9 @@ Partial Public Class frmMain
             NascondSmartArt()
             NascondiComboGrid()
 
-            If bInCaricamento = True Then Exit Sub
-            If bInChiusura = True Then Exit Sub
-            If bInAggiornamento = True Then Exit Sub
+            If oUYsOfyCgf = True Then Exit Sub
+            If kgMsaoMf3K = True Then Exit Sub
+            If HaqsTpkdKI = True Then Exit Sub
 
             If Not (frmAuto Is Nothing) Then
                 ' Moving focus into the autocomplete form does not count as leaving the control.
@@ -119,9 +120,9 @@ Partial Public Class frmMain
     ''' </summary>
     Private Sub Combo_SelectedIndexChanged(ByVal e As System.Object, ByVal m As System.EventArgs)
         Try
-            If bInCaricamento = True Then Exit Sub
-            If bInChiusura = True Then Exit Sub
-            If bInAggiornamento = True Then Exit Sub
+            If oUYsOfyCgf = True Then Exit Sub
+            If kgMsaoMf3K = True Then Exit Sub
+            If HaqsTpkdKI = True Then Exit Sub
             If bInRiempimentoCombo = True Then Exit Sub
 
             Dim parametri As String = trd_T40.prm_098
@@ -145,9 +146,9 @@ Partial Public Class frmMain
     Private Sub Check_CheckedChanged(ByVal e As System.Object, ByVal m As System.EventArgs)
         Try
             ChiudiMenuToolbar()
-            If bInCaricamento = True Then Exit Sub
-            If bInChiusura = True Then Exit Sub
-            If bInAggiornamento = True Then Exit Sub
+            If oUYsOfyCgf = True Then Exit Sub
+            If kgMsaoMf3K = True Then Exit Sub
+            If HaqsTpkdKI = True Then Exit Sub
 
             Dim parametri As String = trd_T40.prm_098
             Dim txt As String = ""
@@ -174,9 +175,9 @@ Partial Public Class frmMain
 
     Private Sub Combo_Enter(ByVal e As System.Object, ByVal m As System.EventArgs)
         Try
-            If bInCaricamento = True Then Exit Sub
-            If bInChiusura = True Then Exit Sub
-            If bInAggiornamento = True Then Exit Sub
+            If oUYsOfyCgf = True Then Exit Sub
+            If kgMsaoMf3K = True Then Exit Sub
+            If HaqsTpkdKI = True Then Exit Sub
 
             Dim cbx As ZALLAVEXComboBox = CType(e, ZALLAVEXComboBox)
             ' Items are loaded on entry only when exactly one is present; a combo with none or
@@ -197,9 +198,9 @@ Partial Public Class frmMain
     Private Sub Combo_CaricaVoci(ByVal e As System.Object, ByVal m As System.EventArgs)
         Try
             ChiudiMenuToolbar()
-            If bInCaricamento = True Then Exit Sub
-            If bInChiusura = True Then Exit Sub
-            If bInAggiornamento = True Then Exit Sub
+            If oUYsOfyCgf = True Then Exit Sub
+            If kgMsaoMf3K = True Then Exit Sub
+            If HaqsTpkdKI = True Then Exit Sub
 
             Dim parametri As String = trd_T40.prm_098
             Dim txt As String = ""
@@ -252,9 +253,9 @@ Partial Public Class frmMain
     ''' </summary>
     Private Sub Controllo_MouseClick(ByVal e As Object, ByVal m As MouseEventArgs)
         Try
-            If bInCaricamento = True Then Exit Sub
-            If bInChiusura = True Then Exit Sub
-            If bInAggiornamento = True Then Exit Sub
+            If oUYsOfyCgf = True Then Exit Sub
+            If kgMsaoMf3K = True Then Exit Sub
+            If HaqsTpkdKI = True Then Exit Sub
 
             Dim parametri As String = trd_T40.prm_098
             Dim txt As String = ""

@@ -26,7 +26,7 @@ Partial Public Class frmMain
     ''' <summary>
     ''' Minimum text length before KeyUp calls yQv6jChmTK.
     ''' </summary>
-    Private Q9lrYD2NEW As Integer
+    Private Q9lrYD2NEW As Integer = 2
 
     Private Sub ToolbarMenu_MouseUp(ByVal sender As Object, ByVal e As System.EventArgs)
         '************************************************************************
@@ -39,8 +39,8 @@ Partial Public Class frmMain
             ' MouseUp can fire with no item under the cursor; then nothing is sent.
             If CType(sender, ListView).SelectedItems.Count = 0 Then Exit Sub
 
-            ' An item whose Tag matches this message is handled locally by dvw6BCu8Uv, and nothing
-            ' is sent.
+            ' An item whose Tag matches this message opens a submenu: Controllo_MouseClick asks the
+            ' server for it and reopens the popup; any other item is sent as the choice.
             If CType(sender, ListView).SelectedItems(0).Tag.ToString = SOLNONEXCore.mdl_Language.TranslateMSG(28898) Then
                 Controllo_MouseClick(sender, Nothing)
             Else
@@ -66,17 +66,20 @@ Partial Public Class frmMain
     End Sub
 
     Public Sub ChiudiMenuToolbar()
+        ' Mono leaves the focus on a removed control, which then takes no keys: it is passed on
+        ' first, as .NET does on removal (the next control's Enter may close the list already).
+        If lvMenuPopup IsNot Nothing AndAlso lvMenuPopup.Focused Then SelectNextControl(lvMenuPopup, True, True, True, True)
         ' Can be called repeatedly; once the list is gone it returns at once.
-        If VZHrWnKtTL Is Nothing Then Exit Sub
+        If lvMenuPopup Is Nothing Then Exit Sub
 
-        VZHrWnKtTL.Items.Clear()
-        VZHrWnKtTL.Parent = Nothing
+        lvMenuPopup.Items.Clear()
+        lvMenuPopup.Parent = Nothing
 
-        RemoveHandler VZHrWnKtTL.MouseMove, AddressOf lvMenuPopup_MouseMove
-        RemoveHandler VZHrWnKtTL.MouseUp, AddressOf ToolbarMenu_MouseUp
+        RemoveHandler lvMenuPopup.MouseMove, AddressOf lvMenuPopup_MouseMove
+        RemoveHandler lvMenuPopup.MouseUp, AddressOf ToolbarMenu_MouseUp
 
-        VZHrWnKtTL.Dispose()
-        VZHrWnKtTL = Nothing
+        lvMenuPopup.Dispose()
+        lvMenuPopup = Nothing
 
     End Sub
 

@@ -244,7 +244,7 @@ Partial Public Class frmMain
 
     Private Sub ControlloGotFocus(e As Object, m As System.EventArgs)
         Try
-            If kUHrioFw71 Then Exit Sub
+            If HaqsTpkdKI Then Exit Sub
             NascondiComboGrid()
             ' Clearing kgMsaoMf3K first keeps it from stopping the two calls below.
             kgMsaoMf3K = False

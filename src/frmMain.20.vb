@@ -299,7 +299,7 @@ post:
             End If
             gForm = FindFormFromControl(CType(sender, Control))
             SetQueueFile(gForm, strFiles.Length)
-            ' The first file is handled at once. The rest are kept in FilesToUpload, starting from
+            ' The first file is handled at once. The rest are kept in SKCodeList, starting from
             ' index 1.
             SKCodeList.Clear()
             For i = 1 To strFiles.Length - 1
@@ -307,7 +307,7 @@ post:
             Next
             If strFiles.Length > 0 Then
                 Dim strResult As String = CopyFile(gForm, strFiles(0), strContextMenu, 10)
-                ' A blank answer from the destination prompt cancels the upload of the first file.
+                ' A blank answer from CopyFile (file skipped or copy refused) cancels the upload of the first file.
                 If strResult.Trim <> "" Then
                     DownloadChunkFileToDB(gForm, strFiles(0), strResult)
                 End If

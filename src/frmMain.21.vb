@@ -265,7 +265,7 @@ Partial Public Class frmMain
     End Sub
 
 
-    Public Sub Timer3_Tick(ByVal sender As Object, ByVal e As System.EventArgs)
+    Public Sub Timer3_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Timer3.Tick
         ' Stopped at once so the queued controls are handled in one pass. The Tag is cleared at
         ' the end so they are not handled again.
         Timer3.Stop()
@@ -280,7 +280,7 @@ Partial Public Class frmMain
         Exit Sub
     End Sub
 
-    Public Sub Timer2_Tick(ByVal sender As Object, ByVal e As System.EventArgs)
+    Public Sub Timer2_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Timer2.Tick
 
         Try
             ' The timer is stopped first so the posted command runs once per start. A Nothing Tag
@@ -299,7 +299,7 @@ Partial Public Class frmMain
     End Sub
 
 
-    Public Sub Timer1_Tick(ByVal sender As Object, ByVal e As System.EventArgs)
+    Public Sub Timer1_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Timer1.Tick
         Try
             ' No polling while cmdConn is enabled or after a connection error has been flagged.
             If cmdConn.Enabled Then Exit Sub
@@ -380,7 +380,9 @@ Partial Public Class frmMain
                         NascondiComboGrid()
 
                         If CType(oCtrlPanel, ZALLAVEXPanel).AutoScrollPosition.Y <> nPrevPosY Then
-                            If nPrevPosY > nNextPosY Then
+                            ' nPrevPosY is the old AutoScrollPosition.Y (negative), nNextPosY the new one
+                            ' made positive: scrolling down gives nPrevPosY > -nNextPosY.
+                            If nPrevPosY > -nNextPosY Then
                                 CType(oCtrlPanel, ZALLAVEXPanel).ZALLAVEXPanel_Scroll(oCtrlPanel, New DevExpress.XtraEditors.XtraScrollEventArgs(ScrollEventType.SmallIncrement, nPrevPosY, nNextPosY, DevExpress.XtraEditors.ScrollOrientation.VerticalScroll))
                             Else
                                 CType(oCtrlPanel, ZALLAVEXPanel).ZALLAVEXPanel_Scroll(oCtrlPanel, New DevExpress.XtraEditors.XtraScrollEventArgs(ScrollEventType.SmallDecrement, nPrevPosY, nNextPosY, DevExpress.XtraEditors.ScrollOrientation.VerticalScroll))

@@ -496,20 +496,20 @@ Partial Public Class frmMain
             If XX Is Nothing Then Exit Sub
             ' Empty text clears the target. Any other text is parsed with CDate and written as a
             ' short date in the current culture.
-            If TXcal.Text.Trim = "" Then
-                XX.Text = TXcal.Text
+            If dtEdit.Text.Trim = "" Then
+                XX.Text = dtEdit.Text
             Else
-                XX.Text = CDate(TXcal.Text).ToShortDateString
+                XX.Text = CDate(dtEdit.Text).ToShortDateString
             End If
             XX.Focus()
         ElseIf TypeOf CType(sender, Control).Parent Is ZALLAVEXGrid Then
             Dim GridView As ZALLAVEXGridView = CType(CType(sender, Control).Parent, ZALLAVEXGrid).oView
             CType(sender, Control).Parent = Nothing
             If GridView Is Nothing Then Exit Sub
-            If TXcal.Text.Trim = "" Then
-                GridView.EditingValue = TXcal.Text
+            If dtEdit.Text.Trim = "" Then
+                GridView.EditingValue = dtEdit.Text
             Else
-                GridView.EditingValue = CDate(TXcal.Text).ToShortDateString
+                GridView.EditingValue = CDate(dtEdit.Text).ToShortDateString
             End If
             GridView.GridControl.Focus()
         End If

@@ -12,7 +12,6 @@ Partial Public Class frmMain
     Private b35sL71tM3 As ListView
 
     Private c4brFuxikV As Boolean
-    Private VZHrWnKtTL As ListView
 
     Private jEwrGlaJWp As Date
 
@@ -40,8 +39,8 @@ Partial Public Class frmMain
         ' la gerarchia dei controlli sotto la posizione del mouse
         bIsAltF2 = True
         Try
-            If Me.VZHrWnKtTL IsNot Nothing Then
-                If Me.VZHrWnKtTL.Visible Then
+            If Me.lvMenuPopup IsNot Nothing Then
+                If Me.lvMenuPopup.Visible Then
                     bIsAltF2 = False
                 End If
             End If
@@ -239,7 +238,7 @@ Partial Public Class frmMain
                 m.Alt = False AndAlso
                 MyBase.Parent Is Nothing Then
 
-                ' Escape unloads the form only when all of these hold: VZHrWnKtTL is not showing,
+                ' Escape unloads the form only when all of these hold: lvMenuPopup is not showing,
                 ' this window has no parent, the form is neither the start nor the confirm form,
                 ' no combo popup is open and b35sL71tM3 is not visible. A visible list is hidden
                 ' instead and the form stays open.
@@ -642,8 +641,9 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub frmMain_Move(ByVal e As Object, ByVal m As EventArgs) Handles Me.Move
-        ' Stays True from the first move until ResizeEnd clears it.
+    Private Sub frmMain_Move(ByVal e As Object, ByVal m As EventArgs) Handles Me.ResizeBegin
+        ' Stays True while the user moves or resizes the window (from ResizeBegin, which a move
+        ' raises too, until ResizeEnd): size reports wait for the end.
         Me.c4brFuxikV = True
     End Sub
     Private Sub frmMain_ResizeEnd(ByVal e As Object, ByVal m As EventArgs) Handles Me.ResizeEnd

@@ -440,10 +440,13 @@ Partial Public Class frmMain
     End Function
 
     ''' <summary>
-    ''' Shows the login panel with the profiles of Config.dll (unless start parameters connect at
-    ''' once) and answers whether there is any profile to choose.
+    ''' At the first activation, shows the login panel with the profiles of Config.dll (unless start
+    ''' parameters connect at once) and answers whether there is any profile to choose. Later
+    ''' activations (after a dialog, or while connected) leave the window as it is.
     ''' </summary>
     Private Function MostraLogin(ByVal ricarica As Boolean) As Boolean
+        If Not bFirstTime Then Return True
+        bFirstTime = False
         Dim bProfili As Boolean = CaricaConfigurazione(ricarica) AndAlso liConfig.Items.Count > 0
         If sParametri.Trim() = "" Then
             pnLogin.Visible = True

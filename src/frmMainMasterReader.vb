@@ -160,7 +160,7 @@ Partial Public Class frmMain
                 Else
                     oObj = SOLNONEXFindControlByName(Me, "FOCUSINTERNO")
                     If Not oObj Is Nothing Then
-                        oObj.SetFocus()
+                        oObj.Focus()
                     Else
                         SendKeys.SendWait("{TAB}")
                     End If
@@ -195,10 +195,10 @@ Partial Public Class frmMain
                 If sName.StartsWith("GRD_") Or sName.StartsWith("RWL") Then
                     Dim bRetSolnonexProperties As Boolean = True
                     ' For RWL controls the message names the parent grid. For GRD_ controls it
-                    ' drops the first five characters of the name.
+                    ' names the control without the "GRD_" prefix.
                     If sName.StartsWith("RWL") Then bRetSolnonexProperties = False
                     If bRetSolnonexProperties Then
-                        sName = sName.Substring(5)
+                        sName = sName.Substring(4)
                     Else
                         sName = CType(e, Control).Parent.Name
                     End If
@@ -211,17 +211,17 @@ Partial Public Class frmMain
                                     If CType(Ctrl, ZALLAVEXTextBox).SOLNONEXTipo() = "DataBox" Then
                                         ' One date editor is created lazily and reused, reparented
                                         ' onto each date field it serves.
-                                        If GdirUCbniA Is Nothing Then CreaDtEdit()
+                                        If dtEdit Is Nothing Then CreaDtEdit()
                                         CType(Ctrl, ZALLAVEXTextBox).Focus()
                                         If Not IsDate(CType(Ctrl, ZALLAVEXTextBox).Text) Then
-                                            GdirUCbniA.Text = Date.Now.ToShortDateString()
+                                            dtEdit.Text = Date.Now.ToShortDateString()
                                         Else
-                                            GdirUCbniA.Text = CDate(CType(Ctrl, ZALLAVEXTextBox).Text).ToShortDateString()
+                                            dtEdit.Text = CDate(CType(Ctrl, ZALLAVEXTextBox).Text).ToShortDateString()
                                         End If
-                                        GdirUCbniA.Parent = CType(Ctrl, Control)
+                                        dtEdit.Parent = CType(Ctrl, Control)
                                         ' On a date field, the picker replaces the click message;
                                         ' nothing is sent.
-                                        GdirUCbniA.ShowPopup()
+                                        dtEdit.ShowPopup()
                                         Exit Sub
                                     End If
                                 End If
@@ -232,18 +232,18 @@ Partial Public Class frmMain
                     Else
                         If DirectCast(CType(CType(e, Control).Parent, ZALLAVEXGrid).oView, ColumnView).FocusedColumn IsNot Nothing Then
                             If DirectCast(DirectCast(DirectCast(CType(e, Control).Parent, ZALLAVEXGrid).oView, ColumnView).FocusedColumn, ZALLAVEXGridColumn).SOLNONEXTipoColonna() = "DataBox" Then
-                                If GdirUCbniA Is Nothing Then CreaDtEdit()
+                                If dtEdit Is Nothing Then CreaDtEdit()
                                 If Not IsDate(DirectCast(CType(e, Control).Parent, ZALLAVEXGrid).oView.EditingValue) Then
-                                    GdirUCbniA.Text = Date.Now.ToShortDateString()
+                                    dtEdit.Text = Date.Now.ToShortDateString()
                                 Else
-                                    GdirUCbniA.Text = CDate(DirectCast(CType(e, Control).Parent, ZALLAVEXGrid).oView.EditingValue.ToString()).ToShortDateString()
+                                    dtEdit.Text = CDate(DirectCast(CType(e, Control).Parent, ZALLAVEXGrid).oView.EditingValue.ToString()).ToShortDateString()
                                 End If
-                                GdirUCbniA.Parent = CType(e, Control).Parent
+                                dtEdit.Parent = CType(e, Control).Parent
                                 Dim oPoint As Point = CType(e, Control).Parent.PointToClient(Cursor.Position)
                                 ' Places the popup at the cursor, moved left by NN(250).
                                 oPoint.X = oPoint.X - NN(250)
-                                GdirUCbniA.Location = oPoint
-                                GdirUCbniA.ShowPopup()
+                                dtEdit.Location = oPoint
+                                dtEdit.ShowPopup()
                                 Exit Sub
                             End If
                         End If

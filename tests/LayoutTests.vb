@@ -62,6 +62,8 @@ Public Class LayoutTests
         Dim strCartella As String = Path.Combine(Path.GetTempPath(), "sytavan-una-sessione")
         Directory.CreateDirectory(strCartella)
         File.Copy(Path.Combine(Application.StartupPath, "layouts", "Demo.txt"), Path.Combine(strCartella, "Demo.txt"), True)
+        ' A picture already kept beside the program is not asked for again.
+        File.Delete(Path.Combine(Application.StartupPath, "logo" & cIMMAGINE_EXT))
         Using b As New Banco(strCartella)
             b.Risposte.Enqueue("Sì")
             b.Scegli(0)

@@ -780,6 +780,9 @@ Namespace DevExpress.XtraEditors
                     Properties.Items.Add(o)
                 Next
             End If
+            ' The drop-down has no parent to take a BindingContext from, and a list bound without one
+            ' shows no items.
+            list.BindingContext = New BindingContext
             list.DataSource = Properties.Items
             If _selectedIndex >= 0 AndAlso _selectedIndex < list.Items.Count Then list.SelectedIndex = _selectedIndex
             Dim rows = Math.Max(1, Math.Min(Math.Max(Properties.DropDownRows, 1), Math.Max(Properties.Items.Count, 1)))
@@ -970,6 +973,9 @@ Namespace DevExpress.XtraEditors
         Public Sub New()
             AddHandler _props.PropertiesChanged, AddressOf PropertiesChanged
             PropertiesChanged(Nothing, EventArgs.Empty)
+            ' An editor: it takes the focus (a click gives it), so it has Enter and Leave.
+            SetStyle(ControlStyles.Selectable, True)
+            TabStop = True
         End Sub
 
         Public ReadOnly Property Properties As RepositoryItemPictureEdit

@@ -911,7 +911,8 @@ Namespace DevExpress.XtraGrid.Views.Base
         Public Property FocusedColumn As GridColumn
             Get
                 Dim g = Grid
-                If g?.CurrentCell IsNot Nothing Then Return TryCast(g.CurrentCell.OwningColumn.Tag, GridColumn)
+                ' The focused column outlives the rows: with no current cell (no rows) it is the last one.
+                If g?.CurrentCell IsNot Nothing Then _pendingFocusColumn = TryCast(g.CurrentCell.OwningColumn.Tag, GridColumn)
                 Return _pendingFocusColumn
             End Get
             Set(value As GridColumn)
@@ -993,7 +994,6 @@ Namespace DevExpress.XtraGrid.Views.Base
         Private Sub RaiseFocusChanges()
             Dim col = FocusedColumn
             Dim row = FocusedRowHandle
-            If Grid?.CurrentCell IsNot Nothing Then _pendingFocusColumn = Nothing
             If col IsNot _lastColumn Then
                 _lastColumn = col
                 RaiseEvent FocusedColumnChanged(Me, New FocusedColumnChangedEventArgs(col))

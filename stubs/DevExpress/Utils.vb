@@ -259,7 +259,8 @@ Namespace DevExpress.Utils
             End If
             If _options.UseFont AndAlso _font IsNot Nothing Then ctl.Font = _font
             Dim btn = TryCast(ctl, ButtonBase)
-            If btn IsNot Nothing AndAlso Not _border.IsEmpty Then btn.FlatAppearance.BorderColor = _border
+            ' A flat button's border can't be transparent (Windows Forms throws): it keeps its own.
+            If btn IsNot Nothing AndAlso Not _border.IsEmpty AndAlso _border.A = 255 Then btn.FlatAppearance.BorderColor = _border
         End Sub
 
         Public Property BorderColor As Color

@@ -32,6 +32,8 @@ Partial Public Class ServerApplicativo
     Public Class Connessione
         Public Utente As String = ""
         Public Sessione As Integer = 0
+        ''' <summary>The last value of each field of its screens, by "form|instance|control".</summary>
+        Public Valori As New Dictionary(Of String, String)
     End Class
 
     ''' <param name="strCartellaLayout">One layout file (*.txt) per session, taken in name order.</param>
