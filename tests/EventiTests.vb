@@ -121,11 +121,12 @@ Public Class EventiTests
     End Sub
 
     <Fact>
-    Public Sub EnterInTheNameSendsItsText()
+    Public Sub EnterInTheNameSendsItsTextAndTheServerMovesToTheNextField()
         Dim txt = Ctl(Of ZALLAVEXTextBox)("txtNome")
         txt.Focus()
         txt.Text = "Anna"
-        Assert.Equal({"frmDemo@1@txtNome@KEYPRESS={ENTER}@TEXT=Anna"}, Richieste(Sub() Chiama(b.Frm, "OnKeyUp", New KeyEventArgs(Keys.Enter))))
+        Assert.Equal("frmDemo@1@txtNome@KEYPRESS={ENTER}@TEXT=Anna", Richieste(Sub() Chiama(b.Frm, "OnKeyUp", New KeyEventArgs(Keys.Enter)))(0))
+        Assert.Equal("numImporto", b.Frm.SOLNONEXFindControlFocused(b.Frm.pnChild).Name)
     End Sub
 
     <Fact>

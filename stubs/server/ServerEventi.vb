@@ -99,6 +99,11 @@ Partial Public Class ServerApplicativo
             Next
             Return strForm & ev.Form & "|CLOSE="
         End If
+        If ev.Tipo = "KEYPRESS" Then
+            ' Enter in a field: the server keeps its text and moves the focus to the next field.
+            oConn.Valori(strForm & ev.Controllo) = ev.Valore
+            Return ProssimoCampo(ev)
+        End If
         If ev.Form <> "frmDemo" Then Return Nothing
         Select Case ev.Controllo & " " & ev.Tipo
             Case "txtNome LEAVE"
@@ -109,8 +114,6 @@ Partial Public Class ServerApplicativo
                     If v.StartsWith(trd_T40.prm_096) AndAlso v.Contains(trd_T40.prm_097) Then v = v.Substring(v.IndexOf(trd_T40.prm_097) + trd_T40.prm_097.Length)
                     oConn.Valori(strForm & ev.Controllo) = v.Replace(trd_T40.prm_002, """").Replace(trd_T40.prm_038, Chr(13)).Replace("\\", "\")
                 End If
-            Case "txtNome KEYPRESS"
-                oConn.Valori(strForm & ev.Controllo) = ev.Valore
             Case "cmdSalva CLICK"
                 ' The label shows the name's last value in upper case, and the grid gets a row
                 ' with it at the end.
@@ -159,6 +162,25 @@ Partial Public Class ServerApplicativo
     Private Function Valore(oConn As Connessione, ev As Evento, strControllo As String, Optional strVuoto As String = "") As String
         Dim v As String = Nothing
         If oConn.Valori.TryGetValue(ev.Form & "|" & ev.Istanza & "|" & strControllo, v) Then Return v
+        For Each parte In PartiLayout(ev.Form)
+            If parte.Key = strControllo AndAlso parte.Value.StartsWith("TEXT=") Then Return parte.Value.Substring(5)
+        Next
+        Return strVuoto
+    End Function
+
+    ''' <summary>"form|instance|next|SETFOCUS=" for the field after the event's one in TABINDEX order, or "".</summary>
+    Private Function ProssimoCampo(ev As Evento) As String
+        Dim lstTab = PartiLayout(ev.Form).Where(Function(p) p.Value.StartsWith("TABINDEX=")).
+            Select(Function(p) New KeyValuePair(Of String, Integer)(p.Key, CInt(p.Value.Substring(9)))).OrderBy(Function(p) p.Value).ToList
+        Dim n As Integer = lstTab.FindIndex(Function(p) p.Key = ev.Controllo)
+        If n < 0 OrElse n = lstTab.Count - 1 Then Return ""
+        Return ev.Form & "|" & ev.Istanza & "|" & lstTab(n + 1).Key & "|SETFOCUS="
+    End Function
+
+    ''' <summary>The KEY=VALUE parts of the layouts that belong to the controls of screen strForm,
+    ''' in file order, each with its control's name.</summary>
+    Private Function PartiLayout(strForm As String) As List(Of KeyValuePair(Of String, String))
+        Dim lst As New List(Of KeyValuePair(Of String, String))
         For Each strFile As String In Sessioni()
             Dim strFormFile As String = "", strCtl As String = ""
             For Each strRiga As String In File.ReadAllLines(strFile, Encoding.UTF8)
@@ -166,11 +188,11 @@ Partial Public Class ServerApplicativo
                 If strRiga.StartsWith("CTRL=") Then
                     strCtl = strRiga.Substring(strRiga.IndexOf(";NAME=") + 6)
                     If strRiga.StartsWith("CTRL=FORM;") Then strFormFile = strCtl
-                ElseIf strRiga.StartsWith("TEXT=") AndAlso strFormFile = ev.Form AndAlso strCtl = strControllo Then
-                    Return strRiga.Substring(5)
+                ElseIf strFormFile = strForm Then
+                    lst.Add(New KeyValuePair(Of String, String)(strCtl, strRiga))
                 End If
             Next
         Next
-        Return strVuoto
+        Return lst
     End Function
 End Class
