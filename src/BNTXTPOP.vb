@@ -20,6 +20,9 @@ Public Class BNTXTPOP
         lbZoom.SetBounds(24, 0, 24, 24)
         lbNew.ImageAlign = ContentAlignment.MiddleCenter
         lbZoom.ImageAlign = ContentAlignment.MiddleCenter
+        ' Framed, so the two buttons show even where their images are blank.
+        lbNew.BorderStyle = BorderStyle.FixedSingle
+        lbZoom.BorderStyle = BorderStyle.FixedSingle
         Controls.Add(lbNew)
         Controls.Add(lbZoom)
         AddHandler lbNew.Click, Sub() CallAltF2()
@@ -35,6 +38,8 @@ Public Class BNTXTPOP
     Public Sub Init(ctrl As Control, frm As frmMain)
         oCtrl = ctrl
         oMain = frm
+        ' Owned by the main window, so the window manager keeps it above that window.
+        If Owner Is Nothing Then Owner = frm
     End Sub
 
     ''' <summary>nMode 0: the field is enabled; 2: read-only, so only the quick search is offered.</summary>

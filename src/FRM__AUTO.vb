@@ -71,9 +71,8 @@ Public Class FRM__AUTO
                 dcData.DataSource = dsData.Tables(0)
                 dcData.Filter = ""
                 If strFilter <> "" Then
-                    ' Quotes are doubled so an apostrophe in the typed text stays inside the
-                    ' literal. "O'B" gives codice_articolo LIKE 'O''B%', a prefix match.
-                    dcData.Filter = "codice_articolo LIKE '" & strFilter.Replace("'", "''") & "%'"
+                    ' The callers pass a whole filter expression (e.g. "code like '%ab%'").
+                    dcData.Filter = strFilter
                 Else
                     dcData.Filter = ""
                 End If
@@ -272,11 +271,11 @@ Public Class FRM__AUTO
                 .BringToFront()
                 .grData.BringToFront()
 
-                ' Saves the pointer position and then parks the pointer at 5,5 inside the popup.
-                ' VisibleChanged puts it back only if it is still exactly there.
+                ' Saves the pointer position and then parks the pointer at 5,5 inside the popup
+                ' (screen coordinates). VisibleChanged puts it back only if it is still exactly there.
                 lPosMouseStXStart = MousePosition.X
                 lPosMouseStYStart = MousePosition.Y
-                Cursor.Position = New Point(Me.Left + 5, Me.Top + 5)
+                Cursor.Position = Me.PointToScreen(New Point(5, 5))
             End With
 
         Catch ex As Exception
@@ -473,8 +472,8 @@ Public Class FRM__AUTO
             Dim lMovedPosMouseStX As Integer = MousePosition.X
             Dim lMovedPosMouseStY As Integer = MousePosition.Y
             ' The pointer is restored only when the user has not moved it since it was parked at
-            ' Left + 5, Top + 5.
-            If lMovedPosMouseStX = Me.Left + 5 And lMovedPosMouseStY = Me.Top + 5 Then
+            ' 5,5 inside the popup.
+            If New Point(lMovedPosMouseStX, lMovedPosMouseStY) = Me.PointToScreen(New Point(5, 5)) Then
                 Cursor.Position = New Point(lPosMouseStXStart, lPosMouseStYStart)
             End If
         End If

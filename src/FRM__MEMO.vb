@@ -94,8 +94,8 @@ Public Class FRM__MEMO
 
         If ckHtml.Checked And edHtml.Visible And edHtml.Enabled Then
 
-            ' HTML allows 500000 characters and plain text 250000. Over the limit, the dialog
-            ' stays open and bOk stays False.
+            ' HTML allows 500000 characters and plain text 250000, or the field's nMaxLen when it
+            ' has one. Over the limit, the dialog stays open and bOk stays False.
             If edHtml.HtmlText.Length > 500000 Then
 
                 MessageBox.Show("Il testo inserito supera la lunghezza massima consentita dalla base dati. nessuna modifica è stata salvata.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -106,7 +106,7 @@ Public Class FRM__MEMO
 
         Else
 
-            If edMemo.Text.Length > 250000 Then
+            If edMemo.Text.Length > 250000 Or (nMaxLen <> 0 And edMemo.Text.Length > nMaxLen) Then
 
                 MessageBox.Show("Il testo inserito supera la lunghezza massima consentita dalla base dati. nessuna modifica è stata salvata.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Exit Sub

@@ -1,8 +1,8 @@
 Imports System.ComponentModel
 
 ''' <summary>
-''' Text box whose behaviour follows the type given to setType: "NTSNUMBER" for numbers, "-" for
-''' dates, "NTSTEXT" otherwise.
+''' Text box whose behaviour follows the type given to setType: "NTSNUMBER" for numbers, "DataBox"
+''' for dates, "M" for memos, "NTSTEXT" otherwise.
 ''' </summary>
 Public Class ZALLAVEXTextBox
     Inherits System.Windows.Forms.TextBox
@@ -44,9 +44,9 @@ Public Class ZALLAVEXTextBox
                 _strtipo = "NTSNUMBER"
                 Me.TextAlign = HorizontalAlignment.Right
             Case "NTSDATETIME", "DATE"
-                ' Date fields store "-" as their type, and KeyPress tests for "-" to enable the
-                ' date keys, so SOLNONEXTipo returns "-" for them.
-                _strtipo = "-"
+                ' Date fields store "DataBox", which KeyPress tests to enable the date keys and the
+                ' date picker (frmMain_MouseUP) asks SOLNONEXTipo for.
+                _strtipo = "DataBox"
                 TipoDatetime = "-"
             Case "NTSBARCODE"
                 _strtipo = "NTSTEXT"
@@ -54,6 +54,7 @@ Public Class ZALLAVEXTextBox
                 ' also need ReadOnly off. setType never turns AllowDrop back off.
                 If Me.Enabled Then Me.AllowDrop = True
             Case Else
+                If strTipo = "MEMO" Then _strtipo = "M"
                 If Me.Enabled And Not Me.ReadOnly Then Me.AllowDrop = True
         End Select
     End Sub
@@ -144,16 +145,18 @@ Public Class ZALLAVEXTextBox
             Catch ex As Exception
             End Try
         End If
-        ' With no form, or any form not named frmPiccoliZoom, only Enter is swallowed on non-memo
-        ' fields. The autocomplete keys below run only on that form.
-        If Me.FindForm Is Nothing OrElse Me.FindForm.Name <> "frmPiccoliZoom" Then
+        ' Outside frmMain (no form, or the memo editor's own box), only Enter is swallowed on
+        ' non-memo fields. The memo editor and autocomplete keys below run only on frmMain.
+        ' Swallowing needs SuppressKeyPress: with Handled alone the Enter character still reaches
+        ' the (multiline) box as a new line.
+        If Not TypeOf Me.FindForm Is frmMain Then
             If e.KeyCode = Keys.Enter And Me.bMemo = False Then
-                e.Handled = True
+                e.SuppressKeyPress = True
             End If
         Else
             If Me.bMemo AndAlso Me.FindForm Is Nothing = False Then
-                ' Alt plus key value 112, without Control, opens the enlarged memo editor.
-                If e.Alt AndAlso Not e.Control AndAlso e.KeyValue = 112 Then
+                ' Alt+F1, without Control, opens the enlarged memo editor.
+                If e.Alt AndAlso Not e.Control AndAlso e.KeyCode = Keys.F1 Then
                     e.Handled = True
                     ShowBigBox()
                 End If
@@ -180,11 +183,11 @@ Public Class ZALLAVEXTextBox
                         Me.Text = CType(Me.FindForm(), frmMain).frmAuto.GetCurrentValue
                     End If
                     CType(Me.FindForm(), frmMain).frmAuto.Hide()
-                    e.Handled = True
+                    e.SuppressKeyPress = True
                     Exit Sub
                 Else
                     If Me.bMemo = False Then
-                        e.Handled = True
+                        e.SuppressKeyPress = True
                     End If
                 End If
             End If
@@ -230,13 +233,13 @@ Public Class ZALLAVEXTextBox
 
         ' Date keys step the opposite way to their sign: "+" goes back a day and "-" goes forward.
         ' On an empty field they give yesterday and tomorrow.
-        If _strtipo = "-" And Me.Enabled And Me.Visible Then
+        If _strtipo = "DataBox" And Me.Enabled And Me.Visible Then
             Select Case e.KeyChar.ToString
                 Case "+"
                     If Me.Text.Trim = "" Then
                         Me.Text = Date.Now.AddDays(-1).ToShortDateString
                     ElseIf IsDate(Me.Text) Then
-                        If CDate(Me.Text).ToShortDateString > New Date(1900, 1, 1).ToShortDateString Then
+                        If CDate(Me.Text) > New Date(1900, 1, 1) Then
                             Me.Text = CDate(Me.Text).AddDays(-1).ToShortDateString
                         Else
                             Me.Text = New Date(1900, 1, 1).ToShortDateString
@@ -252,7 +255,7 @@ Public Class ZALLAVEXTextBox
                     If Me.Text.Trim = "" Then
                         Me.Text = Date.Now.AddDays(1).ToShortDateString
                     ElseIf IsDate(Me.Text) Then
-                        If CDate(Me.Text).ToShortDateString < New Date(2099, 12, 31).ToShortDateString Then
+                        If CDate(Me.Text) < New Date(2099, 12, 31) Then
                             Me.Text = CDate(Me.Text).AddDays(1).ToShortDateString
                         Else
                             Me.Text = New Date(2099, 12, 31).ToShortDateString

@@ -197,9 +197,9 @@ Partial Public Class frmMain
 
             frmPopup.Visualizza(CInt(IIf(ctrlIn.Enabled = True, 0, 2)), ctrlIn)
 
-            ' Gives focus back to the field after the popup is shown, and for a grid also to its
-            ' editor.
-            Me.Focus()
+            ' Gives focus back to the field after the popup is shown (activating the main window,
+            ' which the popup may have taken), and for a grid also to its editor.
+            Me.Activate()
             ctrlIn.Focus()
             If ctrlIn.GetType().ToString = "SytaVan.ZALLAVEXGrid" Then
                 If (CType(ctrlIn, ZALLAVEXGrid)).oView.ActiveEditor Is Nothing Then CType(ctrlIn, ZALLAVEXGrid).oView.VisualizzaEditor(CType(CType(ctrlIn, ZALLAVEXGrid).oView.FocusedColumn, ZALLAVEXGridColumn).SOLNONEXTipoColonna) Else CType(ctrlIn, ZALLAVEXGrid).oView.ActiveEditor.Focus()

@@ -22,7 +22,7 @@ Public Class LayoutTests
             Dim num = Ctl(Of ZALLAVEXTextBox)(frm, "numImporto")
             Assert.Equal({"NTSNUMBER", "1250,50"}, {num.SOLNONEXTipo, num.Text})
             Assert.Equal(HorizontalAlignment.Right, num.TextAlign)
-            Assert.Equal("-", Ctl(Of ZALLAVEXTextBox)(frm, "dtData").SOLNONEXTipo)
+            Assert.Equal("DataBox", Ctl(Of ZALLAVEXTextBox)(frm, "dtData").SOLNONEXTipo)
             Dim memo = Ctl(Of ZALLAVEXTextBox)(frm, "memNote")
             Assert.True(memo.Multiline And memo.bMemo)
             Assert.Equal(Posto(155, 150, 80, 250), memo.Bounds)
