@@ -110,7 +110,7 @@ Public NotInheritable Class NTSCLNField
     Public Const Field_Button As String = "button"
     Public Const Field_Memo As String = "memo"
     Public Const Field_Number As String = "Number"
-    Public Const Field_Date As String = "Date"
+    Public Const Field_Date As String = "DataBox"
     Public Const Field_True As String = "True"
     ''' <summary>Field 9 of GRIDCOLUMNS when the column has no starting sort.</summary>
     Public Const Field_X As String = "SORT=X"

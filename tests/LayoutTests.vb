@@ -49,7 +49,7 @@ Public Class LayoutTests
             Assert.Equal(Posto(490, 440, 30, 120), Ctl(Of ZALLAVEXButton)(frm, "cmdSalva").Bounds)
             Dim gr = Ctl(Of ZALLAVEXGrid)(frm, "grRighe")
             Assert.Equal(Posto(640, 20, 220, 840), gr.Bounds)
-            Assert.Equal({"S", "S", "Number", "Date", "checkbox", "button", "memo"}, gr.oView.Columns.Cast(Of ZALLAVEXGridColumn).Select(Function(c) c.SOLNONEXTipoColonna))
+            Assert.Equal({"S", "S", "Number", "DataBox", "checkbox", "button", "memo"}, gr.oView.Columns.Cast(Of ZALLAVEXGridColumn).Select(Function(c) c.SOLNONEXTipoColonna))
             ' NTSD: the form's shortcut row.
             Dim dw As DataRow = frm.dttShortCuts.Rows(0)
             Assert.Equal({"Salva", "S", "True", "False"}, {CStr(dw("TESTO")), CStr(dw("CODICE")), dw("CTL").ToString, dw("ALT").ToString})
