@@ -922,9 +922,10 @@ Public Class ZALLAVEXGridView
                     SOLNONEXExportCSV(strFileExport, IIf(lSmall = -1, False, True))
                 Case 11
             End Select
-            ' This opens the written file with the application Windows associates with its
-            ' extension. A failure is caught below.
-            If lSmall = -1 Then Process.Start(strFileExport)
+            ' This opens the written file with the application the system associates with its
+            ' extension (under Unix through xdg-open, which Mono does not run for a document). A
+            ' failure is caught below.
+            If lSmall = -1 Then If Environment.OSVersion.Platform = PlatformID.Unix Then Process.Start("xdg-open", """" & strFileExport & """") Else Process.Start(strFileExport)
             Return True
         Catch ex As Exception
             ' After the message the function falls through and returns the default False.

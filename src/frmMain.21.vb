@@ -408,7 +408,7 @@ Partial Public Class frmMain
                 oStrWriter.Write(strTmp)
                 oStrWriter.Close()
                 oStrWriter.Dispose()
-                Process.Start(NTSCStr(30976))
+                If Environment.OSVersion.Platform = PlatformID.Unix Then Process.Start("xdg-open", """" & NTSCStr(30976) & """") Else Process.Start(NTSCStr(30976))
             End If
 
             oStrWriter = New IO.StreamWriter(NTSCStr(31010), False)
@@ -418,7 +418,7 @@ Partial Public Class frmMain
             oStrWriter.Dispose()
 
             'we start the process and specify the application to launch
-            Process.Start(NTSCStr(31010))
+            If Environment.OSVersion.Platform = PlatformID.Unix Then Process.Start("xdg-open", """" & NTSCStr(31010) & """") Else Process.Start(NTSCStr(31010))
 
         Catch ex As Exception
             MessageBox.Show(Me, ex.ToString, TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
