@@ -923,9 +923,8 @@ Public Class ZALLAVEXGridView
                 Case 11
             End Select
             ' This opens the written file with the application the system associates with its
-            ' extension (under Unix through xdg-open, which Mono does not run for a document). A
-            ' failure is caught below.
-            If lSmall = -1 Then If Environment.OSVersion.Platform = PlatformID.Unix Then Process.Start("xdg-open", """" & strFileExport & """") Else Process.Start(strFileExport)
+            ' extension. A failure is caught below.
+            If lSmall = -1 Then frmMain.ApriConSistema(strFileExport)
             Return True
         Catch ex As Exception
             ' After the message the function falls through and returns the default False.

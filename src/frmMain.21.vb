@@ -408,7 +408,7 @@ Partial Public Class frmMain
                 oStrWriter.Write(strTmp)
                 oStrWriter.Close()
                 oStrWriter.Dispose()
-                If Environment.OSVersion.Platform = PlatformID.Unix Then Process.Start("xdg-open", """" & NTSCStr(30976) & """") Else Process.Start(NTSCStr(30976))
+                ApriConSistema(NTSCStr(30976))
             End If
 
             oStrWriter = New IO.StreamWriter(NTSCStr(31010), False)
@@ -418,11 +418,19 @@ Partial Public Class frmMain
             oStrWriter.Dispose()
 
             'we start the process and specify the application to launch
-            If Environment.OSVersion.Platform = PlatformID.Unix Then Process.Start("xdg-open", """" & NTSCStr(31010) & """") Else Process.Start(NTSCStr(31010))
+            ApriConSistema(NTSCStr(31010))
 
         Catch ex As Exception
             MessageBox.Show(Me, ex.ToString, TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Opens a file or an address with the application the system associates with it: under Unix
+    ''' through xdg-open, because Mono runs no application for a document given to Process.Start.
+    ''' </summary>
+    Public Shared Sub ApriConSistema(ByVal strFile As String)
+        If Environment.OSVersion.Platform = PlatformID.Unix Then Process.Start("xdg-open", """" & strFile & """") Else Process.Start(strFile)
     End Sub
 
     Private Function GetControlsDump(ByVal oCtrlParent As Control, ByVal nIndent As Integer) As String

@@ -134,8 +134,7 @@ Vuoi azzerare la password?", "Dimenticato la password ?", MessageBoxButtons.YesN
                     End Function)
 
 
-            ' Mono 6.8 finds xdg-open for a URL but never runs it: there the URL goes to xdg-open itself.
-            If Environment.OSVersion.Platform = PlatformID.Unix Then System.Diagnostics.Process.Start("xdg-open", """" + url + """") Else System.Diagnostics.Process.Start(url)
+            frmMain.ApriConSistema(url)
 
 
         Catch ex As Exception
