@@ -260,6 +260,25 @@ Partial Public Class ServerApplicativo
         Return SOLNONEXParStringa.Risposta_OK_Key
     End Function
 
+    ''' <summary>The KEY=VALUE parts of the layouts that belong to the controls of screen strForm,
+    ''' in file order, each with its control's name.</summary>
+    Private Function PartiLayout(strForm As String) As List(Of KeyValuePair(Of String, String))
+        Dim lst As New List(Of KeyValuePair(Of String, String))
+        For Each strFile As String In Sessioni()
+            Dim strFormFile As String = "", strCtl As String = ""
+            For Each strRiga As String In File.ReadAllLines(strFile, Encoding.UTF8)
+                strRiga = strRiga.Trim
+                If strRiga.StartsWith("CTRL=") Then
+                    strCtl = strRiga.Substring(strRiga.IndexOf(";NAME=") + 6)
+                    If strRiga.StartsWith("CTRL=FORM;") Then strFormFile = strCtl
+                ElseIf strFormFile = strForm Then
+                    lst.Add(New KeyValuePair(Of String, String)(strCtl, strRiga))
+                End If
+            Next
+        Next
+        Return lst
+    End Function
+
     Private Function Sessioni() As List(Of String)
         Dim lst As List(Of String) = Directory.GetFiles(strCartella, "*.txt").ToList
         lst.Sort(StringComparer.Ordinal)

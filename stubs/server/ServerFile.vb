@@ -102,20 +102,13 @@ Partial Public Class ServerApplicativo
 
     ''' <summary>The picture name (after cIMMAGINE) that a layout of the folder gives a control of a form.</summary>
     Private Function NomeImmagine(strForm As String, strControllo As String) As String
-        For Each strFile As String In Sessioni()
-            Dim strFormFile As String = "", strCtl As String = ""
-            For Each strRiga As String In File.ReadAllLines(strFile, Encoding.UTF8)
-                strRiga = strRiga.Trim
-                Dim n As Integer = strRiga.IndexOf("="c)
-                If strRiga.StartsWith("CTRL=") Then
-                    strCtl = strRiga.Substring(strRiga.IndexOf(";NAME=") + 6)
-                    If strRiga.StartsWith("CTRL=FORM;") Then strFormFile = strCtl
-                ElseIf n > 0 AndAlso strFormFile = strForm AndAlso strCtl = strControllo AndAlso
-                        {"IMAGE", "IMAGEZOOM", "ALIGN", "IMAGEALIGN", "INPUTVALUE"}.Contains(strRiga.Substring(0, n)) AndAlso
-                        strRiga.Substring(n + 1).StartsWith(cIMMAGINE) Then
-                    Return strRiga.Substring(n + 1 + cIMMAGINE.Length)
-                End If
-            Next
+        For Each parte In PartiLayout(strForm)
+            Dim n As Integer = parte.Value.IndexOf("="c)
+            If parte.Key = strControllo AndAlso n > 0 AndAlso
+                    {"IMAGE", "IMAGEZOOM", "ALIGN", "IMAGEALIGN", "INPUTVALUE"}.Contains(parte.Value.Substring(0, n)) AndAlso
+                    parte.Value.Substring(n + 1).StartsWith(cIMMAGINE) Then
+                Return parte.Value.Substring(n + 1 + cIMMAGINE.Length)
+            End If
         Next
         Return Nothing
     End Function
