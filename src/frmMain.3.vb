@@ -401,6 +401,9 @@ Partial Public Class frmMain
             Me.Refresh()
 
             cmdConn_Click(cmdConn, EventArgs.Empty)
+            ' As for the start string, clearing the parameters stops later activations from
+            ' connecting again.
+            sParametri = ""
           End If
         Else
           sParametri = sParametri.Replace("/NTSPROF:", TRIS)

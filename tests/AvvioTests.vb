@@ -21,6 +21,17 @@ Public Class AvvioTests
     End Sub
 
     <Fact>
+    Public Sub AProfileNumberLogsInOnceWhateverTheLaterActivations()
+        Using b As New Banco
+            b.Risposte.Enqueue("No")
+            AvviaCon(b, TASTO_SEL_PROFILO & "1")
+            Chiama(b.Frm, "frmMain_Activated", b.Frm, EventArgs.Empty)
+            Assert.Single(b.Server.Richieste.Where(Function(r) r.StartsWith("LOGIN:")))
+            Assert.Equal("Connesso: demo - server di prova", b.Frm.lbStato.Text)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ABadPortInTheStartStringGivesTheErrorAndTheLoginPanel()
         Using b As New Banco
             Dim nPorta As Integer = b.Server.Porta
