@@ -186,7 +186,7 @@ Public NotInheritable Class Messaggi
     Public Const NTSGRV_XLSMODEERROR As String = "La griglia ha troppe righe per il formato Excel: usare l'esportazione CSV."
 End Class
 
-''' <summary>Another naming of the shortcut table's columns (NTSUIFORM.dttShortCuts names them CTL, ALT, SHIFT, CODICE, TESTO, as NTSD writes them).</summary>
+''' <summary>Another naming of the shortcut table's columns (NTSUIFORM.dttShortCuts names them CTL, ALT, SHIFT, TESTO, CODICE, as NTSD writes them: the fourth is the name of the button the shortcut stands for).</summary>
 Public Enum eTranslateCode
     sct_Usa_CancelButton
     sct_AcceptButton

@@ -6,8 +6,8 @@ Public Class NTSUIFORM
         dttShortCuts.Columns.Add("CTL", GetType(Boolean))
         dttShortCuts.Columns.Add("ALT", GetType(Boolean))
         dttShortCuts.Columns.Add("SHIFT", GetType(Boolean))
-        dttShortCuts.Columns.Add("CODICE", GetType(String))
         dttShortCuts.Columns.Add("TESTO", GetType(String))
+        dttShortCuts.Columns.Add("CODICE", GetType(String))
         dttShortCuts.AcceptChanges()
 
     End Sub

@@ -300,11 +300,11 @@ Partial Public Class frmMain
             'Cerco lo shortcut sul controllo sotto la posizione del mouse
             ctrMouse = RitornaControlloPosizioneMouse()
 
-            ' Walks from the control under the mouse up through its parents. The first grid-named
-            ' control with a matching shortcut row sends its command, and only once.
+            ' Walks from the control under the mouse up through its parents. The first screen
+            ' with a matching shortcut row sends its command, and only once.
             While ctrMouse IsNot Nothing
 
-                If ctrMouse.GetType.ToString.Contains("ZALLAVEXGrid") Then
+                If TypeOf ctrMouse Is NTSUIFORM Then
 
                     ' Booleans concatenate as True/False and the key as its enum name, e.g.
                     ' "CTL = False AND ALT = True AND SHIFT = False AND CODICE = 'F5'".
@@ -357,7 +357,7 @@ Partial Public Class frmMain
                         End If
 
                         ' Fields are the name, the instance id and the fourth column of the first
-                        ' matching row, followed by "(".
+                        ' matching row (TESTO, e.g. "Salva"), followed by "(".
                         s = CType(ctrMouse, NTSUIFORM).Name & Chr(22) & CType(ctrMouse, NTSUIFORM).nIstanceID.ToString & Chr(22) & elencoShortCut(0)(3).ToString & CStr("(")
                         txt = InviaRicevi(s)
                         ProcessServerMessage(txt)

@@ -49,7 +49,7 @@ Public Class EventiTests
         Dim cmd As Control = b.Frm.pnChild.Controls(0).Controls.Find(strNome, True).Single
         cmd.Focus()
         Threading.Thread.Sleep(600)
-        Chiama(cmd, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0))
+        ClicSu(cmd)
     End Sub
 
     <Fact>
@@ -112,6 +112,16 @@ Public Class EventiTests
     End Sub
 
     <Fact>
+    Public Sub AShortcutOfTheScreenUnderTheMouseIsSentAndAKeyItDoesNotDefineIsNot()
+        Scrivi("Anna Verdi")
+        Cursor.Position = frm.PointToScreen(New Point(5, frm.Height - 5))
+        Assert.Empty(Richieste(Sub() Chiama(b.Frm, "OnKeyDown", New KeyEventArgs(Keys.Control Or Keys.D))))
+        Dim lst = Richieste(Sub() Chiama(b.Frm, "OnKeyDown", New KeyEventArgs(Keys.Control Or Keys.S)))
+        Assert.Equal("frmDemo" & Chr(22) & "1" & Chr(22) & "Salva(", lst.Last)
+        Assert.Equal("ANNA VERDI", Ctl(Of ZALLAVEXLabel)("lbEsito").Text)
+    End Sub
+
+    <Fact>
     Public Sub EscClosesTheScreen()
         Ctl(Of ZALLAVEXTextBox)("txtNome").Focus()
         Chiama(b.Frm, "OnKeyDown", New KeyEventArgs(Keys.Escape))
@@ -142,7 +152,7 @@ Public Class EventiTests
 
     <Fact>
     Public Sub AClickOnAGrdButtonNamesTheFieldWithoutThePrefix()
-        b.Frm.ProcessServerMessage("CTRL=FORM;PARENT=;NAME=frmProva|FORMNISTANCEID=7|TEXT=Prova|CTRL=TEXTBOX;PARENT=frmProva;NAME=txtData|CTRL=BUTTON;PARENT=frmProva;NAME=GRD_txtData|ADDEVENT=CLICK")
+        b.Frm.ProcessServerMessage("CTRL=FORM;PARENT=;NAME=frmProva|FORMNISTANCEID=7|TEXT=Prova|CTRL=TEXTBOX;PARENT=frmProva;NAME=txtData|CTRL=BUTTON;PARENT=frmProva;NAME=GRD_txtData|LOCATION=0;200|ADDEVENT=CLICK")
         Assert.Equal("frmProva@7@txtData@CLICK", Richieste(Sub() Clic("GRD_txtData")).Single)
     End Sub
 

@@ -39,7 +39,7 @@ Public Class FileTests
         Dim cmd As Control = Ctl(Of Control)(strNome)
         cmd.Focus()
         Threading.Thread.Sleep(600)
-        Chiama(cmd, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0))
+        ClicSu(cmd)
     End Sub
 
     Private Shared Function Pixel(img As Image) As Integer()

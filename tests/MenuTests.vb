@@ -37,7 +37,7 @@ Public Class MenuTests
 
     ''' <summary>A left click released on the control (the demo's SUBMENU button by default).</summary>
     Private Sub Clic(Optional c As Control = Nothing)
-        Chiama(If(c, Ctl("cmdAzioni")), "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0))
+        ClicSu(If(c, Ctl("cmdAzioni")))
     End Sub
 
     ''' <summary>The user picks the entry of the open popup named strVoce.</summary>

@@ -46,6 +46,12 @@ Public Module Modali
         Return tm
     End Function
 
+    ''' <summary>A left click released on c, with the mouse on it as a user's click has it.</summary>
+    Public Sub ClicSu(c As Control)
+        Cursor.Position = c.PointToScreen(New Point(5, 5))
+        Chiama(c, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0))
+    End Sub
+
     ''' <summary>A message box or input box: a modal window that is not one of the program's forms.</summary>
     Public Function EMessaggio(f As Form) As Boolean
         Return f.Modal AndAlso Not f.GetType().Namespace = "SytaVan"

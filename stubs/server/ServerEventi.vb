@@ -41,6 +41,7 @@ Partial Public Class ServerApplicativo
     ''' prm_037 a combo choice, prm_171 a check box, prm_172 a combo asking for its items);
     ''' "form@instance@control@CLICK" (GOTFOCUS, MOUSEDOWN, KEYPRESS={ENTER}@TEXT=value, …);
     ''' "form Chr(22) instance Chr(22) form Chr(22) unload" (Esc);
+    ''' "form Chr(22) instance Chr(22) text(" (a shortcut of the screen: its NTSD text);
     ''' "form|instance|control|WORD|value" (tree, list, BUILTONCREATION=True, …).
     ''' </summary>
     Private Shared Function LeggiEvento(strRichiesta As String) As Evento
@@ -63,9 +64,15 @@ Partial Public Class ServerApplicativo
             If nMarca = -1 Then Return Nothing
         ElseIf strRichiesta.Contains(Chr(22)) Then
             p = strRichiesta.Split(Chr(22))
-            If p.Length <> 4 OrElse p(3) <> "unload" Then Return Nothing
-            ev.Controllo = p(2)
-            ev.Tipo = "UNLOAD"
+            If p.Length = 3 AndAlso p(2).EndsWith("(") Then
+                ev.Valore = p(2).Substring(0, p(2).Length - 1)
+                ev.Tipo = "SHORTCUT"
+            ElseIf p.Length <> 4 OrElse p(3) <> "unload" Then
+                Return Nothing
+            Else
+                ev.Controllo = p(2)
+                ev.Tipo = "UNLOAD"
+            End If
         ElseIf strRichiesta.Contains("@") AndAlso Not strRichiesta.Contains("|") Then
             p = strRichiesta.Split({"@"c}, 4)
             If p.Length < 4 Then Return Nothing
@@ -103,6 +110,11 @@ Partial Public Class ServerApplicativo
             ' Enter in a field: the server keeps its text and moves the focus to the next field.
             oConn.Valori(strForm & ev.Controllo) = ev.Valore
             Return ProssimoCampo(ev)
+        End If
+        If ev.Tipo = "SHORTCUT" Then
+            ' A shortcut is the click of the button whose text it names.
+            ev.Controllo = PartiLayout(ev.Form).FirstOrDefault(Function(x) x.Value = "TEXT=" & ev.Valore).Key
+            ev.Tipo = "CLICK"
         End If
         If ev.Form <> "frmDemo" Then Return Nothing
         Select Case ev.Controllo & " " & ev.Tipo

@@ -1,10 +1,13 @@
 /*
  * Stand-in for the Windows user32.dll, which this machine does not have. Mono maps "user32.dll"
  * to this library through the dllmap in SytaVan.exe.config. It answers as a desktop without a
- * tablet keyboard would: no system metrics, no window found, every message accepted. Only the
- * functions the program declares are here; the A/W names cover the ANSI and Auto declarations.
+ * tablet keyboard would: no system metrics, no window found by name, every message accepted;
+ * WindowFromPoint answers the X window under the point (Mono's control handles are X windows).
+ * Only the functions the program declares are here; the A/W names cover the ANSI and Auto
+ * declarations.
  */
 #include <stdint.h>
+#include <X11/Xlib.h>
 
 typedef struct { int32_t x; int32_t y; } POINT;
 
@@ -34,8 +37,19 @@ intptr_t SendMessageA(intptr_t hWnd, uint32_t msg, intptr_t wParam, intptr_t lPa
 intptr_t SendMessageW(intptr_t hWnd, uint32_t msg, intptr_t wParam, intptr_t lParam)
 { return SendMessage(hWnd, msg, wParam, lParam); }
 
-/* No native window is found: the callers then go on as they do when none is under the point. */
-intptr_t WindowFromPoint(POINT p) { (void)p; return 0; }
+/* The deepest X window holding the screen point, found by going down from the root; 0 for the
+ * root itself or without a display. */
+intptr_t WindowFromPoint(POINT p)
+{
+    static Display *d;
+    if (!d && !(d = XOpenDisplay(NULL))) return 0;
+    Window root = DefaultRootWindow(d), w = root, child;
+    int x, y;
+    while (XTranslateCoordinates(d, root, w, p.x, p.y, &x, &y, &child) && child != None) w = child;
+    return w == root ? 0 : (intptr_t)w;
+}
+
+/* No window is found by name. */
 intptr_t FindWindow(const char *cls, const char *name) { (void)cls; (void)name; return 0; }
 intptr_t FindWindowA(const char *cls, const char *name) { return FindWindow(cls, name); }
 intptr_t FindWindowW(const char *cls, const char *name) { return FindWindow(cls, name); }
