@@ -324,19 +324,21 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub PanelMouseWheel(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub PanelMouseWheel(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseWheel
         Try
-            Dim oCtrlDel As Control = GetChildAtPoint(e.Location)
+            ' The pointer's screen position: under Mono the wheel event reaches the form from the
+            ' control with the focus, with e.Location in that control's coordinates.
+            Dim oCtrlDel As Control = GetChildAtPoint(PointToClient(MousePosition))
             Dim oCtrlDelOK As Control = oCtrlDel
 
             ' Descends to the deepest child under the pointer, going through the selected page of
-            ' a tab control.
+            ' a tab control; each level is given the point in its own coordinates.
             Do While Not oCtrlDel Is Nothing
                 oCtrlDelOK = oCtrlDel
                 If oCtrlDel.GetType().ToString() = "SytaVan.ZALLAVEXTabControl" Then
                     oCtrlDel = CType(oCtrlDel, ZALLAVEXTabControl).SelectedTabPage
                 End If
-                oCtrlDel = oCtrlDel.GetChildAtPoint(e.Location)
+                oCtrlDel = oCtrlDel.GetChildAtPoint(oCtrlDel.PointToClient(MousePosition))
             Loop
             oCtrlDel = oCtrlDelOK
             If oCtrlDel Is Nothing Then Exit Sub

@@ -75,6 +75,29 @@ Public Class LayoutTests
     End Sub
 
     <Fact>
+    Public Sub TheWheelScrollsThePanelUnderThePointerButNotOverItsGrid()
+        Using b As New Banco
+            b.Risposte.Enqueue("Sì")
+            b.Risposte.Enqueue("2")
+            b.Scegli(0)
+            Dim pn = Ctl(Of ZALLAVEXPanel)(b.Frm.pnChild, "pnRecapiti")
+            ' Mono sends the wheel message to the control with the focus, which passes it up.
+            Dim Rotella = Sub(c As Control, nDelta As Integer)
+                              Cursor.Position = c.PointToScreen(New Point(20, 5))
+                              Dim txt = Ctl(Of ZALLAVEXTextBox)(b.Frm.pnChild, "txtCliente")
+                              Chiama(txt, "WndProc", Message.Create(txt.Handle, &H20A, New IntPtr(nDelta << 16), IntPtr.Zero))
+                          End Sub
+            Rotella(pn, -120)
+            Rotella(Ctl(Of ZALLAVEXLabel)(pn, "lbEmail"), -120)
+            Assert.Equal(-80, pn.AutoScrollPosition.Y)
+            Rotella(Ctl(Of ZALLAVEXGrid)(pn, "grContatti"), -120)
+            Assert.Equal(-80, pn.AutoScrollPosition.Y)
+            Rotella(pn, 120)
+            Assert.Equal(-40, pn.AutoScrollPosition.Y)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub TheUserPicksTheSessionWhoseTwoFormsAreListedAndClosingTheLastLogsOut()
         Using b As New Banco
             b.Risposte.Enqueue("Sì")

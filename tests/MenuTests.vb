@@ -108,4 +108,16 @@ Public Class MenuTests
         Assert.Equal({lst(0).Right, lst(1).Right}, {lst(1).Left, lst(2).Left})
         Assert.All(lst, Sub(c) Assert.Equal(bar.Height, c.Height))
     End Sub
+
+    <Fact>
+    Public Sub EachToolbarButtonSendsItsClickAndTheServerSaysWhichOne()
+        For Each strNome In {"tbStampa", "tbNuovo", "tbApri"}
+            Ctl(strNome).Focus()
+            Threading.Thread.Sleep(600)
+            Dim n As Integer = b.Server.Richieste.Count
+            Clic(Ctl(strNome))
+            Assert.Equal("frmDemo@1@" & strNome & "@CLICK", b.Server.Richieste.Skip(n).Single)
+            Assert.Equal("Comando " & Ctl(strNome).Text, Ctl("lbEsito").Text)
+        Next
+    End Sub
 End Class

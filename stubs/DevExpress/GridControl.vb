@@ -238,13 +238,13 @@ Namespace DevExpress.XtraGrid
         Public Sub New()
             Grid.Owner = Me
             _navigator = New ControlNavigator(Me) With {.Visible = False}
-            Controls.Add(Grid)
-            Controls.Add(VBar)
-            Controls.Add(HBar)
-            Controls.Add(_navigator)
-            Controls.Add(GroupPanel)
-            Controls.Add(Footer)
-            Controls.Add(FilterPanel)
+            ' The grid's own parts are not among its Controls, as a real grid draws them itself: under
+            ' Mono they are implicit children (as a DataGridView's scroll bars are), so the grid
+            ' answers as one control to a search of the controls under a point.
+            Dim addImplicit = GetType(ControlCollection).GetMethod("AddImplicit", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+            For Each c As Control In {Grid, VBar, HBar, _navigator, GroupPanel, Footer, FilterPanel}
+                If addImplicit Is Nothing Then Controls.Add(c) Else addImplicit.Invoke(Controls, {c})
+            Next
             Grid.ScrollBars = ScrollBars.None
             AddHandler Grid.Scroll, Sub() SyncScrollBars()
             AddHandler Grid.RowsAdded, Sub() PerformLayout()

@@ -137,6 +137,9 @@ Partial Public Class ServerApplicativo
                     strForm & "grRighe|" & ConstSession.BreakNotifyKey & strLotto & "#ROW" & strLotto & nRighe.ToString &
                     "|cod" & ConstSession.NewDelimitedKey & (nRighe + 1).ToString &
                     "|descr" & ConstSession.NewDelimitedKey & strNome.Replace("|", ConstSession.EscapeNewDelimitedKey).Replace(vbCrLf, ConstSession.BreakCRLFKey).Replace(Chr(13), ConstSession.BreakCRLFKey)
+            Case "tbNuovo CLICK", "tbApri CLICK", "tbStampa CLICK"
+                ' A toolbar button: the label says which one was pressed.
+                Return Testo(strForm & "lbEsito", "Comando " & Valore(oConn, ev, ev.Controllo))
             Case "ckAttivo CHECKEDCHANGED"
                 oConn.Valori(strForm & ev.Controllo) = ev.Valore
                 Return strForm & "grpIndirizzo|VISIBLE=" & If(CBool(ev.Valore), cTRUE, "False")
