@@ -54,14 +54,16 @@ Partial Public Class frmMain
       End If
 
       ' In web mode the form stops here. If the server fails to start, the process is killed. If
-      ' it starts, the rest of start-up is skipped and Activated hides the window.
+      ' it starts, Activated hides the window; what follows the port is a start string, with
+      ' which the rest of start-up goes on and Activated logs in, else the rest is skipped.
       If sParametri.ToUpper.StartsWith("NTSWEB:") Then
         If Not AvviaWebServer() Then
           DisinstallaReadBarcode()
 
           Process.GetCurrentProcess.Kill()
         Else
-          Exit Sub
+          sParametri = If(sParametri.Contains(TRIS), sParametri.Substring(sParametri.IndexOf(TRIS) + 1).Trim(), "")
+          If sParametri = "" Then Exit Sub
         End If
       End If
 
@@ -371,11 +373,11 @@ Partial Public Class frmMain
     Try
       ' A running web listener means headless mode, so the window stays hidden and out of the
       ' taskbar. ShowInTaskbar comes first: changing it recreates the window, which would show it
-      ' again.
+      ' again. A start string left by Shown then logs in as below, in the hidden window.
       If Not oWebListener Is Nothing Then
         Me.ShowInTaskbar = False
         Me.Visible = False
-        Exit Sub
+        If sParametri.Trim() = "" Then Exit Sub
       End If
       Dim hmenu As IntPtr
       hmenu = GetSystemMenu(MyBase.Handle(), False)

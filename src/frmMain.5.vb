@@ -246,10 +246,11 @@ Partial Public Class frmMain
             liChilds.Enabled = True
 
             ' When the connection fails, the login panel is shown, and the form closes if pnLeft
-            ' is hidden.
+            ' is hidden (/MAX); in web mode the hidden window hides it too, and the form stays to
+            ' answer on its port.
             If CONNETTI(sParametri, annullato) = False Then
                 pnLogin.Visible = True
-                If pnLeft.Visible = False Then Me.Close()
+                If pnLeft.Visible = False AndAlso oWebListener Is Nothing Then Me.Close()
                 Exit Sub
             End If
 

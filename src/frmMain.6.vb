@@ -322,6 +322,11 @@ Partial Class frmMain
                         MessageBox.Show(Me, strMsgRisp, TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Warning)
 
                         If strMsgRisp.StartsWith(SOLNONEXParStringa.Risposta_KO_Key) Then
+                            ' The refused login's connection is closed: the next try opens its own.
+                            netStream.Close()
+                            server.Close()
+                            netStream = Nothing
+                            server = Nothing
 
                             strPwd = ""
                             strUser = ""

@@ -42,6 +42,65 @@ Public Class AvvioTests
         End Using
     End Sub
 
+    ''' <summary>Starts frmMain again as "SytaVan.exe NTSWEB:port address password user APP1" does;
+    ''' returns the web port.</summary>
+    Private Function AvviaWeb(b As Banco, strPassword As String) As Integer
+        Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        l.Start()
+        Dim nWeb As Integer = CType(l.LocalEndpoint, Net.IPEndPoint).Port
+        l.Stop()
+        Dim app As Object = GetType(frmMain).Assembly.GetType("SytaVan.My.MyProject").GetProperty("Application", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).GetValue(Nothing)
+        Dim pi = app.GetType().GetProperty("InternalCommandLine", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+        pi.SetValue(app, New ObjectModel.ReadOnlyCollection(Of String)({"NTSWEB:" & nWeb, "127.0.0.1:" & b.Server.Porta, strPassword, "demo", "APP1"}))
+        Try
+            Chiama(b.Frm, "frmMain_Shown", b.Frm, EventArgs.Empty)
+        Finally
+            pi.SetValue(app, Nothing)
+        End Try
+        Chiama(b.Frm, "frmMain_Activated", b.Frm, EventArgs.Empty)
+        Return nWeb
+    End Function
+
+    <Fact>
+    Public Sub InWebModeTheWordsAfterThePortLogInAndARequestGetsTheServersReply()
+        Using b As New Banco
+            b.Risposte.Enqueue("No")
+            Dim nWeb As Integer = AvviaWeb(b, "secret")
+            Try
+                Assert.EndsWith(";secret;demo;APP1;;", b.Server.Richieste(0))
+                Assert.False(Banco.Visibile(b.Frm))
+                ' The listener hands the request to the window's thread, which the test's is.
+                Dim t = Task.Run(Function() New Net.WebClient().UploadString("http://127.0.0.1:" & nWeb & "/", "SESELENCO"))
+                Dim dtFine As Date = Now.AddSeconds(10)
+                Do Until t.IsCompleted OrElse Now > dtFine
+                    Application.DoEvents()
+                Loop
+                Assert.Equal(b.Server.Rispondi(New ServerApplicativo.Connessione, "SESELENCO"), t.Result)
+                Assert.Equal("SESELENCO", b.Server.Richieste.Last)
+            Finally
+                CType(Campo(b.Frm, "oWebListener"), Net.HttpListener).Close()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub InWebModeARefusedLoginLeavesTheFormAnsweringTheStatusWithTheConnectionClosed()
+        Using b As New Banco
+            b.Risposte.Enqueue("OK")
+            b.Risposte.Enqueue("")
+            AvviaWeb(b, "sbagliata")
+            Try
+                Assert.Equal({"MSG:KO Utente o password non validi.", "PWD:" & SOLNONEXPrompt2_Password_Key}, b.Dialoghi)
+                Assert.False(b.Frm.IsDisposed)
+                Assert.Null(b.Frm.netStream)
+                Assert.Equal(b.Frm.lbStato.Text, Chiama(b.Frm, "RispondiWeb", "SESELENCO"))
+                Assert.DoesNotContain("SESELENCO", b.Server.Richieste)
+            Finally
+                CType(Campo(b.Frm, "oWebListener"), Net.HttpListener).Close()
+            End Try
+        End Using
+    End Sub
+
     <Fact>
     Public Sub ADroppedSessionIsReconnectedAndTheRequestSentAgain()
         Using b As New Banco
