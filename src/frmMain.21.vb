@@ -432,7 +432,9 @@ Partial Public Class frmMain
     ''' through xdg-open, because Mono runs no application for a document given to Process.Start.
     ''' </summary>
     Public Shared Sub ApriConSistema(ByVal strFile As String)
-        If Environment.OSVersion.Platform = PlatformID.Unix Then Process.Start("xdg-open", """" & strFile & """") Else Process.Start(strFile)
+        ' xdg-open gets the path with the system's separator (MONO_IOMAP maps "\" only for the
+        ' program's own file access).
+        If Environment.OSVersion.Platform = PlatformID.Unix Then Process.Start("xdg-open", """" & strFile.Replace("\"c, IO.Path.DirectorySeparatorChar) & """") Else Process.Start(strFile)
     End Sub
 
     Private Function GetControlsDump(ByVal oCtrlParent As Control, ByVal nIndent As Integer) As String

@@ -140,6 +140,16 @@ Public Class EventiTests
     End Sub
 
     <Fact>
+    Public Sub EnterInTheGridIsSentAndTheKeyboardStaysInTheGrid()
+        ' A row from the server (Salva), and its first cell focused.
+        Clic()
+        Dim gr = Ctl(Of ZALLAVEXGrid)("grRighe")
+        gr.Focus()
+        Assert.Equal({"frmDemo@1@grRighe@KEYPRESS={ENTER}@TEXT="}, Richieste(Sub() Chiama(b.Frm, "OnKeyUp", New KeyEventArgs(Keys.Enter))))
+        Assert.Same(gr, b.Frm.SOLNONEXFindControlFocused(b.Frm))
+    End Sub
+
+    <Fact>
     Public Sub LeavingTheNameWhileTheServerBuildsAnotherScreenSendsNothing()
         Dim txt = Ctl(Of ZALLAVEXTextBox)("txtNome")
         txt.Focus()

@@ -238,13 +238,13 @@ Namespace DevExpress.XtraGrid
         Public Sub New()
             Grid.Owner = Me
             _navigator = New ControlNavigator(Me) With {.Visible = False}
-            ' The grid's own parts are not among its Controls, as a real grid draws them itself: under
-            ' Mono they are implicit children (as a DataGridView's scroll bars are), so the grid
-            ' answers as one control to a search of the controls under a point.
-            Dim addImplicit = GetType(ControlCollection).GetMethod("AddImplicit", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
-            For Each c As Control In {Grid, VBar, HBar, _navigator, GroupPanel, Footer, FilterPanel}
-                If addImplicit Is Nothing Then Controls.Add(c) Else addImplicit.Invoke(Controls, {c})
-            Next
+            Controls.Add(Grid)
+            Controls.Add(VBar)
+            Controls.Add(HBar)
+            Controls.Add(_navigator)
+            Controls.Add(GroupPanel)
+            Controls.Add(Footer)
+            Controls.Add(FilterPanel)
             Grid.ScrollBars = ScrollBars.None
             AddHandler Grid.Scroll, Sub() SyncScrollBars()
             AddHandler Grid.RowsAdded, Sub() PerformLayout()
@@ -268,6 +268,36 @@ Namespace DevExpress.XtraGrid
             AddHandler Grid.DragDrop, Sub(s, e) If AllowDrop Then OnDragDrop(e)
             Grid.AllowDrop = True
         End Sub
+
+        Protected Overrides Function CreateControlsInstance() As ControlCollection
+            Return New GridControls(Me)
+        End Function
+
+        ''' <summary>
+        ''' The grid's Controls, enumerated as a real grid's, which draws its rows and panels
+        ''' itself: without the parts that the stand-in draws them with (what the program puts on
+        ''' the grid stays; the index and Count still reach every part), so that a search of the
+        ''' controls under a point (GetChildAtPoint) finds the grid itself over its rows.
+        ''' </summary>
+        Private Class GridControls
+            Inherits ControlCollection
+
+            Private ReadOnly _owner As GridControl
+
+            Public Sub New(owner As GridControl)
+                MyBase.New(owner)
+                _owner = owner
+            End Sub
+
+            Public Overrides Function GetEnumerator() As IEnumerator
+                Dim parti As Control() = {_owner.Grid, _owner.VBar, _owner.HBar, _owner._navigator, _owner.GroupPanel, _owner.Footer, _owner.FilterPanel}
+                Dim lst As New List(Of Control)
+                For i = 0 To Count - 1
+                    If Not parti.Contains(Me(i)) Then lst.Add(Me(i))
+                Next
+                Return lst.GetEnumerator()
+            End Function
+        End Class
 
         Private Function Translate(e As MouseEventArgs) As MouseEventArgs
             Return New MouseEventArgs(e.Button, e.Clicks, e.X + Grid.Left, e.Y + Grid.Top, e.Delta)
@@ -372,6 +402,14 @@ Namespace DevExpress.XtraGrid
             MyBase.OnGotFocus(e)
             If Not Grid.ContainsFocus Then Grid.Focus()
         End Sub
+
+        ''' <summary>The grid has the focus while its rows (or the cell being edited) have it: the
+        ''' real control is one window, and its parts here are the stand-in's own.</summary>
+        Public Overrides ReadOnly Property Focused As Boolean
+            Get
+                Return MyBase.Focused OrElse Grid.ContainsFocus
+            End Get
+        End Property
 
         Friend Sub UpdateNavigator()
             If _useNavigator Then _navigator.UpdateText()

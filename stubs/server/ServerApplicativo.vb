@@ -261,7 +261,7 @@ Partial Public Class ServerApplicativo
     End Function
 
     ''' <summary>The KEY=VALUE parts of the layouts that belong to the controls of screen strForm,
-    ''' in file order, each with its control's name.</summary>
+    ''' their CTRL= lines included, in file order, each with its control's name.</summary>
     Private Function PartiLayout(strForm As String) As List(Of KeyValuePair(Of String, String))
         Dim lst As New List(Of KeyValuePair(Of String, String))
         For Each strFile As String In Sessioni()
@@ -271,9 +271,8 @@ Partial Public Class ServerApplicativo
                 If strRiga.StartsWith("CTRL=") Then
                     strCtl = strRiga.Substring(strRiga.IndexOf(";NAME=") + 6)
                     If strRiga.StartsWith("CTRL=FORM;") Then strFormFile = strCtl
-                ElseIf strFormFile = strForm Then
-                    lst.Add(New KeyValuePair(Of String, String)(strCtl, strRiga))
                 End If
+                If strFormFile = strForm Then lst.Add(New KeyValuePair(Of String, String)(strCtl, strRiga))
             Next
         Next
         Return lst

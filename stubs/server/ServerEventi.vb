@@ -107,8 +107,11 @@ Partial Public Class ServerApplicativo
             Return strForm & ev.Form & "|CLOSE="
         End If
         If ev.Tipo = "KEYPRESS" Then
-            ' Enter in a field: the server keeps its text and moves the focus to the next field.
+            ' Enter in a field: the server keeps its text and moves the focus to the next field. In
+            ' a grid the focus goes on to the next cell, which the grid has done: it stays there
+            ' (@DOPO), and the client does not move it.
             oConn.Valori(strForm & ev.Controllo) = ev.Valore
+            If PartiLayout(ev.Form).Any(Function(p) p.Key = ev.Controllo AndAlso p.Value.StartsWith("CTRL=GRID;")) Then Return strForm & ev.Controllo & "|SETFOCUS=@DOPO"
             Return ProssimoCampo(ev)
         End If
         If ev.Tipo = "SHORTCUT" Then
