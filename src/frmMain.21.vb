@@ -328,7 +328,8 @@ Partial Public Class frmMain
         Try
             ' The pointer's screen position: under Mono the wheel event reaches the form from the
             ' control with the focus, with e.Location in that control's coordinates.
-            Dim oCtrlDel As Control = GetChildAtPoint(PointToClient(MousePosition))
+            Dim ptMouse As Point = MousePosition
+            Dim oCtrlDel As Control = GetChildAtPoint(PointToClient(ptMouse))
             Dim oCtrlDelOK As Control = oCtrlDel
 
             ' Descends to the deepest child under the pointer, going through the selected page of
@@ -338,7 +339,7 @@ Partial Public Class frmMain
                 If oCtrlDel.GetType().ToString() = "SytaVan.ZALLAVEXTabControl" Then
                     oCtrlDel = CType(oCtrlDel, ZALLAVEXTabControl).SelectedTabPage
                 End If
-                oCtrlDel = oCtrlDel.GetChildAtPoint(oCtrlDel.PointToClient(MousePosition))
+                oCtrlDel = oCtrlDel.GetChildAtPoint(oCtrlDel.PointToClient(ptMouse))
             Loop
             oCtrlDel = oCtrlDelOK
             If oCtrlDel Is Nothing Then Exit Sub

@@ -42,9 +42,9 @@ Public Class AvvioTests
         End Using
     End Sub
 
-    ''' <summary>Starts frmMain again as "SytaVan.exe NTSWEB:port address password user APP1" does;
-    ''' returns the web port.</summary>
-    Private Function AvviaWeb(b As Banco, strPassword As String) As Integer
+    ''' <summary>Starts frmMain again as "SytaVan.exe NTSWEB:port address password user APP1" does,
+    ''' runs verifica with the web port, then closes the web listener.</summary>
+    Private Sub InModoWeb(b As Banco, strPassword As String, verifica As Action(Of Integer))
         Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
         l.Start()
         Dim nWeb As Integer = CType(l.LocalEndpoint, Net.IPEndPoint).Port
@@ -57,29 +57,31 @@ Public Class AvvioTests
         Finally
             pi.SetValue(app, Nothing)
         End Try
-        Chiama(b.Frm, "frmMain_Activated", b.Frm, EventArgs.Empty)
-        Return nWeb
-    End Function
+        Try
+            Chiama(b.Frm, "frmMain_Activated", b.Frm, EventArgs.Empty)
+            verifica(nWeb)
+        Finally
+            CType(Campo(b.Frm, "oWebListener"), Net.HttpListener).Close()
+        End Try
+    End Sub
 
     <Fact>
     Public Sub InWebModeTheWordsAfterThePortLogInAndARequestGetsTheServersReply()
         Using b As New Banco
             b.Risposte.Enqueue("No")
-            Dim nWeb As Integer = AvviaWeb(b, "secret")
-            Try
-                Assert.EndsWith(";secret;demo;APP1;;", b.Server.Richieste(0))
-                Assert.False(Banco.Visibile(b.Frm))
-                ' The listener hands the request to the window's thread, which the test's is.
-                Dim t = Task.Run(Function() New Net.WebClient().UploadString("http://127.0.0.1:" & nWeb & "/", "SESELENCO"))
-                Dim dtFine As Date = Now.AddSeconds(10)
-                Do Until t.IsCompleted OrElse Now > dtFine
-                    Application.DoEvents()
-                Loop
-                Assert.Equal(b.Server.Rispondi(New ServerApplicativo.Connessione, "SESELENCO"), t.Result)
-                Assert.Equal("SESELENCO", b.Server.Richieste.Last)
-            Finally
-                CType(Campo(b.Frm, "oWebListener"), Net.HttpListener).Close()
-            End Try
+            InModoWeb(b, "secret",
+                Sub(nWeb)
+                    Assert.EndsWith(";secret;demo;APP1;;", b.Server.Richieste(0))
+                    Assert.False(Banco.Visibile(b.Frm))
+                    ' The listener hands the request to the window's thread, which the test's is.
+                    Dim t = Task.Run(Function() New Net.WebClient().UploadString("http://127.0.0.1:" & nWeb & "/", "SESELENCO"))
+                    Dim dtFine As Date = Now.AddSeconds(10)
+                    Do Until t.IsCompleted OrElse Now > dtFine
+                        Application.DoEvents()
+                    Loop
+                    Assert.Equal(b.Server.Rispondi(New ServerApplicativo.Connessione, "SESELENCO"), t.Result)
+                    Assert.Equal("SESELENCO", b.Server.Richieste.Last)
+                End Sub)
         End Using
     End Sub
 
@@ -88,16 +90,14 @@ Public Class AvvioTests
         Using b As New Banco
             b.Risposte.Enqueue("OK")
             b.Risposte.Enqueue("")
-            AvviaWeb(b, "sbagliata")
-            Try
-                Assert.Equal({"MSG:KO Utente o password non validi.", "PWD:" & SOLNONEXPrompt2_Password_Key}, b.Dialoghi)
-                Assert.False(b.Frm.IsDisposed)
-                Assert.Null(b.Frm.netStream)
-                Assert.Equal(b.Frm.lbStato.Text, Chiama(b.Frm, "RispondiWeb", "SESELENCO"))
-                Assert.DoesNotContain("SESELENCO", b.Server.Richieste)
-            Finally
-                CType(Campo(b.Frm, "oWebListener"), Net.HttpListener).Close()
-            End Try
+            InModoWeb(b, "sbagliata",
+                Sub(nWeb)
+                    Assert.Equal({"MSG:KO Utente o password non validi.", "PWD:" & SOLNONEXPrompt2_Password_Key}, b.Dialoghi)
+                    Assert.False(b.Frm.IsDisposed)
+                    Assert.Null(b.Frm.netStream)
+                    Assert.Equal(b.Frm.lbStato.Text, Chiama(b.Frm, "RispondiWeb", "SESELENCO"))
+                    Assert.DoesNotContain("SESELENCO", b.Server.Richieste)
+                End Sub)
         End Using
     End Sub
 
