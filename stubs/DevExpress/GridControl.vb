@@ -290,10 +290,9 @@ Namespace DevExpress.XtraGrid
             End Sub
 
             Public Overrides Function GetEnumerator() As IEnumerator
-                Dim parti As Control() = {_owner.Grid, _owner.VBar, _owner.HBar, _owner._navigator, _owner.GroupPanel, _owner.Footer, _owner.FilterPanel}
                 Dim lst As New List(Of Control)
                 For i = 0 To Count - 1
-                    If Not parti.Contains(Me(i)) Then lst.Add(Me(i))
+                    If Not _owner.IsOwnPart(Me(i)) Then lst.Add(Me(i))
                 Next
                 Return lst.GetEnumerator()
             End Function
@@ -371,11 +370,15 @@ Namespace DevExpress.XtraGrid
             End Get
         End Property
 
+        ''' <summary>One of the controls the stand-in draws the grid with (rows, bars, panels, navigator).</summary>
+        Private Function IsOwnPart(c As Control) As Boolean
+            Return c Is Grid OrElse c Is VBar OrElse c Is HBar OrElse c Is _navigator OrElse c Is GroupPanel OrElse c Is Footer OrElse c Is FilterPanel
+        End Function
+
         ' Controls that the application puts on the grid (a side menu ...) stay above the rows.
         Protected Overrides Sub OnControlAdded(e As ControlEventArgs)
             MyBase.OnControlAdded(e)
-            If e.Control IsNot Grid AndAlso e.Control IsNot VBar AndAlso e.Control IsNot HBar AndAlso e.Control IsNot _navigator AndAlso
-               e.Control IsNot GroupPanel AndAlso e.Control IsNot Footer AndAlso e.Control IsNot FilterPanel Then e.Control.BringToFront()
+            If Not IsOwnPart(e.Control) Then e.Control.BringToFront()
         End Sub
 
         Friend ReadOnly Property IsInitializing As Boolean
