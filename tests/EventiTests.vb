@@ -147,6 +147,10 @@ Public Class EventiTests
         gr.Focus()
         Assert.Equal({"frmDemo@1@grRighe@KEYPRESS={ENTER}@TEXT="}, Richieste(Sub() Chiama(b.Frm, "OnKeyUp", New KeyEventArgs(Keys.Enter))))
         Assert.Same(gr, b.Frm.SOLNONEXFindControlFocused(b.Frm))
+        ' The grid's Enter leaves Salva's count of rows alone: the next row is the second.
+        Clic()
+        Dim dt = CType(CType(gr.DataSource, BindingSource).DataSource, DataTable)
+        Assert.Equal({"1", "2"}, dt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("cod"))))
     End Sub
 
     <Fact>

@@ -109,9 +109,10 @@ Partial Public Class ServerApplicativo
         If ev.Tipo = "KEYPRESS" Then
             ' Enter in a field: the server keeps its text and moves the focus to the next field. In
             ' a grid the focus goes on to the next cell, which the grid has done: it stays there
-            ' (@DOPO), and the client does not move it.
-            oConn.Valori(strForm & ev.Controllo) = ev.Valore
+            ' (@DOPO), and the client does not move it; the grid's value (Salva's count of rows)
+            ' is left as it is.
             If PartiLayout(ev.Form).Any(Function(p) p.Key = ev.Controllo AndAlso p.Value.StartsWith("CTRL=GRID;")) Then Return strForm & ev.Controllo & "|SETFOCUS=@DOPO"
+            oConn.Valori(strForm & ev.Controllo) = ev.Valore
             Return ProssimoCampo(ev)
         End If
         If ev.Tipo = "SHORTCUT" Then
