@@ -14,10 +14,9 @@ Public Class FileTests
     Private ReadOnly strRicevuti As String = Path.Combine(Path.GetTempPath(), "sytavan-ricevuti-" & Guid.NewGuid.ToString("N"))
     Private b As Banco
 
-    ''' <summary>The Demo session opened by a client that has kept no picture or sound yet.</summary>
+    ''' <summary>The Demo session opened by a client that has kept no picture yet.</summary>
     Private Sub ApriDemo()
         File.Delete(Path.Combine(Application.StartupPath, "logo" & cIMMAGINE_EXT))
-        File.Delete(Path.Combine(Application.StartupPath, "campanello.wav"))
         b = New Banco
         b.Server.CartellaRicevuti = strRicevuti
         b.Risposte.Enqueue("Sì")
@@ -100,6 +99,9 @@ Public Class FileTests
 
     <Fact>
     Public Sub TheSoundIsFetchedOnceAndKeptBesideTheProgram()
+        ' Deleted here, not in ApriDemo: under Mono the sound is read on a pool thread after Play
+        ' returns, and a later test's delete could come first.
+        File.Delete(Path.Combine(Application.StartupPath, "campanello.wav"))
         ApriDemo()
         Clic("cmdSuono")
         Assert.Equal(File.ReadAllBytes(FileServer("suono.wav")), File.ReadAllBytes(Path.Combine(Application.StartupPath, "campanello.wav")))
