@@ -92,7 +92,7 @@ Public Class FRM__MEMO
 
     Private Sub cmdOk_Click(e As System.Object, m As System.EventArgs) Handles cmdOk.Click
 
-        If ckHtml.Checked And edHtml.Visible And edHtml.Enabled Then
+        If ckHtml.Checked And edHtml.Visible Then
 
             ' HTML allows 500000 characters and plain text 250000, or the field's nMaxLen when it
             ' has one. Over the limit, the dialog stays open and bOk stays False.

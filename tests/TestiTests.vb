@@ -160,4 +160,18 @@ Public Class TestiTests
             Assert.Equal("A103", txt.Text)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub OkOnAReadOnlyHtmlNoteGivesTheNoteBack()
+        Dim strNota As String = "<html><body>Nota <b>importante</b></body></html>"
+        Using f As New FRM__MEMO
+            f.Init()
+            f.strIn = strNota
+            f.bReadOnly = True
+            f.Show()
+            f.cmdOk.PerformClick()
+            Assert.True(f.bOk)
+            Assert.Equal(strNota, f.strOut)
+        End Using
+    End Sub
 End Class
