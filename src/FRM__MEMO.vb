@@ -142,9 +142,9 @@ Public Class FRM__MEMO
         If bCancelCheck Then Exit Sub
 
         If ckHtml.Checked Then
-            ' CRLF is replaced before LF and CR alone, so each line break becomes one "<br>"
-            ' rather than two.
-            edHtml.HtmlText = edMemo.Text.Replace(vbCrLf, "<br>").Replace(vbLf, "<br>").Replace(vbCr, "<br>")
+            ' "&", "<" and ">" are encoded first, so the plain text stays text. CRLF is replaced
+            ' before LF and CR alone, so each line break becomes one "<br>" rather than two.
+            edHtml.HtmlText = edMemo.Text.Replace("&", "&amp;").Replace("<", "&lt;").Replace(">", "&gt;").Replace(vbCrLf, "<br>").Replace(vbLf, "<br>").Replace(vbCr, "<br>")
             edMemo.Visible = False
             edMemo.Dock = DockStyle.None
             edHtml.Dock = DockStyle.Fill
