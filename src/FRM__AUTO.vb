@@ -398,7 +398,7 @@ Public Class FRM__AUTO
                 If nStart > lNowPosMouseStY Then
                     If nStart - lNowPosMouseStY > 5 Then
                         If oScrollBarGen.Value < oScrollBarGen.Maximum Then
-                            If oScrollBarGen.Maximum < oScrollBarGen.Value + (nStart - lNowPosMouseStY) Then
+                            If oScrollBarGen.Maximum < oScrollBarGen.Value + CInt((nStart - lNowPosMouseStY) / 4) Then
                                 oScrollBarGen.Value = oScrollBarGen.Maximum
                             Else
                                 oScrollBarGen.Value = oScrollBarGen.Value + CInt((nStart - lNowPosMouseStY) / 4)
@@ -408,7 +408,7 @@ Public Class FRM__AUTO
                 Else
                     If lNowPosMouseStY - nStart > 5 Then
                         If oScrollBarGen.Value > 0 Then
-                            If oScrollBarGen.Value + (lNowPosMouseStY - nStart) < 0 Then
+                            If oScrollBarGen.Value - CInt((lNowPosMouseStY - nStart) / 4) < 0 Then
                                 oScrollBarGen.Value = 0
                             Else
                                 oScrollBarGen.Value = oScrollBarGen.Value - CInt((lNowPosMouseStY - nStart) / 4)
