@@ -188,7 +188,7 @@ Public Class FRM__AUTO
                     Else
                         If lSchermoWidthDx > lSchermoWidthSx Then
                             lWidthForm = lSchermoWidthDx
-                            lLeft = lCtrlLeft - lWidthForm
+                            lLeft = lCtrlLeft + lCtrlWidth
                         Else
                             lWidthForm = lSchermoWidthSx
                             lLeft = lCtrlLeft - lWidthForm
