@@ -361,8 +361,9 @@ Public Class FRM__AUTO
             Else
                 Me.Visible = False
                 ' For a grid parent the value is both typed into the cell and set directly, then
-                ' focus moves to the next column.
-                SendKeys.SendWait(strCurrValue)
+                ' focus moves to the next column. SendKeys' special characters are sent in braces,
+                ' as themselves.
+                SendKeys.SendWait(System.Text.RegularExpressions.Regex.Replace(strCurrValue, "[+^%~(){}[\]]", "{$0}"))
                 CType(oParent, ZALLAVEXGrid).oView.SetFocusedValue(strCurrValue)
                 CType(oParent, ZALLAVEXGrid).oView.SOLNONEXMoveNextColunn()
             End If
