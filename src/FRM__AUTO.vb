@@ -279,7 +279,9 @@ Public Class FRM__AUTO
             End With
 
         Catch ex As Exception
-
+            ' A failure (e.g. a filter the data view refuses) hides the popup rather than leaving
+            ' it half filled, as a list without matches does.
+            Nascondi()
         End Try
 
 
