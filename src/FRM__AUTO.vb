@@ -188,7 +188,7 @@ Public Class FRM__AUTO
                     Else
                         If lSchermoWidthDx > lSchermoWidthSx Then
                             lWidthForm = lSchermoWidthDx
-                            lLeft = lCtrlLeft - lWidthForm
+                            lLeft = lCtrlLeft + lCtrlWidth
                         Else
                             lWidthForm = lSchermoWidthSx
                             lLeft = lCtrlLeft - lWidthForm
@@ -279,7 +279,9 @@ Public Class FRM__AUTO
             End With
 
         Catch ex As Exception
-
+            ' A failure (e.g. a filter the data view refuses) hides the popup rather than leaving
+            ' it half filled, as a list without matches does.
+            Nascondi()
         End Try
 
 
@@ -361,8 +363,9 @@ Public Class FRM__AUTO
             Else
                 Me.Visible = False
                 ' For a grid parent the value is both typed into the cell and set directly, then
-                ' focus moves to the next column.
-                SendKeys.SendWait(strCurrValue)
+                ' focus moves to the next column. SendKeys' special characters are sent in braces,
+                ' as themselves.
+                SendKeys.SendWait(System.Text.RegularExpressions.Regex.Replace(strCurrValue, "[+^%~(){}[\]]", "{$0}"))
                 CType(oParent, ZALLAVEXGrid).oView.SetFocusedValue(strCurrValue)
                 CType(oParent, ZALLAVEXGrid).oView.SOLNONEXMoveNextColunn()
             End If
@@ -398,7 +401,7 @@ Public Class FRM__AUTO
                 If nStart > lNowPosMouseStY Then
                     If nStart - lNowPosMouseStY > 5 Then
                         If oScrollBarGen.Value < oScrollBarGen.Maximum Then
-                            If oScrollBarGen.Maximum < oScrollBarGen.Value + (nStart - lNowPosMouseStY) Then
+                            If oScrollBarGen.Maximum < oScrollBarGen.Value + CInt((nStart - lNowPosMouseStY) / 4) Then
                                 oScrollBarGen.Value = oScrollBarGen.Maximum
                             Else
                                 oScrollBarGen.Value = oScrollBarGen.Value + CInt((nStart - lNowPosMouseStY) / 4)
@@ -408,7 +411,7 @@ Public Class FRM__AUTO
                 Else
                     If lNowPosMouseStY - nStart > 5 Then
                         If oScrollBarGen.Value > 0 Then
-                            If oScrollBarGen.Value + (lNowPosMouseStY - nStart) < 0 Then
+                            If oScrollBarGen.Value - CInt((lNowPosMouseStY - nStart) / 4) < 0 Then
                                 oScrollBarGen.Value = 0
                             Else
                                 oScrollBarGen.Value = oScrollBarGen.Value - CInt((lNowPosMouseStY - nStart) / 4)
