@@ -277,7 +277,7 @@ Partial Public Class frmMain
     Public Sub SetLocation(oCtrl As Control, strValue As String)
         Dim nVScrollTop As Integer = 0
         Dim nHScrollTop As Integer = 0
-        If oCtrl.Parent.ToString() = "SytaVan.ZALLAVEXPanel" Then
+        If oCtrl.Parent.GetType().ToString() = "SytaVan.ZALLAVEXPanel" Then
             nVScrollTop = CType(oCtrl.Parent, ZALLAVEXPanel).VerticalScroll.Value
             ' The parent's scroll is zeroed while the position is set, so coordinates are measured
             ' from the content origin. It is restored afterwards.

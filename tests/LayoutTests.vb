@@ -115,4 +115,18 @@ Public Class LayoutTests
             Assert.Empty(b.Frm.liChilds.Items)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub ALocationFromTheServerIsTakenInTheContentOfTheScrolledPanel()
+        Using b As New Banco
+            b.Risposte.Enqueue("Sì")
+            b.Risposte.Enqueue("2")
+            b.Scegli(0)
+            Dim pn = Ctl(Of ZALLAVEXPanel)(b.Frm.pnChild, "pnRecapiti")
+            pn.AutoScrollPosition = New Point(0, 80)
+            b.Frm.ProcessServerMessage("frmClienti|2|lbEmail|LOCATION=10;20")
+            Assert.Equal(-80, pn.AutoScrollPosition.Y)
+            Assert.Equal(New Point(b.Frm.NN(20), b.Frm.NN(10) - 80), Ctl(Of ZALLAVEXLabel)(pn, "lbEmail").Location)
+        End Using
+    End Sub
 End Class
