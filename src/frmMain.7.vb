@@ -387,6 +387,7 @@ Partial Public Class frmMain
                         End If
                     End If
                 End If
+                Return True
             Else
                 ' A CONNETTI reply without the OK prefix is shown, cut to 10000 characters, and
                 ' then the process ends.

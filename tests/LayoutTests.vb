@@ -117,6 +117,16 @@ Public Class LayoutTests
     End Sub
 
     <Fact>
+    Public Sub ConnectingToASessionWhoseLayoutBuildsAnswersTrue()
+        Using b As New Banco
+            b.Risposte.Enqueue("No")
+            b.Scegli(0)
+            Assert.True(b.Frm.CONNETTI_A_SESSIONE(1))
+            Assert.Equal("frmDemo", b.Frm.pnChild.Controls.Cast(Of Control).Single.Name)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ALocationFromTheServerIsTakenInTheContentOfTheScrolledPanel()
         Using b As New Banco
             b.Risposte.Enqueue("Sì")
