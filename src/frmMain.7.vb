@@ -76,8 +76,9 @@ Partial Public Class frmMain
             ' session id so it can reattach the old session.
             sCmd = "CONCONNETTI " & sUtente & Chr(6) & sTitle & Chr(6) & strIdSessione
             sRis = InviaRicevi(sCmd)
-            ' Only a NOSESSION reply leads to a fresh CONNETTI on the same title. Any other reply
-            ' is shown as an error and the method returns False.
+            ' A reply with the "OK " + Chr(6) + Chr(6) prefix means the server reattached the old
+            ' session. A NOSESSION reply leads to a fresh CONNETTI on the same title. Any other
+            ' reply is shown as an error and the method returns False.
             If sRis = "NOSESSION" Then
                 sCmd = "CONNETTI " & sTitle
                 sRis = InviaRicevi(sCmd)
@@ -88,7 +89,7 @@ Partial Public Class frmMain
                     netStream = Nothing
                     Return False
                 End If
-            Else
+            ElseIf Not sRis.StartsWith("OK " + Chr(6) + Chr(6)) Then
                 MessageBox.Show(Me, "Impossibile ripristinare la connessione al server per il seguente motivo:" & vbCrLf & sRis, TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 netStream.Close()
                 netStream = Nothing

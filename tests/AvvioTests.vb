@@ -120,4 +120,20 @@ Public Class AvvioTests
             End Try
         End Using
     End Sub
+
+    <Fact>
+    Public Sub ALinkDroppedWhileTheServerKeepsTheSessionIsReattachedAndTheRequestSentAgain()
+        Using b As New Banco
+            b.Risposte.Enqueue("Sì")
+            b.Risposte.Enqueue("1")
+            b.Scegli(0)
+            Dim nDialoghi As Integer = b.Dialoghi.Count
+            Dim n As Integer = b.Server.Richieste.Count
+            b.Frm.server.Client.Shutdown(Net.Sockets.SocketShutdown.Both)
+            b.Frm.InviaRicevi("frmDemo|1|frmDemo|ACTIVATED")
+            Assert.Equal({"CONCONNETTI demo" & Chr(6) & "Demo" & Chr(6) & "1", "frmDemo|1|frmDemo|ACTIVATED"}, b.Server.Richieste.Skip(n))
+            Assert.Equal(nDialoghi, b.Dialoghi.Count)
+            Assert.NotNull(b.Frm.netStream)
+        End Using
+    End Sub
 End Class

@@ -26,6 +26,9 @@ Partial Public Class ServerApplicativo
     ' on to the next entry. The answers to the screens' events are registered by the other parts
     ' of this class (Registra* below), each in its own file.
     Private ReadOnly lstGestori As New List(Of KeyValuePair(Of String, Func(Of Connessione, String, String)))
+    ' The sessions opened, by user, Chr(6) and session name: a link that drops leaves its session
+    ' here, for CONCONNETTI to reattach.
+    Private ReadOnly dicSessioni As New Dictionary(Of String, Connessione)
     Private oListener As TcpListener
 
     ''' <summary>What the server knows of one client connection.</summary>
@@ -52,7 +55,7 @@ Partial Public Class ServerApplicativo
         lstGestori.Add(Gestore("SESELENCO", AddressOf ElencoSessioni))
         lstGestori.Add(Gestore("CONNETTI ", AddressOf ConnettiSessione))
         lstGestori.Add(Gestore("LAYOUT? ", AddressOf Layout))
-        lstGestori.Add(Gestore("CONCONNETTI ", Function(c, r) "NOSESSION"))
+        lstGestori.Add(Gestore("CONCONNETTI ", AddressOf Riattacca))
         lstGestori.Add(Gestore("CONDISCONNETTI", AddressOf Disconnetti))
         RegistraEventi()
         RegistraTesti()
@@ -227,7 +230,25 @@ Partial Public Class ServerApplicativo
         Dim n As Integer = TrovaSessione(strRichiesta.Substring(9))
         If n = 0 Then Return "Sessione " & strRichiesta.Substring(9).Trim & " inesistente."
         oConn.Sessione = n
+        SyncLock dicSessioni
+            dicSessioni(oConn.Utente & Chr(6) & Path.GetFileNameWithoutExtension(Sessioni()(n - 1))) = oConn
+        End SyncLock
         Return OK6 & Path.GetFileNameWithoutExtension(Sessioni()(n - 1)) & Chr(6)
+    End Function
+
+    ''' <summary>"CONCONNETTI user Chr(6) session name Chr(6) login id": the session that user
+    ''' opened, taken over by this link (OK6, the name and Chr(6)), or NOSESSION.</summary>
+    Private Function Riattacca(oConn As Connessione, strRichiesta As String) As String
+        Dim parti As String() = strRichiesta.Substring(12).Split(Chr(6))
+        Dim oVecchia As Connessione = Nothing
+        SyncLock dicSessioni
+            If parti.Length < 2 OrElse Not dicSessioni.TryGetValue(parti(0) & Chr(6) & parti(1), oVecchia) Then Return "NOSESSION"
+            dicSessioni(parti(0) & Chr(6) & parti(1)) = oConn
+        End SyncLock
+        oConn.Utente = oVecchia.Utente
+        oConn.Sessione = oVecchia.Sessione
+        oConn.Valori = oVecchia.Valori
+        Return OK6 & parti(1) & Chr(6)
     End Function
 
     ''' <summary>
