@@ -14,8 +14,7 @@ Partial Public Class frmMain
   Private oWebListener As System.Net.HttpListener
 
   Private Sub frmMain_Shown(ByVal e As Object, ByVal m As EventArgs) Handles Me.Shown
-    ' Every exception is swallowed here, so any failure silently skips all the remaining start-up
-    ' steps.
+    ' Any failure skips all the remaining start-up steps and is shown to the user.
     Try
 
       cmdDisconnetti.Visible = False
@@ -301,6 +300,7 @@ Partial Public Class frmMain
       CreaDtEdit()
 
     Catch ex As Exception
+      MessageBox.Show(Me, ex.ToString, TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Warning)
     End Try
 
   End Sub
@@ -385,7 +385,9 @@ Partial Public Class frmMain
       Dim nItems As Integer
       nItems = GetMenuItemCount(hmenu)
 
-      ' Flag 1024 (MF_BYPOSITION) puts the item at the top of the system menu with id 1001.
+      ' Flag 1024 (MF_BYPOSITION) puts the item at the top of the system menu with id 1001. The
+      ' item of an earlier activation is removed first (flag 0, MF_BYCOMMAND), so it is there once.
+      RemoveMenu(hmenu, 1001, 0)
       InsertMenu(hmenu, 0, 1024, 1001, "Informazioni &Versione")
 
       If sParametri.Trim() <> "" Then

@@ -67,4 +67,19 @@ Public Class StartTests
         Assert.Equal("Demo,127.0.0.1:8085,demo,secret,APP1 APP2,True", strCampi)
         frm2.Dispose()
     End Sub
+
+    <Fact>
+    Public Sub AStartStepThatFailsIsToldToTheUser()
+        ' A file where the program keeps its screenshots: their folder cannot be made.
+        Dim strCartella As String = Path.Combine(Application.StartupPath, "ScreenShot")
+        If Directory.Exists(strCartella) Then Directory.Delete(strCartella, True)
+        File.WriteAllText(strCartella, "")
+        Try
+            Using b As New Banco
+                Assert.Contains("ScreenShot", b.Dialoghi.Single)
+            End Using
+        Finally
+            File.Delete(strCartella)
+        End Try
+    End Sub
 End Class
