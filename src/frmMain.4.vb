@@ -406,10 +406,10 @@ Partial Public Class frmMain
                     End If
                 End If
 
-                ' Grids get Enter only when X56rQc5Jen, with its dots removed, converts to at
-                ' least 2015.3. Tree columns in an editable view are skipped.
+                ' Grids get Enter only when the version X56rQc5Jen (year.release.build.revision)
+                ' is at least 2015.3. Tree columns in an editable view are skipped.
                 If TypeOf (ctrlEN) Is ZALLAVEXGrid AndAlso
-                   CDbl(Me.X56rQc5Jen.Replace(".", "")) >= 2015.3 Then
+                   New Version(Me.X56rQc5Jen) >= New Version(2015, 3) Then
                     Dim vistaGrid As ZALLAVEXGridView = CType(CType(ctrlEN, ZALLAVEXGrid).DefaultView, ZALLAVEXGridView)
                     Dim colonnaGrid As ZALLAVEXGridColumn = CType(vistaGrid.FocusedColumn, ZALLAVEXGridColumn)
                     If ctrlEN.Enabled And ctrlEN.Visible AndAlso
@@ -570,7 +570,7 @@ Partial Public Class frmMain
                     ' A printer whose settings throw is skipped. Paper source lines already
                     ' appended for it stay in the text.
                     Try
-                        s = s & "Nome Stampante : " & defaultPrintersSetting.PrinterName & " Default:" & IIf(defaultPrintersSetting.IsDefaultPrinter, "SI", "NO").ToString & " Nr copie pred.: " + defaultPrintersSetting.Copies.ToString & " Duplex:" & CInt(defaultPrintersSetting.Duplex).ToString & " Formato: " & defaultPrintersSetting.DefaultPageSettings.PaperSize.RawKind.ToString & " Fonte: " & defaultPrintersSetting.DefaultPageSettings.PaperSource.RawKind.ToString & " Fonte Carica: " & IIf(defaultPrintersSetting.DefaultPageSettings.Landscape, "Orizzontale", "Verticale").ToString & vbCrLf & " Colore: " & IIf(defaultPrintersSetting.DefaultPageSettings.Color, "Orizzontale", "Verticale").ToString & vbCrLf
+                        s = s & "Nome Stampante : " & defaultPrintersSetting.PrinterName & " Default:" & IIf(defaultPrintersSetting.IsDefaultPrinter, "SI", "NO").ToString & " Nr copie pred.: " + defaultPrintersSetting.Copies.ToString & " Duplex:" & CInt(defaultPrintersSetting.Duplex).ToString & " Formato: " & defaultPrintersSetting.DefaultPageSettings.PaperSize.RawKind.ToString & " Fonte: " & defaultPrintersSetting.DefaultPageSettings.PaperSource.RawKind.ToString & " Fonte Carica: " & IIf(defaultPrintersSetting.DefaultPageSettings.Landscape, "Orizzontale", "Verticale").ToString & vbCrLf & " Colore: " & IIf(defaultPrintersSetting.DefaultPageSettings.Color, "SI", "NO").ToString & vbCrLf
 
                         For x As Integer = 0 To defaultPrintersSetting.PaperSources.Count - 1
                             s = s & defaultPrintersSetting.PaperSources(x).RawKind & " " & defaultPrintersSetting.PaperSources(x).SourceName & vbCrLf
