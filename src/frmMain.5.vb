@@ -401,7 +401,7 @@ Partial Public Class frmMain
                 ctrlStart.Controls(i).GetType.ToString.IndexOf("NavbarControl") = -1 And
                 ctrlStart.Controls(i).GetType.ToString.IndexOf("TreeList") = -1 And
                 ctrlStart.Controls(i).GetType.ToString.IndexOf("WindowsForms") = -1 And
-                ctrlStart.Controls(i).GetType.ToString.IndexOf("GridMultiSelectInternalContainer") >= -1 Then
+                ctrlStart.Controls(i).GetType.ToString.IndexOf("GridMultiSelectInternalContainer") = -1 Then
                 ctrlTrovato = SOLNONEXFindControlFocused(ctrlStart.Controls(i))
                 If ctrlTrovato Is Nothing = False Then Return ctrlTrovato
             End If

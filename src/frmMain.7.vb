@@ -194,7 +194,7 @@ Partial Public Class frmMain
             sw.Close()
             sw.Dispose()
             sw = Nothing
-
+            Return True
 
         Catch ex As Exception
         End Try
@@ -267,7 +267,7 @@ Partial Public Class frmMain
             End If
             Return True
         Catch ex As Exception
-
+            MessageBox.Show(Me, ex.ToString, TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         Finally
             bInDisconnessione = False
         End Try

@@ -138,7 +138,10 @@ Partial Public Class frmMain
             Next
 
             memoryStream = New System.IO.MemoryStream(byteImg)
-            i = Image.FromStream(memoryStream)
+            ' A copy, since an image read from a stream needs that stream, closed below.
+            Using imgLetta As Drawing.Image = Image.FromStream(memoryStream)
+                i = New Bitmap(imgLetta)
+            End Using
             memoryStream.Close()
             memoryStream.Dispose()
             memoryStream = Nothing
@@ -156,6 +159,7 @@ Partial Public Class frmMain
         ' Copying into a Bitmap lets any Image be saved as PNG.
         Dim bm As New Bitmap(img)
         bm.Save(memoryStream, System.Drawing.Imaging.ImageFormat.Png)
+        bm.Dispose()
         Dim a As Byte() = memoryStream.ToArray()
         memoryStream.Close()
         memoryStream.Dispose()

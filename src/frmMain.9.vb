@@ -731,6 +731,7 @@ Partial Public Class frmMain
                         If valore.Trim <> "" Then
                             Dim oToolTip As New ToolTip
                             oToolTip.SetToolTip(oCtl, valore)
+                            AddHandler oCtl.Disposed, Sub() oToolTip.Dispose()
                         End If
                     Case "NTSD"
                         'impostazione della scorciatoia da tastiera
