@@ -76,8 +76,9 @@ Partial Public Class frmMain
             ' session id so it can reattach the old session.
             sCmd = "CONCONNETTI " & sUtente & Chr(6) & sTitle & Chr(6) & strIdSessione
             sRis = InviaRicevi(sCmd)
-            ' Only a NOSESSION reply leads to a fresh CONNETTI on the same title. Any other reply
-            ' is shown as an error and the method returns False.
+            ' A reply with the "OK " + Chr(6) + Chr(6) prefix means the server reattached the old
+            ' session. A NOSESSION reply leads to a fresh CONNETTI on the same title. Any other
+            ' reply is shown as an error and the method returns False.
             If sRis = "NOSESSION" Then
                 sCmd = "CONNETTI " & sTitle
                 sRis = InviaRicevi(sCmd)
@@ -88,7 +89,7 @@ Partial Public Class frmMain
                     netStream = Nothing
                     Return False
                 End If
-            Else
+            ElseIf Not sRis.StartsWith("OK " + Chr(6) + Chr(6)) Then
                 MessageBox.Show(Me, "Impossibile ripristinare la connessione al server per il seguente motivo:" & vbCrLf & sRis, TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 netStream.Close()
                 netStream = Nothing
@@ -193,7 +194,7 @@ Partial Public Class frmMain
             sw.Close()
             sw.Dispose()
             sw = Nothing
-
+            Return True
 
         Catch ex As Exception
         End Try
@@ -266,7 +267,7 @@ Partial Public Class frmMain
             End If
             Return True
         Catch ex As Exception
-
+            MessageBox.Show(Me, ex.ToString, TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         Finally
             bInDisconnessione = False
         End Try
@@ -387,6 +388,7 @@ Partial Public Class frmMain
                         End If
                     End If
                 End If
+                Return True
             Else
                 ' A CONNETTI reply without the OK prefix is shown, cut to 10000 characters, and
                 ' then the process ends.
