@@ -384,65 +384,70 @@ Partial Public Class frmMain
         ' Set for the whole round trip so that a nested call, from reply processing or editor
         ' events, returns at once.
         Me.cUPsHc25mt = True
+        ' Cleared in Finally also when the round trip, the reply or the editor update throws, so
+        ' that later new rows are still announced.
+        Try
 
-        ' The focused column is remembered before the server round trip so it can be restored if
-        ' the reply moves focus.
-        oCurrentColumn = CType(CType(oGrid.oView, DevExpress.XtraGrid.Views.Base.ColumnView).FocusedColumn, ZALLAVEXGridColumn)
+            ' The focused column is remembered before the server round trip so it can be restored if
+            ' the reply moves focus.
+            oCurrentColumn = CType(CType(oGrid.oView, DevExpress.XtraGrid.Views.Base.ColumnView).FocusedColumn, ZALLAVEXGridColumn)
 
-        strCmd = CType(FindFormFromControl(oGrid).Name & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & FindFormFromControl(oGrid).nIstanceID.ToString() & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & CType(oGrid.Name, String) & SOLNONEXCore.mdl_Language.TranslateMSG(29052), String)
+            strCmd = CType(FindFormFromControl(oGrid).Name & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & FindFormFromControl(oGrid).nIstanceID.ToString() & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & CType(oGrid.Name, String) & SOLNONEXCore.mdl_Language.TranslateMSG(29052), String)
 
-        '*** Invio MESSAGGIO
-        strRisposta = InviaRicevi(strCmd)
-        '*** Verifica la risposta ricevuta
-        ProcessServerMessage(strRisposta)
+            '*** Invio MESSAGGIO
+            strRisposta = InviaRicevi(strCmd)
+            '*** Verifica la risposta ricevuta
+            ProcessServerMessage(strRisposta)
 
-        ' Calls from code stop once the server knows. Only a call from an editor reopens it and
-        ' replays the typed input.
-        If e Is Nothing Then
-            Me.cUPsHc25mt = False
-            Exit Sub
-        End If
+            ' Calls from code stop once the server knows. Only a call from an editor reopens it and
+            ' replays the typed input.
+            If e Is Nothing Then
+                Me.cUPsHc25mt = False
+                Exit Sub
+            End If
 
-        oGrid.oView.VisualizzaEditor(SOLNONEXCore.mdl_Language.TranslateMSG(9358))
+            oGrid.oView.VisualizzaEditor(SOLNONEXCore.mdl_Language.TranslateMSG(9358))
 
-        If CType(oGrid.oView, DevExpress.XtraGrid.Views.Base.ColumnView).ActiveEditor IsNot Nothing Then
+            If CType(oGrid.oView, DevExpress.XtraGrid.Views.Base.ColumnView).ActiveEditor IsNot Nothing Then
 
-            If CType(oGrid.oView, DevExpress.XtraGrid.Views.Base.ColumnView).ActiveEditor.GetType().ToString() = SOLNONEXCore.mdl_Language.TranslateMSG(3126) Then
+                If CType(oGrid.oView, DevExpress.XtraGrid.Views.Base.ColumnView).ActiveEditor.GetType().ToString() = SOLNONEXCore.mdl_Language.TranslateMSG(3126) Then
 
-                If oCurrentColumn IsNot Nothing Then
-                    If CType(oGrid.oView, DevExpress.XtraGrid.Views.Base.ColumnView).FocusedColumn.Name <> oCurrentColumn.Name Then
-                        'Brutto Fisso Errore "Ripristina Valori Lavoro Precedenti (GUI Browser)"
-                        CType(oGrid.oView, DevExpress.XtraGrid.Views.Base.ColumnView).FocusedColumn = oCurrentColumn
-                        oGrid.oView.VisualizzaEditor(SOLNONEXCore.mdl_Language.TranslateMSG(9358))
+                    If oCurrentColumn IsNot Nothing Then
+                        If CType(oGrid.oView, DevExpress.XtraGrid.Views.Base.ColumnView).FocusedColumn.Name <> oCurrentColumn.Name Then
+                            'Brutto Fisso Errore "Ripristina Valori Lavoro Precedenti (GUI Browser)"
+                            CType(oGrid.oView, DevExpress.XtraGrid.Views.Base.ColumnView).FocusedColumn = oCurrentColumn
+                            oGrid.oView.VisualizzaEditor(SOLNONEXCore.mdl_Language.TranslateMSG(9358))
 
+                        End If
                     End If
+
+                    ' e.NewValue must not be Nothing. The typed text goes into the editor with the
+                    ' caret at the end so typing continues, and strKeyDown starts from it with barcode
+                    ' reading off.
+                    CType(CType(oGrid.oView, DevExpress.XtraGrid.Views.Base.ColumnView).ActiveEditor, DevExpress.XtraEditors.ButtonEdit).Text = e.NewValue.ToString()
+                    CType(CType(oGrid.oView, DevExpress.XtraGrid.Views.Base.ColumnView).ActiveEditor, DevExpress.XtraEditors.ButtonEdit).SelectionStart = CType(CType(oGrid.oView, DevExpress.XtraGrid.Views.Base.ColumnView).ActiveEditor, DevExpress.XtraEditors.TextEdit).Text.Length
+
+                    strKeyDown = e.NewValue.ToString() & SOLNONEXCore.mdl_Language.TranslateMSG(14874)
+                    bInReadBarcode = False
+
+                ElseIf CType(oGrid.oView, DevExpress.XtraGrid.Views.Base.ColumnView).ActiveEditor.GetType().ToString() = SOLNONEXCore.mdl_Language.TranslateMSG(29080) Then 'CheckEdit
+
+                    ' The box is checked only when the new value equals that message text; anything
+                    ' else unchecks it.
+                    CType(CType(oGrid.oView, DevExpress.XtraGrid.Views.Base.ColumnView).ActiveEditor, DevExpress.XtraEditors.CheckEdit).Checked = IIf(e.NewValue.ToString() = SOLNONEXCore.mdl_Language.TranslateMSG(6330), True, False)
+
+                ElseIf CType(oGrid.oView, DevExpress.XtraGrid.Views.Base.ColumnView).ActiveEditor.GetType().ToString() = SOLNONEXCore.mdl_Language.TranslateMSG(8726) Then 'MemoEdit
+
+                    CType(CType(oGrid.oView, DevExpress.XtraGrid.Views.Base.ColumnView).ActiveEditor, DevExpress.XtraEditors.MemoEdit).Text = e.NewValue.ToString()
+                    CType(CType(oGrid.oView, DevExpress.XtraGrid.Views.Base.ColumnView).ActiveEditor, DevExpress.XtraEditors.MemoEdit).SelectionStart = CType(CType(oGrid.oView, DevExpress.XtraGrid.Views.Base.ColumnView).ActiveEditor, DevExpress.XtraEditors.MemoEdit).Text.Length
+
                 End If
-
-                ' e.NewValue must not be Nothing. The typed text goes into the editor with the
-                ' caret at the end so typing continues, and strKeyDown starts from it with barcode
-                ' reading off.
-                CType(CType(oGrid.oView, DevExpress.XtraGrid.Views.Base.ColumnView).ActiveEditor, DevExpress.XtraEditors.ButtonEdit).Text = e.NewValue.ToString()
-                CType(CType(oGrid.oView, DevExpress.XtraGrid.Views.Base.ColumnView).ActiveEditor, DevExpress.XtraEditors.ButtonEdit).SelectionStart = CType(CType(oGrid.oView, DevExpress.XtraGrid.Views.Base.ColumnView).ActiveEditor, DevExpress.XtraEditors.TextEdit).Text.Length
-
-                strKeyDown = e.NewValue.ToString() & SOLNONEXCore.mdl_Language.TranslateMSG(14874)
-                bInReadBarcode = False
-
-            ElseIf CType(oGrid.oView, DevExpress.XtraGrid.Views.Base.ColumnView).ActiveEditor.GetType().ToString() = SOLNONEXCore.mdl_Language.TranslateMSG(29080) Then 'CheckEdit
-
-                ' The box is checked only when the new value equals that message text; anything
-                ' else unchecks it.
-                CType(CType(oGrid.oView, DevExpress.XtraGrid.Views.Base.ColumnView).ActiveEditor, DevExpress.XtraEditors.CheckEdit).Checked = IIf(e.NewValue.ToString() = SOLNONEXCore.mdl_Language.TranslateMSG(6330), True, False)
-
-            ElseIf CType(oGrid.oView, DevExpress.XtraGrid.Views.Base.ColumnView).ActiveEditor.GetType().ToString() = SOLNONEXCore.mdl_Language.TranslateMSG(8726) Then 'MemoEdit
-
-                CType(CType(oGrid.oView, DevExpress.XtraGrid.Views.Base.ColumnView).ActiveEditor, DevExpress.XtraEditors.MemoEdit).Text = e.NewValue.ToString()
-                CType(CType(oGrid.oView, DevExpress.XtraGrid.Views.Base.ColumnView).ActiveEditor, DevExpress.XtraEditors.MemoEdit).SelectionStart = CType(CType(oGrid.oView, DevExpress.XtraGrid.Views.Base.ColumnView).ActiveEditor, DevExpress.XtraEditors.MemoEdit).Text.Length
 
             End If
 
-        End If
-
-        Me.cUPsHc25mt = False
+        Finally
+            Me.cUPsHc25mt = False
+        End Try
 
     End Sub
 

@@ -184,4 +184,27 @@ Public Class EventiTests
         Assert.Equal({"frmProva@7@lbVai@CLICK5@5"}, lst)
         Assert.True(b.Frm.pnChild.Controls(0).Controls("FOCUSINTERNO").Focused)
     End Sub
+
+    <Fact>
+    Public Sub TheNewRowIsSentAgainAfterItsRoundTripFailedAndTheUserLoggedInAgain()
+        ' The server stops: the new row's round trip fails, and so does the reconnection.
+        Dim nPorta As Integer = b.Server.Porta
+        b.Server.Ferma()
+        Assert.ThrowsAny(Of IO.IOException)(Sub() b.Frm.CTRL_ColAttivaNuovaRiga(Ctl(Of ZALLAVEXGrid)("grRighe"), Nothing))
+        Dim oNuovo As New ServerApplicativo(IO.Path.Combine(Application.StartupPath, "layouts"), {"demo:secret"}, IO.TextWriter.Null)
+        oNuovo.Avvia(nPorta)
+        ' It is back: the user disconnects, logs in again and starts a new row.
+        Try
+            Chiama(b.Frm, "cmdDisconnetti_Click", b.Frm.cmdDisconnetti, EventArgs.Empty)
+            b.Risposte.Enqueue("Sì")
+            b.Risposte.Enqueue("1")
+            b.Scegli(0)
+            Dim gr = CType(b.Frm.pnChild.Controls(0).Controls.Find("grRighe", True).Single, ZALLAVEXGrid)
+            Dim n As Integer = oNuovo.Richieste.Count
+            b.Frm.CTRL_ColAttivaNuovaRiga(gr, Nothing)
+            Assert.Equal({"frmDemo" & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & "1" & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & "grRighe" & SOLNONEXCore.mdl_Language.TranslateMSG(29052)}, oNuovo.Richieste.Skip(n))
+        Finally
+            oNuovo.Ferma()
+        End Try
+    End Sub
 End Class
