@@ -172,13 +172,14 @@ Partial Public Class frmMain
                             End If
                             AggiustaFormatCella(grGrid, values(1).Substring(0, nRiga), val)
 
-                            ' If the user is on this cell, the open editor is discarded rather
-                            ' than left over the new value.
+                            ' If the user is on this cell, the open editor is closed without
+                            ' storing its text rather than left over the new value. It is not
+                            ' disposed: the view keeps it for the column's next edit.
                             If grGrid.DefaultView.FocusedRowHandle = CInt(values(0).Substring(11)) AndAlso
                                     grGrid.DefaultView.FocusedColumn IsNot Nothing AndAlso
                                     grGrid.DefaultView.FocusedColumn.Name = values(1).Substring(0, nRiga) Then
                                 If grGrid.DefaultView.ActiveEditor IsNot Nothing Then
-                                    grGrid.DefaultView.ActiveEditor.Dispose()
+                                    grGrid.DefaultView.HideEditor()
                                 End If
                             End If
                         End If

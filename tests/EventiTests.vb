@@ -207,4 +207,18 @@ Public Class EventiTests
             oNuovo.Ferma()
         End Try
     End Sub
+
+    <Fact>
+    Public Sub ACellTheServerUpdatesWhileTheUserEditsItTakesTheNewValueAndTheKeyboardStaysInTheGrid()
+        Scrivi("Anna Verdi")
+        Clic()
+        Dim gr = Ctl(Of ZALLAVEXGrid)("grRighe")
+        gr.Focus()
+        gr.oView.FocusedColumn = gr.oView.Columns("descr")
+        gr.oView.VisualizzaEditor("")
+        gr.oView.ActiveEditor.Text = "Anna"
+        b.Frm.ProcessServerMessage("frmDemo|1|grRighe|" & ConstSession.BreakNotifyKey & "00009#CELL00009:0|descr:BIANCHI")
+        Assert.Equal("BIANCHI", CStr(gr.oView.GetRowCellValue(0, "descr")))
+        Assert.True(gr.ContainsFocus)
+    End Sub
 End Class

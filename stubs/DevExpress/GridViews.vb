@@ -1240,7 +1240,7 @@ Namespace DevExpress.XtraGrid.Views.Base
         End Sub
 
         ''' <summary>Closes the editor without storing its value.</summary>
-        Friend Sub HideEditor()
+        Public Sub HideEditor()
             CloseEditorCore(False)
         End Sub
 
