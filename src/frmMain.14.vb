@@ -299,7 +299,7 @@ Partial Public Class frmMain
                 If strFileName.Trim = "" Then
 
                 Else
-                    DownloadChunkFileToDB(sender, strFile, strFileName)
+                    DownloadChunkFileToDB(sender, strFile, strFileName, nMaxMbSize)
                 End If
             End If
 
@@ -389,10 +389,10 @@ NextFile:
             If SKCodeList.Count > 0 Then
                 Dim strNextFile As String = SKCodeList(0)
                 SKCodeList.RemoveAt(0)
-                ' Queued files are checked against a fixed 10 MB limit, not the caller's
-                ' nMaxMbSize. Each run of skipped files nests one more call deep.
-                Dim strNextFileName As String = CopyFile(FORM, strNextFile, Directory, 10)
-                If strNextFileName.Trim <> "" Then DownloadChunkFileToDB(FORM, strNextFile, strNextFileName)
+                ' Queued files are checked against the same nMaxMbSize. Each run of skipped
+                ' files nests one more call deep.
+                Dim strNextFileName As String = CopyFile(FORM, strNextFile, Directory, nMaxMbSize)
+                If strNextFileName.Trim <> "" Then DownloadChunkFileToDB(FORM, strNextFile, strNextFileName, nMaxMbSize)
             Else
                 strRequest = FORM.Name & NTSCLNMask.varSep & FORM.nIstanceID.ToString & NTSCLNVariable.varModule_GrpBox_Operations
                 strResult = InviaRicevi(strRequest)

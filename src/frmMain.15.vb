@@ -16,7 +16,7 @@ Partial Public Class frmMain
 #End Region
 
 #Region "Connessione al server"
-    Private Function DownloadChunkFileToDB(ByVal otility As NTSUIFORM, ByVal m As String, ByVal o As String) As Boolean
+    Private Function DownloadChunkFileToDB(ByVal otility As NTSUIFORM, ByVal m As String, ByVal o As String, Optional ByVal nMaxMbSize As Integer = 10) As Boolean
         Dim fs As FileStream = Nothing
         Dim lb_ As System.Windows.Forms.Label = Nothing
         Dim sCollapseWarning As String = ""
@@ -61,9 +61,9 @@ Partial Public Class frmMain
                 Dim strOutDir As String = o.Substring(0, Math.Max(o.LastIndexOf(NTSCLNMask.varSep), 0))
                 strfileDB = SKCodeList(0)
                 SKCodeList.RemoveAt(0)
-                Dim strfilDir As String = CopyFile(otility, strfileDB, strOutDir, 10)
+                Dim strfilDir As String = CopyFile(otility, strfileDB, strOutDir, nMaxMbSize)
                 If strfilDir.Trim <> "" Then
-                    DownloadChunkFileToDB(otility, strfileDB, strfilDir)
+                    DownloadChunkFileToDB(otility, strfileDB, strfilDir, nMaxMbSize)
                 End If
             Else
                 Dim aMess = otility.Name & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(3328) & otility.nIstanceID.ToString & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(23476)

@@ -147,4 +147,41 @@ Public Class FileTests
         Assert.Equal("frmMenu|1|UPLOADDIR", b.Server.Richieste.Last)
         File.Delete(strFile)
     End Sub
+
+    ''' <summary>Three files chosen with a limit of 30 MB: the first, over it, is skipped; the
+    ''' queued ones, of 10.5 MB, are asked for (over 5 MB) and sent, each against that limit.</summary>
+    <Fact>
+    Public Sub QueuedFilesAreCheckedAgainstTheCallersLimit()
+        ApriDemo()
+        Clic("cmdInvia")
+        Dim strFile As String() = {"sytavan-coda-0.bin", "sytavan-coda-1.bin", "sytavan-coda-2.bin"}.Select(Function(s) Path.Combine(Path.GetTempPath(), s)).ToArray
+        For i As Integer = 0 To 2
+            Using fs As New FileStream(strFile(i), FileMode.Create)
+                fs.SetLength(If(i = 0, 35000000, 10500000))
+            End Using
+        Next
+        Try
+            ' As UploadFile has them from its dialog: the others queued, the first given to
+            ' CopyFile with the caller's limit (OK, then Yes to each long upload).
+            Dim lstCoda = CType(Campo(b.Frm, "SKCodeList"), List(Of String))
+            lstCoda.Clear()
+            lstCoda.AddRange(strFile.Skip(1))
+            b.Risposte.Enqueue("OK")
+            b.Risposte.Enqueue("Sì")
+            b.Risposte.Enqueue("Sì")
+            Chiama(b.Frm, "CopyFile", b.Frm.pnChild.Controls(0), strFile(0), "Documenti", 30)
+            Dim lst = b.Dialoghi.Skip(2).ToList
+            Assert.Equal(3, lst.Count)
+            Assert.Equal("MSG:" & NTSCLNMessage.Msg_Step1MsgMaxSize & vbNewLine & strFile(0) & vbNewLine & NTSCLNMessage.Msg_Step2MsgMaxSize & "30" & NTSCLNMessage.Msg_Step3MsgMaxSize, lst(0))
+            Assert.StartsWith("MSG:" & NTSCLNMessage.Msg_StepLongUpload & vbNewLine & strFile(1) & vbNewLine, lst(1))
+            Assert.StartsWith("MSG:" & NTSCLNMessage.Msg_StepLongUpload & vbNewLine & strFile(2) & vbNewLine, lst(2))
+            For i As Integer = 1 To 2
+                Assert.Equal(10500000, New FileInfo(Path.Combine(strRicevuti, "Documenti", Path.GetFileName(strFile(i)))).Length)
+            Next
+        Finally
+            For Each s In strFile
+                File.Delete(s)
+            Next
+        End Try
+    End Sub
 End Class
