@@ -54,6 +54,8 @@ Partial Public Class frmMain
             cmdLocalFile.Width = liChilds.Width
             cmdLocalFile.Left = liChilds.Left
 
+            ' cmdConn, hidden from the start, stays hidden.
+            cmdConfig.Visible = True
             cbProfili.Visible = True
             ckReset.Visible = True
             cmdDisconnetti.Visible = True

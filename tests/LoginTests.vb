@@ -125,6 +125,12 @@ Public Class LoginTests
             Assert.Null(b.Frm.netStream)
             Assert.True(Banco.Visibile(b.Frm.pnLogin))
             Assert.Equal("Disconnesso dal Server", b.Frm.lbStato.Text)
+            ' The left bar's button (still there) first shows the whole bar, then collapses it
+            ' and expands it again: the login panel keeps its Config Personale button.
+            For i As Integer = 1 To 3
+                Chiama(b.Frm, "cmdBarLogin_Click", b.Frm.cmdBarLogin, EventArgs.Empty)
+            Next
+            Assert.True(Banco.Visibile(b.Frm.cmdConfig))
         End Using
     End Sub
 
