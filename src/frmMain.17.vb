@@ -489,9 +489,9 @@ Partial Public Class frmMain
         If objButtonEdit.ContainsFocus = False Then Exit Sub
 
         If (CType(e.KeyCode, System.Windows.Forms.Keys) = System.Windows.Forms.Keys.Down) And (e.Alt = False) And (e.Control = False) And (e.Shift = False) Then
-            ' frmAuto of the owning frmMain must exist. Plain Down and Up move the autocomplete
-            ' selection instead of the grid row.
-            If CType(CType(objButtonEdit.Parent, ZALLAVEXGrid).FindForm(), frmMain).frmAuto.Visible = True Then
+            ' While the owning frmMain's frmAuto exists and is shown, plain Down and Up move the
+            ' autocomplete selection instead of the grid row.
+            If CType(CType(objButtonEdit.Parent, ZALLAVEXGrid).FindForm(), frmMain).frmAuto IsNot Nothing AndAlso CType(CType(objButtonEdit.Parent, ZALLAVEXGrid).FindForm(), frmMain).frmAuto.Visible = True Then
                 CType(CType(objButtonEdit.Parent, ZALLAVEXGrid).FindForm(), frmMain).AutocompletaSpostaGiu()
                 e.Handled = True
                 Me.zZasyTYOub = True
@@ -500,7 +500,7 @@ Partial Public Class frmMain
         End If
 
         If (CType(e.KeyCode, System.Windows.Forms.Keys) = System.Windows.Forms.Keys.Up) And (e.Alt = False) And (e.Control = False) And (e.Shift = False) Then
-            If CType(CType(objButtonEdit.Parent, ZALLAVEXGrid).FindForm(), frmMain).frmAuto.Visible = True Then
+            If CType(CType(objButtonEdit.Parent, ZALLAVEXGrid).FindForm(), frmMain).frmAuto IsNot Nothing AndAlso CType(CType(objButtonEdit.Parent, ZALLAVEXGrid).FindForm(), frmMain).frmAuto.Visible = True Then
                 CType(CType(objButtonEdit.Parent, ZALLAVEXGrid).FindForm(), frmMain).AutocompletaSpostaSu()
                 e.Handled = True
                 Me.zZasyTYOub = True
@@ -509,7 +509,7 @@ Partial Public Class frmMain
         End If
 
         If (CType(e.KeyCode, System.Windows.Forms.Keys) = System.Windows.Forms.Keys.Enter) And (e.Alt = False) And (e.Control = False) And (e.Shift = False) Then
-            If CType(CType(objButtonEdit.Parent, ZALLAVEXGrid).FindForm(), frmMain).frmAuto.Visible = True Then
+            If CType(CType(objButtonEdit.Parent, ZALLAVEXGrid).FindForm(), frmMain).frmAuto IsNot Nothing AndAlso CType(CType(objButtonEdit.Parent, ZALLAVEXGrid).FindForm(), frmMain).frmAuto.Visible = True Then
                 Try
                     ' If the autocomplete has no current value, the error is ignored and the typed
                     ' text stays.
