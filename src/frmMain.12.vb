@@ -232,6 +232,7 @@ Partial Public Class frmMain
                                             ' is img itself and not a scaled copy, img is marked
                                             ' too.
                                             gr.DrawRectangle(Pens.White, 0, CType(ctrl, ZALLAVEXButton).Image.Height - 1, 1, 1)
+                                            gr.Dispose()
                                         End If
                                     Else
                                         If ctrl.GetType().ToString() = "SytaVan.ZALLAVEXPanel" Then
