@@ -355,7 +355,7 @@ Partial Public Class frmMain
                 ' Files over 5,000,000 bytes need a Yes to go on. No skips to the next queued
                 ' file.
                 If nLen > 5000000 Then
-                    If MessageBox.Show(Me, NTSCLNMessage.Msg_StepLongUpload & vbNewLine & SourceFile & vbNewLine & NTSCLNMessage.Msg_StepLenght & (nLen / 1024000).ToString("##0,00") & NTSCLNMessage.Msg_StepMBDoYouWantContinue, TTLMSG, MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.No Then
+                    If MessageBox.Show(Me, NTSCLNMessage.Msg_StepLongUpload & vbNewLine & SourceFile & vbNewLine & NTSCLNMessage.Msg_StepLenght & (nLen / 1024000).ToString("##0.00") & NTSCLNMessage.Msg_StepMBDoYouWantContinue, TTLMSG, MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.No Then
                         GoTo NextFile
                     End If
                 End If
