@@ -259,12 +259,16 @@ Partial Public Class frmMain
 
             Dim fs As New System.IO.FileStream(strNomeFileLocale, IO.FileMode.CreateNew)
 
-            strm.WriteTo(fs)
-            strm.Close()
-            strm.Dispose()
-            strm = Nothing
-            fs.Flush()
-            fs.Close()
+            ' The file is closed also when writing fails, so it is not left locked.
+            Try
+                strm.WriteTo(fs)
+                strm.Close()
+                strm.Dispose()
+                strm = Nothing
+                fs.Flush()
+            Finally
+                fs.Close()
+            End Try
             fs.Close()
             fs = Nothing
 
