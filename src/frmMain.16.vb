@@ -362,11 +362,13 @@ Partial Public Class frmMain
                                                 info.LastAccessTime = Date.Now
                                             End If
                                             ' Image.FromFile keeps the file open while the image
-                                            ' lives, so the cached file stays locked while the
-                                            ' list holds it. Load or add failures are ignored and
-                                            ' the item shows no picture.
+                                            ' lives, so the list gets a copy and the loaded image
+                                            ' is disposed, leaving the cached file free. Load or
+                                            ' add failures are ignored and the item shows no
+                                            ' picture.
                                             img = Image.FromFile(strFileIcona)
-                                            lvMenuPopup.SmallImageList.Images.Add(fields(3), img)
+                                            lvMenuPopup.SmallImageList.Images.Add(fields(3), New Bitmap(img))
+                                            img.Dispose()
                                         End If
                                     Catch
                                     End Try
