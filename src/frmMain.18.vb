@@ -126,8 +126,8 @@ Partial Public Class frmMain
                     Else
                         If IsDate(CType(sender, DevExpress.XtraEditors.ButtonEdit).Text) Then
                             Dim dIn As Date = CDate(CType(sender, DevExpress.XtraEditors.ButtonEdit).Text)
-                            ' Both sides are compared as short-date strings, not as Date values.
-                            If dIn.ToShortDateString > #1/1/1900#.ToShortDateString Then
+                            ' Compared as dates: as short-date strings the day would come first.
+                            If dIn > #1/1/1900# Then
                                 CType(sender, DevExpress.XtraEditors.ButtonEdit).Text = CDate(CType(sender, DevExpress.XtraEditors.ButtonEdit).Text).AddDays(-1).ToShortDateString()
                             Else
                                 CType(sender, DevExpress.XtraEditors.ButtonEdit).Text = #1/1/1900#.ToShortDateString()
@@ -145,7 +145,7 @@ Partial Public Class frmMain
                     Else
                         If IsDate(CType(sender, DevExpress.XtraEditors.ButtonEdit).Text) Then
                             Dim dIn As Date = CDate(CType(sender, DevExpress.XtraEditors.ButtonEdit).Text)
-                            If dIn.ToShortDateString < #12/31/2099#.ToShortDateString Then
+                            If dIn < #12/31/2099# Then
                                 CType(sender, DevExpress.XtraEditors.ButtonEdit).Text = CDate(CType(sender, DevExpress.XtraEditors.ButtonEdit).Text).AddDays(1).ToShortDateString()
                             Else
                                 CType(sender, DevExpress.XtraEditors.ButtonEdit).Text = #12/31/2099#.ToShortDateString()
@@ -157,8 +157,12 @@ Partial Public Class frmMain
                     e.Handled = True
 
                 Case "t", "T"
-                    If CType(sender, DevExpress.XtraEditors.ButtonEdit).Text = Date.Now.ToShortDateString Then CType(sender, DevExpress.XtraEditors.ButtonEdit).Text = Date.Now.AddDays(-1).ToShortDateString()
-                    CType(sender, DevExpress.XtraEditors.ButtonEdit).Text = Date.Now.ToShortDateString()
+                    ' Today becomes yesterday; anything else becomes today.
+                    If CType(sender, DevExpress.XtraEditors.ButtonEdit).Text = Date.Now.ToShortDateString Then
+                        CType(sender, DevExpress.XtraEditors.ButtonEdit).Text = Date.Now.AddDays(-1).ToShortDateString()
+                    Else
+                        CType(sender, DevExpress.XtraEditors.ButtonEdit).Text = Date.Now.ToShortDateString()
+                    End If
                     e.Handled = True
             End Select
         End If
