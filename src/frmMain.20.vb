@@ -397,7 +397,8 @@ post:
                             Dim nLogPos As Integer = -1
                             Dim nCnt As Integer
                             ' Collects visible handles until one past nPosition. For nPosition 2
-                            ' the loop stops after four entries, then focuses the third.
+                            ' the loop stops after four entries, then focuses the third. With
+                            ' fewer visible rows than that the focus stays where it is.
                             For nCnt = 0 To CType(CType(oGrid.DataSource, BindingSource).DataSource, DataTable).Rows.Count - 1
                                 If oGrid.GetRowHandle(nCnt) > -1 Then
                                     nLogPos = nLogPos + 1
@@ -408,7 +409,7 @@ post:
                                 End If
                             Next
 
-                            If VisibleRows.Count > 0 Then
+                            If VisibleRows.Count > nPosition Then
                                 oGrid.FocusedRowHandle = VisibleRows(nPosition)
                             End If
                             VisibleRows.Clear()
