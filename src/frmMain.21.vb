@@ -410,16 +410,23 @@ Partial Public Class frmMain
                 ' Only the last control in pnChild is dumped.
                 Dim strTmp As String = GetControlsDump(pnChild.Controls(pnChild.Controls.Count - 1), 0)
                 oStrWriter = New IO.StreamWriter(NTSCStr(30976), False)
-                oStrWriter.Write(strTmp)
-                oStrWriter.Close()
+                ' Closed also when writing fails (a full or locked disk), so the file is released.
+                Try
+                    oStrWriter.Write(strTmp)
+                Finally
+                    oStrWriter.Close()
+                End Try
                 oStrWriter.Dispose()
                 ApriConSistema(NTSCStr(30976))
             End If
 
             oStrWriter = New IO.StreamWriter(NTSCStr(31010), False)
-            oStrWriter.Write(sbLog.ToString)
-            oStrWriter.Flush()
-            oStrWriter.Close()
+            Try
+                oStrWriter.Write(sbLog.ToString)
+                oStrWriter.Flush()
+            Finally
+                oStrWriter.Close()
+            End Try
             oStrWriter.Dispose()
 
             'we start the process and specify the application to launch
