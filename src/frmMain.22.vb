@@ -362,9 +362,9 @@ Partial Public Class frmMain
 
         Try
             If CType(sender, ZALLAVEXTextBox).Text.StartsWith("c.") Then
-                ' Everything after the first nine characters is the name to search. An optional
-                ' "|" separates a grid column name.
-                strSearch = CType(sender, ZALLAVEXTextBox).Text.Substring(9)
+                ' Everything after the "c." prefix is the name to search. An optional "|"
+                ' separates a grid column name.
+                strSearch = CType(sender, ZALLAVEXTextBox).Text.Substring(2)
                 nPoint = strSearch.IndexOf("|")
                 If nPoint > -1 Then
                     strSearchColum = strSearch.Substring(nPoint + 1)
@@ -440,7 +440,9 @@ Partial Public Class frmMain
                         Dim aCtrlTNP As New List(Of Control)
                         aCtrlTNP.Add(ctrlsearch)
                         ctrlSearchFocus = ctrlsearch
-                        Do While (TypeOf ctrlSearchFocus.Parent IsNot NTSUIFORM)
+                        ' A control of the main form itself has no NTSUIFORM above it: the walk
+                        ' ends at the form, which is not added.
+                        Do While ctrlSearchFocus.Parent IsNot Nothing AndAlso (TypeOf ctrlSearchFocus.Parent IsNot NTSUIFORM)
                             aCtrlTNP.Add(ctrlSearchFocus)
                             ctrlSearchFocus = ctrlSearchFocus.Parent
                         Loop
@@ -452,8 +454,8 @@ Partial Public Class frmMain
                         For nScroll As Integer = nL To 0 Step -1
 
                             If aCtrlTNP(nScroll).[GetType].ToString = "SytaVan.ZALLAVEXTabPage" Then
-                                ' Only the first six pages of a tab control are compared.
-                                For ppt As Integer = 0 To 5
+                                ' Every page of the tab control is compared.
+                                For ppt As Integer = 0 To CType(CType(aCtrlTNP(nScroll), ZALLAVEXTabPage).Parent, ZALLAVEXTabControl).TabPages.Count - 1
                                     If CType(CType(aCtrlTNP(nScroll), ZALLAVEXTabPage).Parent, ZALLAVEXTabControl).TabPages(ppt).Name = CType(aCtrlTNP(nScroll), ZALLAVEXTabPage).Name Then
                                         CType(CType(aCtrlTNP(nScroll), ZALLAVEXTabPage).Parent, ZALLAVEXTabControl).SelectedTabPageIndex = ppt
                                         CType(CType(aCtrlTNP(nScroll), ZALLAVEXTabPage).Parent, ZALLAVEXTabControl).nLastPage = CType(CType(aCtrlTNP(nScroll), ZALLAVEXTabPage).Parent, ZALLAVEXTabControl).SelectedTabPageIndex
