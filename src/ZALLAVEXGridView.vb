@@ -449,10 +449,11 @@ Public Class ZALLAVEXGridView
                 For i = 0 To strV.Length - 1
                     strSor = strV(i).Split("=")
                     If strSor.Length > 1 Then
-                        ' Columns are looked up by Name. Any failure here, such as a name no
-                        ' longer in Columns or a non-numeric order, is swallowed by the empty
-                        ' Catch and abandons the remaining entries.
-                        Me.Columns.Item(strSor(0)).SortOrder = CType(CInt(strSor(1)), DevExpress.Data.ColumnSortOrder)
+                        ' Columns are looked up by Name, as MemLastGridSortSend saved them (the
+                        ' string indexer would look for a FieldName). Any failure here, such as a
+                        ' name no longer in Columns or a non-numeric order, is swallowed by the
+                        ' empty Catch and abandons the remaining entries.
+                        Me.Columns.ColumnByName(strSor(0)).SortOrder = CType(CInt(strSor(1)), DevExpress.Data.ColumnSortOrder)
                     End If
                 Next
             Catch

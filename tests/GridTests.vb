@@ -103,7 +103,10 @@ Public Class GridTests
     <Fact>
     Public Sub DisableThenEnableClearsTheFilterAndRestoresTheUserSort()
         Dim g = Griglia(3)
+        ' A column whose Name is not its FieldName, as a designer names it.
+        g.oView.Columns("cod").Name = "colCod"
         g.oView.EnableColumnSortFilter()
+        g.oView.Columns("cod").SortOrder = DevExpress.Data.ColumnSortOrder.Ascending
         g.oView.Columns("qta").SortOrder = DevExpress.Data.ColumnSortOrder.Descending
         g.oView.ActiveFilterString = "[cod] = 'A1'"
         g.oView.DisableColumnSortFilter()
@@ -111,6 +114,7 @@ Public Class GridTests
         Assert.Equal(0, g.oView.SortedColumns.Count)
         Assert.Equal(3, g.oView.RowCount)
         g.oView.EnableColumnSortFilter()
+        Assert.Equal(DevExpress.Data.ColumnSortOrder.Ascending, g.oView.Columns("cod").SortOrder)
         Assert.Equal(DevExpress.Data.ColumnSortOrder.Descending, g.oView.Columns("qta").SortOrder)
     End Sub
 

@@ -295,10 +295,10 @@ Namespace DevExpress.XtraGrid.Columns
             _view = view
         End Sub
 
-        ''' <summary>The column bound to the field (or, failing that, named) fieldName.</summary>
+        ''' <summary>The column bound to the field fieldName, as in DevExpress (ColumnByName finds by Name).</summary>
         Default Public Overloads ReadOnly Property Item(fieldName As String) As GridColumn
             Get
-                Return If(ColumnByFieldName(fieldName), ColumnByName(fieldName))
+                Return ColumnByFieldName(fieldName)
             End Get
         End Property
 
