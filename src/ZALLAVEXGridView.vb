@@ -26,7 +26,8 @@ Public Class ZALLAVEXGridView
     Public bColumnfilterTotal As Boolean = False
     'Salva last sort Utente con MemLastGridSortSend() e ottiene con LastGridSortSend
     Private strLastGridSort As String = ""
-    Public bAllowInsert As Boolean = True
+    ' False until EnableColumnSortFilter finds the new-item row at the bottom (or a caller sets it).
+    Public bAllowInsert As Boolean = False
     Public nRowHeight As Integer = -1
     Private strLastFilter As String = ""
     Public strLastFilterSend As String = ""

@@ -198,4 +198,14 @@ Public Class GridTests
     Private Shared Function Esegui(obj As Object, nome As String, ParamArray args() As Object) As Object
         Return CallByName(obj, nome, CallType.Method, args)
     End Function
+
+    <Fact>
+    Public Sub TotalsOnAndOffLeaveAGridWithoutNewRowWithoutIt()
+        Dim g = Griglia(3)
+        g.oView.OptionsView.NewItemRowPosition = DevExpress.XtraGrid.Views.Grid.NewItemRowPosition.None
+        g.oView.AbilidaDisabilitaSortFilter(True)
+        g.oView.AbilidaDisabilitaSortFilter(True)
+        Assert.False(g.oView.bColumnfilter)
+        Assert.Equal(DevExpress.XtraGrid.Views.Grid.NewItemRowPosition.None, g.oView.OptionsView.NewItemRowPosition)
+    End Sub
 End Class
