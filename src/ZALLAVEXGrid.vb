@@ -44,7 +44,8 @@ Public Class ZALLAVEXGrid
 
     Private Sub ZALLAVEXGrid_VisibleChanged(e As Object, m As System.EventArgs) Handles Me.VisibleChanged
         If Not (Me.FindForm() Is Nothing) And Not Me.Visible Then
-            CType(Me.FindForm(), frmMain).frmAuto.Hide()
+            ' As in Leave: the popup is made in frmMain's Shown, so it may not exist yet.
+            If Not (CType(Me.FindForm(), frmMain).frmAuto Is Nothing) Then CType(Me.FindForm(), frmMain).frmAuto.Hide()
             CType(Me.FindForm(), frmMain).NascondSmartArt()
         End If
     End Sub

@@ -208,4 +208,13 @@ Public Class GridTests
         Assert.False(g.oView.bColumnfilter)
         Assert.Equal(DevExpress.XtraGrid.Views.Grid.NewItemRowPosition.None, g.oView.OptionsView.NewItemRowPosition)
     End Sub
+
+    <Fact>
+    Public Sub AGridHiddenBeforeTheAutocompletePopupExistsHides()
+        ' frmMain makes the popup in its Shown event.
+        frm.frmAuto = Nothing
+        Dim g = Griglia(1)
+        g.Visible = False
+        Assert.False(g.Visible)
+    End Sub
 End Class
