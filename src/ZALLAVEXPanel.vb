@@ -77,8 +77,12 @@ RestartDelete:
         Dim strMessageboxTitle As String = "Debug"
         Try
             SoftKeyboard.hideKeyBoard()
-            CType(Me.FindForm, frmMain).NascondSmartArt()
-            CType(Me.FindForm, frmMain).frmAuto.Nascondi()
+            ' The smart art and the autocomplete list belong to frmMain; a panel on another form
+            ' (such as csXForceDialog) has none to hide.
+            If TypeOf Me.FindForm Is frmMain Then
+                CType(Me.FindForm, frmMain).NascondSmartArt()
+                CType(Me.FindForm, frmMain).frmAuto.Nascondi()
+            End If
 
 
             ' Verifica se l'utente ha definito un controllo su cui sincronizzare lo scroll

@@ -115,4 +115,26 @@ Public Class LayoutTests
             Assert.Empty(b.Frm.liChilds.Items)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub APanelOnAFormOtherThanTheMainOneScrollsWithoutAMessage()
+        Using frm As New Form With {.Name = csXForceDialog}
+            Dim pn As New ZALLAVEXPanel With {.AutoScroll = True, .Bounds = New Rectangle(0, 0, 100, 100)}
+            pn.Controls.Add(New Label With {.Top = 300})
+            frm.Controls.Add(pn)
+            frm.Show()
+            Dim lstMsg As New List(Of String)
+            Dim tm = QuandoSiApre(AddressOf EMessaggio, Sub(f)
+                                                            lstMsg.Add(TestoDi(f))
+                                                            f.Controls.OfType(Of Button).First.PerformClick()
+                                                        End Sub)
+            Try
+                ' What the panel's scroll bar raises when the user drags it.
+                Chiama(pn, "OnScroll", New ScrollEventArgs(ScrollEventType.ThumbPosition, 0, 40, ScrollOrientation.VerticalScroll))
+            Finally
+                tm.Stop()
+            End Try
+            Assert.Empty(lstMsg)
+        End Using
+    End Sub
 End Class
