@@ -135,8 +135,8 @@ Public Class ZALLAVEXRichTextBox
                     End If
                 End If
                 If ResultText.Trim <> "" Then
-                    Me.Text = Me.Text.Substring(0, Me.SelectionStart) & ResultText &
-                    Me.Text.Substring(Me.SelectionStart + Me.SelectionLength)
+                    ' Only the selection is replaced, so the rest keeps its fonts and colours.
+                    Me.SelectedText = ResultText
                 End If
             End If
         Catch ex As Exception

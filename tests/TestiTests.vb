@@ -160,4 +160,21 @@ Public Class TestiTests
             Assert.Equal("A103", txt.Text)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub TextDroppedOnTheRichTextBoxReplacesTheSelectionAndKeepsTheFormatting()
+        Using frm As New Form
+            Dim rt As New ZALLAVEXRichTextBox
+            frm.Controls.Add(rt)
+            frm.Show()
+            rt.Text = "Cliente Rossi"
+            rt.Select(0, 7)
+            rt.SelectionFont = New Font(rt.Font, FontStyle.Bold)
+            rt.Select(8, 5)
+            Chiama(rt, "OnDragDrop", New DragEventArgs(New DataObject(DataFormats.Text, "Bianchi"), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy))
+            Assert.Equal("Cliente Bianchi", rt.Text)
+            rt.Select(0, 7)
+            Assert.True(rt.SelectionFont.Bold)
+        End Using
+    End Sub
 End Class
