@@ -233,8 +233,9 @@ Public Class ZALLAVEXPictureBox
     '-------------------------------------------------------------------------------
     Public Sub ZALLAVEXPictureBox_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.SizeChanged
         ' A resize in edit mode recreates the bitmap at the new size, which discards what was
-        ' drawn.
-        If SOLNONEXEdit = True Then
+        ' drawn. A size of zero (no bitmap can have it) keeps the old one until the box has a size
+        ' again.
+        If SOLNONEXEdit = True AndAlso Me.Width > 0 AndAlso Me.Height > 0 Then
             SOLNONEXEdit_Reset()
         End If
     End Sub

@@ -147,4 +147,20 @@ Public Class FileTests
         Assert.Equal("frmMenu|1|UPLOADDIR", b.Server.Richieste.Last)
         File.Delete(strFile)
     End Sub
+
+    <Fact>
+    Public Sub ADrawingBoxShrunkToNothingAndBackTakesADrawing()
+        Using frm As New Form
+            Dim pic As New ZALLAVEXPictureBox With {.Bounds = New Rectangle(0, 0, 120, 60)}
+            frm.Controls.Add(pic)
+            frm.Show()
+            pic.SOLNONEXEdit = True
+            pic.Height = 0
+            pic.Height = 60
+            Chiama(pic, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 10, 10, 0))
+            Chiama(pic, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, 100, 40, 0))
+            Assert.Equal(New Size(120, 60), pic.Image.Size)
+            Assert.Contains(Color.Black.ToArgb, Pixel(pic.Image))
+        End Using
+    End Sub
 End Class
