@@ -74,6 +74,7 @@ Public Class ZALLAVEXGridView
         Dim g As Graphics = Graphics.FromImage(bit)
 
         g.FillRectangle(Brushes.Red, 0, 0, 10, 10)
+        g.Dispose()
 
         Dim skin As DevExpress.Skins.Skin = DevExpress.Skins.GridSkins.GetSkin(Me.LookAndFeel.ActiveLookAndFeel)
         Dim d As DevExpress.Skins.SkinElement
@@ -268,7 +269,7 @@ Public Class ZALLAVEXGridView
         If lCurrIndex < 0 Then
             Exit Sub
         End If
-        If Me.Columns.Item(lCurrIndex).VisibleIndex = 0 Then Exit Sub
+        If lCurrIndex = 0 Then Exit Sub
         For i = 0 To Me.Columns.Count - 1
             If Me.Columns.Item(i).VisibleIndex = lCurrIndex - lStep And Me.Columns.Item(i).Visible Then
                 Me.FocusedColumn = Me.Columns.Item(i)
@@ -941,8 +942,8 @@ Public Class ZALLAVEXGridView
         Try
             Me.GridControl.FindForm.Cursor = Cursors.WaitCursor
             bShowFooter = Me.OptionsView.ShowFooter
-            ' The footer is shown only while ExportToXls runs. The previous setting is put back
-            ' right after it.
+            ' The footer is shown, and text columns are 10 px wider, only while ExportToXls runs.
+            ' The Finally below puts both back, also when the export fails.
             Me.OptionsView.ShowFooter = True
             For Each clm As DevExpress.XtraGrid.Columns.GridColumn In Me.Columns
                 If clm.ColumnType.Name = "String" Then
@@ -952,7 +953,6 @@ Public Class ZALLAVEXGridView
             Dim optionXLS As New DevExpress.XtraPrinting.XlsExportOptionsEx()
             optionXLS.ExportType = DevExpress.Export.ExportType.DataAware
             Me.ExportToXls(strFileExport, optionXLS)
-            Me.OptionsView.ShowFooter = bShowFooter
             Me.GridControl.FindForm.Cursor = Cursors.Default
             If bvisMsgEnd Then MessageBox.Show("Export completed in folder : " & strFileExport & " .", strMsgTitle, MessageBoxButtons.OK, MessageBoxIcon.Information)
         Catch ex As Exception
@@ -970,6 +970,10 @@ Public Class ZALLAVEXGridView
             MessageBox.Show("Errore in fase di Export ln081 : " & ex.ToString, strMsgTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         Finally
             Me.GridControl.FindForm.Cursor = Cursors.Default
+            Me.OptionsView.ShowFooter = bShowFooter
+            For Each clm As DevExpress.XtraGrid.Columns.GridColumn In Me.Columns
+                If clm.ColumnType.Name = "String" Then clm.Width = clm.Width - 10
+            Next
         End Try
     End Sub
     Public Overridable Sub SOLNONEXExportHTML(strFileExport As String, bvisMsgEnd As Boolean)
@@ -1015,7 +1019,7 @@ Public Class ZALLAVEXGridView
         End Try
     End Sub
     Public Overridable Sub SOLNONEXExportCSV(strFileExport As String, bvisMsgEnd As Boolean)
-
+        Dim writer As System.IO.StreamWriter = Nothing
         Try
             Me.GridControl.FindForm.Cursor = Cursors.WaitCursor
 
@@ -1023,7 +1027,7 @@ Public Class ZALLAVEXGridView
             ' the header taken from the DataTable column names. Rows and columns come from the
             ' DataTable, so grid filtering, sorting and hidden columns do not apply. Passing False
             ' overwrites an existing file.
-            Dim writer As New System.IO.StreamWriter(strFileExport, False)
+            writer = New System.IO.StreamWriter(strFileExport, False)
 
             Dim myString As String = ""
 
@@ -1045,8 +1049,8 @@ Public Class ZALLAVEXGridView
                         strrow &= CStr(itm).Replace(";", ",") & ";"
                     End If
                 Next
-                ' CR LF pairs and lone CRs are removed so each record stays on one line.
-                writer.WriteLine(strrow.Replace(vbCrLf, "").Replace(Chr(13), ""))
+                ' CR LF pairs, lone CRs and lone LFs are removed so each record stays on one line.
+                writer.WriteLine(strrow.Replace(vbCrLf, "").Replace(Chr(13), "").Replace(Chr(10), ""))
             Next
 
             writer.Flush()
@@ -1056,6 +1060,8 @@ Public Class ZALLAVEXGridView
         Catch ex As Exception
             MessageBox.Show("Error on ExportCSV : " & ex.ToString, strMsgTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         Finally
+            ' A failed export does not leave the file open.
+            If Not writer Is Nothing Then writer.Close()
 
             Me.GridControl.FindForm.Cursor = Cursors.Default
         End Try
@@ -1180,6 +1186,8 @@ Public Class ZALLAVEXGridView
                 Dim doc As New System.Drawing.Printing.PrintDocument() 'this creates a default printer 
                 link.Print(doc.PrinterSettings.PrinterName)
                 doc.Dispose()
+                link.Dispose()
+                printingSystem.Dispose()
             Else
                 MessageBox.Show("Printing System not configured", strMsgTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             End If
