@@ -158,7 +158,7 @@ Public Class ZALLAVEXTreeView
         ' Only selected nodes get the highlight fill. Text is always drawn in the node's own
         ' ForeColor with the tree's font.
         If e.Node.IsSelected Then
-            e.Graphics.FillRectangle(New SolidBrush(SystemPens.Highlight.Color), e.Bounds)
+            e.Graphics.FillRectangle(SystemBrushes.Highlight, e.Bounds)
         End If
         TextRenderer.DrawText(e.Graphics, e.Node.Text, e.Node.TreeView.Font, e.Node.Bounds, e.Node.ForeColor)
     End Sub
@@ -281,10 +281,15 @@ Public Class ZALLAVEXPictureBox
             ' The bitmap takes the control's current size. Bitmap throws ArgumentException if
             ' Width or Height is zero.
             Me.Image = New Bitmap(Me.Width, Me.Height) ' Create bitmap same size as PictureBox
+            ' The previous call's bitmap, graphics and pen are released before they are replaced.
+            If Not Me.immagine Is Nothing Then Me.immagine.Dispose()
+            If Not Me.graph Is Nothing Then Me.graph.Dispose()
+            If Not Me.objPen Is Nothing Then Me.objPen.Dispose()
             ' immagine and Image refer to the same bitmap, so drawing through graph changes what
             ' the control shows.
             Me.immagine = Me.Image
             Me.graph = Me.CreateGraphics()
+            Me.graph.Dispose()
             'Imposto lo sfondo bianco
             Me.graph = Graphics.FromImage(Me.immagine)
             Me.graph.Clear(Color.White)
@@ -394,6 +399,7 @@ Public Class ZALLAVEXAlertPopUp
             rect)
         '-
         gradBrush.Dispose()
+        g.Dispose()
     End Sub
     '-------------------------------------------------------------------------------
 End Class

@@ -44,9 +44,8 @@ Public Class NTSUIFORM
 
     Private Sub NTSUIFORM_MouseDown(sender As Object, e As MouseEventArgs) Handles MyBase.MouseDown
 
-        ' Fires only when exactly Ctrl and Shift are held. The host form must be frmMain. Any
-        ' other form, or no form, makes the call throw.
-        If Control.ModifierKeys = (Keys.Control Or Keys.Shift) AndAlso Control.ModifierKeys <> (Keys.Alt) Then
+        ' Fires only when exactly Ctrl and Shift are held, and only on a screen hosted by frmMain.
+        If Control.ModifierKeys = (Keys.Control Or Keys.Shift) AndAlso Control.ModifierKeys <> (Keys.Alt) AndAlso TypeOf Me.FindForm Is frmMain Then
             CType(Me.FindForm, frmMain).CtrlShiftClick(Me)
         End If
     End Sub

@@ -19,20 +19,22 @@ Public Class ZALLAVEXRichTextBox
     End Sub
 
     Private Sub Color_Click(ByVal sender As Object, ByVal e As EventArgs)
-        Dim col As New ZALLAVEXColorDialog()
-        col.Color = Me.SelectionColor
-        If col.ShowDialog() = DialogResult.OK Then
-            Me.SelectionColor = col.Color
-        End If
+        Using col As New ZALLAVEXColorDialog()
+            col.Color = Me.SelectionColor
+            If col.ShowDialog() = DialogResult.OK Then
+                Me.SelectionColor = col.Color
+            End If
+        End Using
     End Sub
 
     Private Sub Font_Click(ByVal sender As Object, ByVal e As EventArgs)
-        Dim fnt As New ZALLAVEXFontDialog()
-        fnt.Font = Me.SelectionFont
-        fnt.ShowApply = True
-        If fnt.ShowDialog() = DialogResult.OK Then
-            Me.SelectionFont = fnt.Font
-        End If
+        Using fnt As New ZALLAVEXFontDialog()
+            fnt.Font = Me.SelectionFont
+            fnt.ShowApply = True
+            If fnt.ShowDialog() = DialogResult.OK Then
+                Me.SelectionFont = fnt.Font
+            End If
+        End Using
         ' Focus returns to the box after the dialog closes, whether or not it was confirmed.
         Me.Focus()
     End Sub
