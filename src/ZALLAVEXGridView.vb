@@ -26,7 +26,8 @@ Public Class ZALLAVEXGridView
     Public bColumnfilterTotal As Boolean = False
     'Salva last sort Utente con MemLastGridSortSend() e ottiene con LastGridSortSend
     Private strLastGridSort As String = ""
-    Public bAllowInsert As Boolean = True
+    ' False until EnableColumnSortFilter finds the new-item row at the bottom (or a caller sets it).
+    Public bAllowInsert As Boolean = False
     Public nRowHeight As Integer = -1
     Private strLastFilter As String = ""
     Public strLastFilterSend As String = ""
@@ -73,6 +74,7 @@ Public Class ZALLAVEXGridView
         Dim g As Graphics = Graphics.FromImage(bit)
 
         g.FillRectangle(Brushes.Red, 0, 0, 10, 10)
+        g.Dispose()
 
         Dim skin As DevExpress.Skins.Skin = DevExpress.Skins.GridSkins.GetSkin(Me.LookAndFeel.ActiveLookAndFeel)
         Dim d As DevExpress.Skins.SkinElement
@@ -267,7 +269,7 @@ Public Class ZALLAVEXGridView
         If lCurrIndex < 0 Then
             Exit Sub
         End If
-        If Me.Columns.Item(lCurrIndex).VisibleIndex = 0 Then Exit Sub
+        If lCurrIndex = 0 Then Exit Sub
         For i = 0 To Me.Columns.Count - 1
             If Me.Columns.Item(i).VisibleIndex = lCurrIndex - lStep And Me.Columns.Item(i).Visible Then
                 Me.FocusedColumn = Me.Columns.Item(i)
@@ -449,10 +451,11 @@ Public Class ZALLAVEXGridView
                 For i = 0 To strV.Length - 1
                     strSor = strV(i).Split("=")
                     If strSor.Length > 1 Then
-                        ' Columns are looked up by Name. Any failure here, such as a name no
-                        ' longer in Columns or a non-numeric order, is swallowed by the empty
-                        ' Catch and abandons the remaining entries.
-                        Me.Columns.Item(strSor(0)).SortOrder = CType(CInt(strSor(1)), DevExpress.Data.ColumnSortOrder)
+                        ' Columns are looked up by Name, as MemLastGridSortSend saved them (the
+                        ' string indexer would look for a FieldName). Any failure here, such as a
+                        ' name no longer in Columns or a non-numeric order, is swallowed by the
+                        ' empty Catch and abandons the remaining entries.
+                        Me.Columns.ColumnByName(strSor(0)).SortOrder = CType(CInt(strSor(1)), DevExpress.Data.ColumnSortOrder)
                     End If
                 Next
             Catch
@@ -939,8 +942,8 @@ Public Class ZALLAVEXGridView
         Try
             Me.GridControl.FindForm.Cursor = Cursors.WaitCursor
             bShowFooter = Me.OptionsView.ShowFooter
-            ' The footer is shown only while ExportToXls runs. The previous setting is put back
-            ' right after it.
+            ' The footer is shown, and text columns are 10 px wider, only while ExportToXls runs.
+            ' The Finally below puts both back, also when the export fails.
             Me.OptionsView.ShowFooter = True
             For Each clm As DevExpress.XtraGrid.Columns.GridColumn In Me.Columns
                 If clm.ColumnType.Name = "String" Then
@@ -950,7 +953,6 @@ Public Class ZALLAVEXGridView
             Dim optionXLS As New DevExpress.XtraPrinting.XlsExportOptionsEx()
             optionXLS.ExportType = DevExpress.Export.ExportType.DataAware
             Me.ExportToXls(strFileExport, optionXLS)
-            Me.OptionsView.ShowFooter = bShowFooter
             Me.GridControl.FindForm.Cursor = Cursors.Default
             If bvisMsgEnd Then MessageBox.Show("Export completed in folder : " & strFileExport & " .", strMsgTitle, MessageBoxButtons.OK, MessageBoxIcon.Information)
         Catch ex As Exception
@@ -968,6 +970,10 @@ Public Class ZALLAVEXGridView
             MessageBox.Show("Errore in fase di Export ln081 : " & ex.ToString, strMsgTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         Finally
             Me.GridControl.FindForm.Cursor = Cursors.Default
+            Me.OptionsView.ShowFooter = bShowFooter
+            For Each clm As DevExpress.XtraGrid.Columns.GridColumn In Me.Columns
+                If clm.ColumnType.Name = "String" Then clm.Width = clm.Width - 10
+            Next
         End Try
     End Sub
     Public Overridable Sub SOLNONEXExportHTML(strFileExport As String, bvisMsgEnd As Boolean)
@@ -1013,7 +1019,7 @@ Public Class ZALLAVEXGridView
         End Try
     End Sub
     Public Overridable Sub SOLNONEXExportCSV(strFileExport As String, bvisMsgEnd As Boolean)
-
+        Dim writer As System.IO.StreamWriter = Nothing
         Try
             Me.GridControl.FindForm.Cursor = Cursors.WaitCursor
 
@@ -1021,7 +1027,7 @@ Public Class ZALLAVEXGridView
             ' the header taken from the DataTable column names. Rows and columns come from the
             ' DataTable, so grid filtering, sorting and hidden columns do not apply. Passing False
             ' overwrites an existing file.
-            Dim writer As New System.IO.StreamWriter(strFileExport, False)
+            writer = New System.IO.StreamWriter(strFileExport, False)
 
             Dim myString As String = ""
 
@@ -1043,8 +1049,8 @@ Public Class ZALLAVEXGridView
                         strrow &= CStr(itm).Replace(";", ",") & ";"
                     End If
                 Next
-                ' CR LF pairs and lone CRs are removed so each record stays on one line.
-                writer.WriteLine(strrow.Replace(vbCrLf, "").Replace(Chr(13), ""))
+                ' CR LF pairs, lone CRs and lone LFs are removed so each record stays on one line.
+                writer.WriteLine(strrow.Replace(vbCrLf, "").Replace(Chr(13), "").Replace(Chr(10), ""))
             Next
 
             writer.Flush()
@@ -1054,6 +1060,8 @@ Public Class ZALLAVEXGridView
         Catch ex As Exception
             MessageBox.Show("Error on ExportCSV : " & ex.ToString, strMsgTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         Finally
+            ' A failed export does not leave the file open.
+            If Not writer Is Nothing Then writer.Close()
 
             Me.GridControl.FindForm.Cursor = Cursors.Default
         End Try
@@ -1178,6 +1186,8 @@ Public Class ZALLAVEXGridView
                 Dim doc As New System.Drawing.Printing.PrintDocument() 'this creates a default printer 
                 link.Print(doc.PrinterSettings.PrinterName)
                 doc.Dispose()
+                link.Dispose()
+                printingSystem.Dispose()
             Else
                 MessageBox.Show("Printing System not configured", strMsgTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             End If

@@ -103,7 +103,10 @@ Public Class GridTests
     <Fact>
     Public Sub DisableThenEnableClearsTheFilterAndRestoresTheUserSort()
         Dim g = Griglia(3)
+        ' A column whose Name is not its FieldName, as a designer names it.
+        g.oView.Columns("cod").Name = "colCod"
         g.oView.EnableColumnSortFilter()
+        g.oView.Columns("cod").SortOrder = DevExpress.Data.ColumnSortOrder.Ascending
         g.oView.Columns("qta").SortOrder = DevExpress.Data.ColumnSortOrder.Descending
         g.oView.ActiveFilterString = "[cod] = 'A1'"
         g.oView.DisableColumnSortFilter()
@@ -111,6 +114,7 @@ Public Class GridTests
         Assert.Equal(0, g.oView.SortedColumns.Count)
         Assert.Equal(3, g.oView.RowCount)
         g.oView.EnableColumnSortFilter()
+        Assert.Equal(DevExpress.Data.ColumnSortOrder.Ascending, g.oView.Columns("cod").SortOrder)
         Assert.Equal(DevExpress.Data.ColumnSortOrder.Descending, g.oView.Columns("qta").SortOrder)
     End Sub
 
@@ -194,4 +198,23 @@ Public Class GridTests
     Private Shared Function Esegui(obj As Object, nome As String, ParamArray args() As Object) As Object
         Return CallByName(obj, nome, CallType.Method, args)
     End Function
+
+    <Fact>
+    Public Sub TotalsOnAndOffLeaveAGridWithoutNewRowWithoutIt()
+        Dim g = Griglia(3)
+        g.oView.OptionsView.NewItemRowPosition = DevExpress.XtraGrid.Views.Grid.NewItemRowPosition.None
+        g.oView.AbilidaDisabilitaSortFilter(True)
+        g.oView.AbilidaDisabilitaSortFilter(True)
+        Assert.False(g.oView.bColumnfilter)
+        Assert.Equal(DevExpress.XtraGrid.Views.Grid.NewItemRowPosition.None, g.oView.OptionsView.NewItemRowPosition)
+    End Sub
+
+    <Fact>
+    Public Sub AGridHiddenBeforeTheAutocompletePopupExistsHides()
+        ' frmMain makes the popup in its Shown event.
+        frm.frmAuto = Nothing
+        Dim g = Griglia(1)
+        g.Visible = False
+        Assert.False(g.Visible)
+    End Sub
 End Class
