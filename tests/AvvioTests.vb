@@ -43,7 +43,7 @@ Public Class AvvioTests
     End Sub
 
     ''' <summary>Starts frmMain again as "SytaVan.exe NTSWEB:port address password user APP1" does,
-    ''' runs verifica with the web port, then closes the web listener.</summary>
+    ''' runs verifica with the web port, then stops the web listener.</summary>
     Private Sub InModoWeb(b As Banco, strPassword As String, verifica As Action(Of Integer))
         Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
         l.Start()
@@ -61,6 +61,9 @@ Public Class AvvioTests
             Chiama(b.Frm, "frmMain_Activated", b.Frm, EventArgs.Empty)
             verifica(nWeb)
         Finally
+            ' The listener's loop stops on bWsStop: under Mono a closed HttpListener still says
+            ' IsListening, and the loop would go on catching its errors until the run ends.
+            GetType(frmMain).GetField("bWsStop", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(b.Frm, True)
             CType(Campo(b.Frm, "oWebListener"), Net.HttpListener).Close()
         End Try
     End Sub
