@@ -230,10 +230,11 @@ Partial Public Class ServerApplicativo
         Dim n As Integer = TrovaSessione(strRichiesta.Substring(9))
         If n = 0 Then Return "Sessione " & strRichiesta.Substring(9).Trim & " inesistente."
         oConn.Sessione = n
+        Dim strNome As String = Path.GetFileNameWithoutExtension(Sessioni()(n - 1))
         SyncLock dicSessioni
-            dicSessioni(oConn.Utente & Chr(6) & Path.GetFileNameWithoutExtension(Sessioni()(n - 1))) = oConn
+            dicSessioni(oConn.Utente & Chr(6) & strNome) = oConn
         End SyncLock
-        Return OK6 & Path.GetFileNameWithoutExtension(Sessioni()(n - 1)) & Chr(6)
+        Return OK6 & strNome & Chr(6)
     End Function
 
     ''' <summary>"CONCONNETTI user Chr(6) session name Chr(6) login id": the session that user
