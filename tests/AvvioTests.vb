@@ -107,9 +107,7 @@ Public Class AvvioTests
     <Fact>
     Public Sub ADroppedSessionIsReconnectedAndTheRequestSentAgain()
         Using b As New Banco
-            b.Risposte.Enqueue("Sì")
-            b.Risposte.Enqueue("1")
-            b.Scegli(0)
+            b.ApriSessione("1")
             Assert.Equal("Connesso a: Demo", b.Frm.lbStato.Text)
             Dim nPorta As Integer = b.Server.Porta
             b.Server.Ferma()
@@ -127,9 +125,7 @@ Public Class AvvioTests
     <Fact>
     Public Sub ALinkDroppedWhileTheServerKeepsTheSessionIsReattachedAndTheRequestSentAgain()
         Using b As New Banco
-            b.Risposte.Enqueue("Sì")
-            b.Risposte.Enqueue("1")
-            b.Scegli(0)
+            b.ApriSessione("1")
             Dim nDialoghi As Integer = b.Dialoghi.Count
             Dim n As Integer = b.Server.Richieste.Count
             b.Frm.server.Client.Shutdown(Net.Sockets.SocketShutdown.Both)

@@ -9,9 +9,7 @@ Public Class ChiusuraTests
     <Fact>
     Public Sub ClosingWhileConnectedAsksAndLogsOut()
         Using b As New Banco
-            b.Risposte.Enqueue("Sì")
-            b.Risposte.Enqueue("1")
-            b.Scegli(0)
+            b.ApriSessione("1")
             b.Dialoghi.Clear()
             b.Risposte.Enqueue("Yes")
             Chiudi(b)
@@ -33,9 +31,7 @@ Public Class ChiusuraTests
     <Fact>
     Public Sub EnterOnAFieldMovesToTheNextOne()
         Using b As New Banco
-            b.Risposte.Enqueue("Sì")
-            b.Risposte.Enqueue("1")
-            b.Scegli(0)
+            b.ApriSessione("1")
             Dim ck As Control = b.Frm.SOLNONEXFindControlByName(b.Frm.pnChild, "ckAttivo")
             ck.Focus()
             Chiama(b.Frm, "frmMain_KeyPress", b.Frm, New KeyEventArgs(Keys.Enter))

@@ -14,9 +14,7 @@ Public Class EventiTests
     Private ReadOnly nDialoghi As Integer
 
     Public Sub New()
-        b.Risposte.Enqueue("Sì")
-        b.Risposte.Enqueue("1")
-        b.Scegli(0)
+        b.ApriSessione("1")
         frm = CType(b.Frm.pnChild.Controls(0), NTSUIFORM)
         nDialoghi = b.Dialoghi.Count
     End Sub
@@ -196,9 +194,7 @@ Public Class EventiTests
         ' It is back: the user disconnects, logs in again and starts a new row.
         Try
             Chiama(b.Frm, "cmdDisconnetti_Click", b.Frm.cmdDisconnetti, EventArgs.Empty)
-            b.Risposte.Enqueue("Sì")
-            b.Risposte.Enqueue("1")
-            b.Scegli(0)
+            b.ApriSessione("1")
             Dim gr = CType(b.Frm.pnChild.Controls(0).Controls.Find("grRighe", True).Single, ZALLAVEXGrid)
             Dim n As Integer = oNuovo.Richieste.Count
             b.Frm.CTRL_ColAttivaNuovaRiga(gr, Nothing)

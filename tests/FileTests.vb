@@ -19,9 +19,7 @@ Public Class FileTests
         File.Delete(Path.Combine(Application.StartupPath, "logo" & cIMMAGINE_EXT))
         b = New Banco
         b.Server.CartellaRicevuti = strRicevuti
-        b.Risposte.Enqueue("Sì")
-        b.Risposte.Enqueue("1")
-        b.Scegli(0)
+        b.ApriSessione("1")
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

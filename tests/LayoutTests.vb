@@ -77,9 +77,7 @@ Public Class LayoutTests
     <Fact>
     Public Sub TheWheelScrollsThePanelUnderThePointerButNotOverItsGrid()
         Using b As New Banco
-            b.Risposte.Enqueue("Sì")
-            b.Risposte.Enqueue("2")
-            b.Scegli(0)
+            b.ApriSessione("2")
             Dim pn = Ctl(Of ZALLAVEXPanel)(b.Frm.pnChild, "pnRecapiti")
             ' Mono sends the wheel message to the control with the focus, which passes it up.
             Dim Rotella = Sub(c As Control, nDelta As Integer)
@@ -100,9 +98,7 @@ Public Class LayoutTests
     <Fact>
     Public Sub TheUserPicksTheSessionWhoseTwoFormsAreListedAndClosingTheLastLogsOut()
         Using b As New Banco
-            b.Risposte.Enqueue("Sì")
-            b.Risposte.Enqueue("2")
-            b.Scegli(0)
+            b.ApriSessione("2")
             Assert.Equal({"MSG:" & SOLNONEXPrompt2_Scelta_Settore__Key, "INPUT:Seleziona il numero della sessione da connettere." & vbCrLf & vbCrLf & "1 - Demo" & vbCrLf & "2 - Ordini" & vbCrLf & vbCrLf}, b.Dialoghi)
             Assert.Equal({"Ordini", "Clienti"}, b.Frm.liChilds.Items.Cast(Of String).Select(Function(s) s.Substring(0, s.IndexOf(" "))))
             Assert.Equal("frmClienti", b.Frm.pnChild.Controls.Cast(Of Control).Single.Name)
@@ -129,9 +125,7 @@ Public Class LayoutTests
     <Fact>
     Public Sub ALocationFromTheServerIsTakenInTheContentOfTheScrolledPanel()
         Using b As New Banco
-            b.Risposte.Enqueue("Sì")
-            b.Risposte.Enqueue("2")
-            b.Scegli(0)
+            b.ApriSessione("2")
             Dim pn = Ctl(Of ZALLAVEXPanel)(b.Frm.pnChild, "pnRecapiti")
             pn.AutoScrollPosition = New Point(0, 80)
             b.Frm.ProcessServerMessage("frmClienti|2|lbEmail|LOCATION=10;20")

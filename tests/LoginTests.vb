@@ -38,6 +38,14 @@ Friend Class Banco
         Return CBool(GetType(Control).GetField("is_visible", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(c))
     End Function
 
+    ''' <summary>Logs in with the first profile and opens session strSessione ("1" Demo, "2" Ordini),
+    ''' answering Yes to the question whether to choose one, as a user does.</summary>
+    Public Sub ApriSessione(strSessione As String)
+        Risposte.Enqueue("Sì")
+        Risposte.Enqueue(strSessione)
+        Scegli(0)
+    End Sub
+
     ''' <summary>Picks profile nProfilo in the login panel, as a user does.</summary>
     Public Sub Scegli(nProfilo As Integer)
         Frm.liConfig.SelectedIndex = nProfilo

@@ -13,9 +13,7 @@ Public Class MenuTests
     Private ReadOnly frm As NTSUIFORM
 
     Public Sub New()
-        b.Risposte.Enqueue("Sì")
-        b.Risposte.Enqueue("1")
-        b.Scegli(0)
+        b.ApriSessione("1")
         frm = CType(b.Frm.pnChild.Controls(0), NTSUIFORM)
     End Sub
 

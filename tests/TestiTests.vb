@@ -76,9 +76,7 @@ Public Class TestiTests
     ''' tests answer the program's own dialogs themselves.</summary>
     Private Shared Function Demo() As Banco
         Dim b As New Banco
-        b.Risposte.Enqueue("Sì")
-        b.Risposte.Enqueue("1")
-        b.Scegli(0)
+        b.ApriSessione("1")
         CType(Campo(b, "tm"), Windows.Forms.Timer).Stop()
         Return b
     End Function
