@@ -90,7 +90,7 @@ Public Class FRM__MEMO
 
     End Sub
 
-    Private Sub cmdOk_Click(e As System.Object, m As System.EventArgs) Handles cmdOk.Click
+    Private Sub cmdOk_Click(sender As System.Object, e As System.EventArgs) Handles cmdOk.Click
 
         If ckHtml.Checked And edHtml.Visible Then
 
@@ -137,7 +137,7 @@ Public Class FRM__MEMO
     End Sub
 
     Public bCancelCheck As Boolean = False
-    Private Sub ckHtml_CheckedChanged(e As System.Object, m As System.EventArgs) Handles ckHtml.CheckedChanged
+    Private Sub ckHtml_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles ckHtml.CheckedChanged
 
         If bCancelCheck Then Exit Sub
 
