@@ -40,14 +40,12 @@ Partial Public Class frmPwd
         RemoveHandler Me.LoginResult, AddressOf LoginResults
 
         If strState = "ERROR" Then
-            Dim u As New ShowMessageDelegate(AddressOf ShowLoginSolverResult)
             ' Invoke moves the message box and Close onto the UI thread.
-            Invoke(u, strError)
+            Invoke(New ShowMessageDelegate(AddressOf ShowLoginSolverResult), strError)
         Else
-            Dim p As New ShowMessageDelegate(AddressOf ShowLoginSolverResult)
             ' On success the second argument carries the token, not an error.
             strNCTOut = strError
-            Invoke(p, "")
+            Invoke(New ShowMessageDelegate(AddressOf ShowLoginSolverResult), "")
         End If
     End Sub
 
@@ -76,7 +74,7 @@ Vuoi azzerare la password?", "Dimenticato la password ?", MessageBoxButtons.YesN
         lbPwd.Width = edPwd.Width
     End Sub
 
-    Private Sub cmdLogin_Click(sender As Object, e As EventArgs) Handles cmdLoginNct.Click
+    Private Sub cmdLoginNct_Click(sender As Object, e As EventArgs) Handles cmdLoginNct.Click
         AddHandler Me.LoginResult, AddressOf LoginResults
         strNCTOut = ""
         Login()
@@ -154,12 +152,12 @@ Vuoi azzerare la password?", "Dimenticato la password ?", MessageBoxButtons.YesN
     End Function
 
     Private Async Function ReceiveLoginResult(localUrl As String) As Task
-        Dim listener1 = New HttpListener()
+        Dim listener = New HttpListener()
 
-        listener1.Prefixes.Add(localUrl)
-        listener1.Start()
+        listener.Prefixes.Add(localUrl)
+        listener.Start()
 
-        Dim context = Await listener1.GetContextAsync()
+        Dim context = Await listener.GetContextAsync()
         Dim response As HttpListenerResponse = context.Response
         Dim responseString As String = Web.Dc.API.ReceiverPageHtml.GetReceiverHtmlPage()
 
@@ -192,7 +190,7 @@ Vuoi azzerare la password?", "Dimenticato la password ?", MessageBoxButtons.YesN
         End If
 
         output.Close()
-        listener1.Close()
+        listener.Close()
     End Function
 #End Region
 
