@@ -431,9 +431,9 @@ Partial Public Class frmMain
     ''' </summary>
     Private Function CreaDsConfigurazione() As DataSet
         Dim ds As New DataSet
-        ds.Tables.Add(SOLNONEXControllo_User_Java7__Key)
+        ds.Tables.Add(SOLNONEXProfili_Key)
         For Each strCol As String In {"idtablet", "porta", "format", "azienda", "pagina", "tablet", "data_agg"}
-            ds.Tables(SOLNONEXControllo_User_Java7__Key).Columns.Add(strCol)
+            ds.Tables(SOLNONEXProfili_Key).Columns.Add(strCol)
         Next
         ds.Tables.Add(SBC2015.TABLE_REG).Columns.Add("key")
         ds.Tables(SBC2015.TABLE_REG).Columns.Add("value")

@@ -59,8 +59,8 @@ Partial Class frmMain
                 Items = strParAvvio.Substring(posA + 1).Split(" "c)
 
                 bJava7 = False
-                If Nuisl6yS3B.Tables(SOLNONEXControllo_User_Java7__Key).Rows.Count > 0 Then
-                    bJava7 = CBool(Nuisl6yS3B.Tables(SOLNONEXControllo_User_Java7__Key).Rows(0)(SOLNONEXControllo_User_Java7__Java7_Key).ToString)
+                If Nuisl6yS3B.Tables(SOLNONEXProfili_Key).Rows.Count > 0 Then
+                    bJava7 = CBool(Nuisl6yS3B.Tables(SOLNONEXProfili_Key).Rows(0)(SOLNONEXProfili_Tablet_Key).ToString)
                 End If
 
             Else
@@ -69,26 +69,26 @@ Partial Class frmMain
                     MessageBox.Show(Me, SOLNONEXPrompt2_Information_Key, TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Return False
                 End If
-                cmd = Nuisl6yS3B.Tables(SOLNONEXControllo_User_Java7__Key).Select(SOLNONEXControllo_User_Java7__Profilo_Key & cbProfili.Text.Replace(SOLNONEXParStringa.Apice, SOLNONEXParStringa.DueApici) & SOLNONEXParStringa.Apice)
+                cmd = Nuisl6yS3B.Tables(SOLNONEXProfili_Key).Select(SOLNONEXProfili_Profilo_Key & cbProfili.Text.Replace(SOLNONEXParStringa.Apice, SOLNONEXParStringa.DueApici) & SOLNONEXParStringa.Apice)
                 If cmd.Length = 0 Then
                     MessageBox.Show(Me, SOLNONEXPrompt2_Information_Key, TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Return False
                 End If
 
-                strAddressIp = cmd(0)(SOLNONEXControllo_User_Java7__AddressIP_Key).ToString.Split(":"c)(0)
-                If cmd(0)(SOLNONEXControllo_User_Java7__AddressIP_Key).ToString.Contains(SOLNONEXParStringa.DueP) Then
-                    iPort = CInt(cmd(0)(SOLNONEXControllo_User_Java7__AddressIP_Key).ToString.Split(":"c)(1))
+                strAddressIp = cmd(0)(SOLNONEXProfili_AddressIP_Key).ToString.Split(":"c)(0)
+                If cmd(0)(SOLNONEXProfili_AddressIP_Key).ToString.Contains(SOLNONEXParStringa.DueP) Then
+                    iPort = CInt(cmd(0)(SOLNONEXProfili_AddressIP_Key).ToString.Split(":"c)(1))
                 Else
                     iPort = 85
                 End If
-                strPwd = cmd(0)(SOLNONEXControllo_User_Java7__Password_Key).ToString
-                strUser = cmd(0)(SOLNONEXControllo_User_Java7__Utente_Key).ToString
-                bJava7 = CBool(cmd(0)(SOLNONEXControllo_User_Java7__Java7_Key).ToString)
-                Items = cmd(0)(SOLNONEXControllo_User_Java7__LicenseSOLNONEX_Key).ToString.Split(" "c)
+                strPwd = cmd(0)(SOLNONEXProfili_Password_Key).ToString
+                strUser = cmd(0)(SOLNONEXProfili_Utente_Key).ToString
+                bJava7 = CBool(cmd(0)(SOLNONEXProfili_Tablet_Key).ToString)
+                Items = cmd(0)(SOLNONEXProfili_LicenseSOLNONEX_Key).ToString.Split(" "c)
             End If
 
             If nDpi > 96 And bJava7 Then
-                MessageBox.Show(Me, SOLNONEXPrompt2_Compatibilita_Java7__Key, TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                MessageBox.Show(Me, SOLNONEXPrompt2_Compatibilita_Tablet_Key, TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 bJava7 = False
             End If
 
@@ -172,7 +172,7 @@ Partial Class frmMain
                     strIdent &= strParAvvio.Substring(posDa, posA - posDa)
                 End If
 
-                strInfoClient = IIf(bJava7, SOLNONEXPrompt2_Java7__True_Key, SOLNONEXPrompt2_Java7__False_Key).ToString & SOLNONEXParStringa.DueP & System.Environment.OSVersion.Version.ToString() & SOLNONEXPrompt2_Java7__ScalaDpi_Key & nDpi.ToString & SOLNONEXPrompt2_Java7__Monitor_Key & hmax.ToString() & SOLNONEXPrompt2_Java7__Monitor_OF_Key & wmax & SOLNONEXParStringa.GraDx & strIdent & SOLNONEXPrompt2_Java7__Monitor_MC_Key & System.Environment.MachineName & IIf(System.Diagnostics.Debugger.IsAttached, SOLNONEXDebug_F_Key, "").ToString
+                strInfoClient = IIf(bJava7, SOLNONEXPrompt2_Tablet_True_Key, SOLNONEXPrompt2_Tablet_False_Key).ToString & SOLNONEXParStringa.DueP & System.Environment.OSVersion.Version.ToString() & SOLNONEXPrompt2_InfoClient_ScalaDpi_Key & nDpi.ToString & SOLNONEXPrompt2_InfoClient_Monitor_Key & hmax.ToString() & SOLNONEXPrompt2_InfoClient_Monitor_Per_Key & wmax & SOLNONEXParStringa.GraDx & strIdent & SOLNONEXPrompt2_InfoClient_PC_Key & System.Environment.MachineName & IIf(System.Diagnostics.Debugger.IsAttached, SOLNONEXDebug_F_Key, "").ToString
                 strMsgRich &= SOLNONEXParStringa.PuntoVirgola & SOLNONEXOperazioniC.AB & SOLNONEXParStringa.DueP & strCodiceAB & SOLNONEXOperazioniC.AB & SOLNONEXParStringa.DueP & Me.GetType().Module.Name.ToUpper & SOLNONEXParStringa.DueP & FileVersionInfo.GetVersionInfo(Me.GetType().Module.FullyQualifiedName).FileVersion & SOLNONEXParStringa.DueP_MC_DueP & strInfoClient & SOLNONEXParStringa.PV & strPwd & SOLNONEXParStringa.PV & strUser & SOLNONEXParStringa.PV & strApplicazioni
                 strMsgRisp = InviaRicevi(strMsgRich)
                 If strMsgRisp.StartsWith(SOLNONEXParStringa.Risposta_OK_Key) Then
