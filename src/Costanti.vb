@@ -251,7 +251,7 @@ Public Module CostantiProgramma
     Public Const SOLNONEXPrompt2_InfoClient_Monitor_Per_Key As String = "x"
     Public Const SOLNONEXPrompt2_InfoClient_PC_Key As String = ",PC="
     Public Const SOLNONEXDebug_F_Key As String = ",DEBUG"
-    Public Const SOLNONEXPromptConnessione_E17_21_Key_I As String = "Connesso: "
+    Public Const SOLNONEXPromptConnessione_Connesso_Key As String = "Connesso: "
     ' Texts of the exceptions that mean the server can't be reached (host, port, no reply), as
     ' Mono words them.
     Public Const SOLNONEXPrompt2_Server_Key As String = "Could not resolve host"

@@ -179,11 +179,11 @@ Partial Class frmMain
                     posA = strMsgRisp.IndexOf(SOLNONEXParStringa.PV, 6) + 1
                     If strMsgRisp.Substring(5, posA - 6).Contains(SOLNONEXParStringa.DueP) Then
                         strIdSessione = strMsgRisp.Substring(5, posA - 6)
-                        lbStato.Text = SOLNONEXPromptConnessione_E17_21_Key_I & strIdSessione.Substring(strIdSessione.IndexOf(SOLNONEXParStringa.DueP) + 1)
+                        lbStato.Text = SOLNONEXPromptConnessione_Connesso_Key & strIdSessione.Substring(strIdSessione.IndexOf(SOLNONEXParStringa.DueP) + 1)
                         strIdSessione = strIdSessione.Substring(0, strIdSessione.IndexOf(SOLNONEXParStringa.DueP))
                     Else
                         strIdSessione = ""
-                        lbStato.Text = SOLNONEXPromptConnessione_E17_21_Key_I & strMsgRisp.Substring(5, posA - 6)
+                        lbStato.Text = SOLNONEXPromptConnessione_Connesso_Key & strMsgRisp.Substring(5, posA - 6)
                     End If
 
                     posA = strMsgRisp.IndexOf(SOLNONEXOperazioniC.Versione & SOLNONEXParStringa.Uguale)
