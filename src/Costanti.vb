@@ -292,10 +292,10 @@ Public Module CostantiProgramma
     ''' <summary>Two characters before the "name|id" key at the end of an open-screens list entry.</summary>
     Public Const cARROW As String = " ["
     Public Const cLBTITLE As String = "lbCaption"
-    Public Const cQUOTE As String = "#ARROW#"
-    Public Const cREPLACE As String = "#CR#"
+    Public Const cARROW_TAG As String = "#ARROW#"
+    Public Const cCR_TAG As String = "#CR#"
     Public Const cCR As String = vbCrLf
-    Public Const cINAPOSTROFI_HOX As String = "#APOS#"
+    Public Const cINAPOSTROFI_TAG As String = "#APOS#"
     Public Const cINAPOSTROFI As String = "'"
     Public Const cIDENTIFICATIVO_UPARROW As String = "^"
     Public Const cTABREPLACE As String = "&"

@@ -313,7 +313,7 @@ Partial Public Class frmMain
     End Sub
     Public Sub SetText(ctrl As Control, strValue As String)
         ' Decodes the placeholder tokens before any control-specific handling.
-        strValue = strValue.Replace(cQUOTE, cARROW).Replace(cREPLACE, cCR).Replace(cINAPOSTROFI_HOX, cINAPOSTROFI)
+        strValue = strValue.Replace(cARROW_TAG, cARROW).Replace(cCR_TAG, cCR).Replace(cINAPOSTROFI_TAG, cINAPOSTROFI)
         Select Case ctrl.GetType().ToString
             Case "SytaVan.NTSUIFORM"
                 If strValue.Contains(cIDENTIFICATIVO_UPARROW) Then

@@ -173,7 +173,7 @@ Partial Public Class ServerApplicativo
 
     ''' <summary>A TEXT line: line breaks travel as #CR#, which the client's SetText turns back.</summary>
     Private Shared Function Testo(strFormControllo As String, strValore As String) As String
-        Return strFormControllo & "|TEXT=" & strValore.Replace(vbCrLf, cREPLACE).Replace(Chr(13), cREPLACE).Replace(Chr(10), cREPLACE)
+        Return strFormControllo & "|TEXT=" & strValore.Replace(vbCrLf, cCR_TAG).Replace(Chr(13), cCR_TAG).Replace(Chr(10), cCR_TAG)
     End Function
 
     ''' <summary>The last value received for a control of the event's screen, else its TEXT in the
