@@ -314,9 +314,9 @@ Public Module CostantiProgramma
     Public Const csSOLNONEXParam5 As String = "|"
     ''' <summary>Six characters before a file's content in a reply.</summary>
     Public Const csSOLNONEXFileContent As String = "#FILE#"
-    Public Const csSlash As String = "%26"
+    Public Const csANDUrl As String = "%26"
     Public Const csAND As String = "&"
-    Public Const csEnterBase64 As String = "%2B"
+    Public Const csPlusUrl As String = "%2B"
     Public Const csPlus As String = "+"
     ''' <summary>The name suffix of the toolbar panels: the command panels ("_CC") that CreaChild
     ''' hands to DisponiComandiToolbar.</summary>

@@ -156,7 +156,7 @@ Partial Public Class frmMain
         strAppoggio = ""
       End If
       If strAppoggio.Trim <> "" Then
-        strAppoggio = strAppoggio.Replace(csSlash, csAND).Replace(csEnterBase64, csPlus).Replace(Chr(172), Chr(10))
+        strAppoggio = strAppoggio.Replace(csANDUrl, csAND).Replace(csPlusUrl, csPlus).Replace(Chr(172), Chr(10))
         Dim bytes As Byte() = New Byte(strAppoggio.Length - 1) {}
 
         For i As Integer = 0 To strAppoggio.Length - 1

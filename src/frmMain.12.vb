@@ -333,7 +333,7 @@ Partial Public Class frmMain
             Else
                 ' Only absolute addresses are accepted; a relative one throws UriFormatException,
                 ' which is shown in the message box below.
-                CType(ctrl, ZALLAVEXWebBrowser).Url = New System.Uri(strValue.Replace(csSlash, csAND).Replace(csEnterBase64, csPlus), UriKind.Absolute)
+                CType(ctrl, ZALLAVEXWebBrowser).Url = New System.Uri(strValue.Replace(csANDUrl, csAND).Replace(csPlusUrl, csPlus), UriKind.Absolute)
             End If
         Catch ex As Exception
             ' Errors are shown with their full text under the TTLMSG caption and are not rethrown.
@@ -343,7 +343,7 @@ Partial Public Class frmMain
     Public Sub WebDocText(ByVal ctrl As Control, ByVal strValue As String)
         Try
             CType(ctrl, ZALLAVEXWebBrowser).Stop()
-            strValue = strValue.Replace(csSlash, csAND).Replace(csEnterBase64, csPlus)
+            strValue = strValue.Replace(csANDUrl, csAND).Replace(csPlusUrl, csPlus)
             ' Without a Document there is nothing to write into, so a navigation is started first
             ' to create one.
             If CType(ctrl, ZALLAVEXWebBrowser).Document Is Nothing Then

@@ -116,7 +116,7 @@ Partial Public Class ServerApplicativo
     ''' <summary>
     ''' PlaySound's request "form|id|control???path" (the path of a SOUND=path?name the server
     ''' sent): csSOLNONEXFileContent and the file of that name in CartellaFile, with "&amp;", "+"
-    ''' and Chr(10) written as PlaySound reads them back (csSlash, csEnterBase64, Chr(172)).
+    ''' and Chr(10) written as PlaySound reads them back (csANDUrl, csPlusUrl, Chr(172)).
     ''' </summary>
     Private Function Suono(strRichiesta As String) As String
         Dim strPercorso As String = strRichiesta.Substring(strRichiesta.IndexOf("???") + 3)
@@ -133,7 +133,7 @@ Partial Public Class ServerApplicativo
             sb.Append(ChrW(b))
         Next
         Scrivi("   sending sound " & strFile & " (" & data.Length & " bytes)")
-        Return csSOLNONEXFileContent & sb.ToString.Replace(csAND, csSlash).Replace(csPlus, csEnterBase64).Replace(Chr(10), Chr(172))
+        Return csSOLNONEXFileContent & sb.ToString.Replace(csAND, csANDUrl).Replace(csPlus, csPlusUrl).Replace(Chr(10), Chr(172))
     End Function
 
     ''' <summary>
