@@ -98,7 +98,7 @@ Public NotInheritable Class ConstSession
     Public Const EscapeNewDelimitedKey As String = ChrW(4)
     Public Const EscapeNewDelimitedKey2 As String = "|"
     ''' <summary>The parent of a tree node that sits at the root.</summary>
-    Public Const StringaVuota As String = "(root)"
+    Public Const NodoRadice As String = "(root)"
     Public NotInheritable Class TipoControllo
         Public Const Numerico As String = NTSCLNField.Field_Number
     End Class

@@ -274,7 +274,7 @@ Partial Public Class frmMain
             node.Text = "" & values(5).Replace(ConstSession.BreakNotifyKey, "")
             node.ImageIndex = CInt(values(6))
             node.SelectedImageIndex = CInt(values(7))
-            If values(1).StartsWith(ConstSession.StringaVuota) Then
+            If values(1).StartsWith(ConstSession.NodoRadice) Then
                 treeMain.Nodes.Add(node)
             Else
                 ' Find searches all levels. A parent must match both name and Tag, and with no

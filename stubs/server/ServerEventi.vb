@@ -156,7 +156,7 @@ Partial Public Class ServerApplicativo
             Case "liColori SELECT"
                 oConn.Valori(strForm & ev.Controllo) = ev.Valore
             Case "tvArchivio BUILTONCREATION"
-                Return String.Join(Chr(10), Archivio.Select(Function(a) strForm & "tvArchivio|INSERT?" & If(a(1) = "", ConstSession.StringaVuota, a(1)) & "??" & a(0) & "??" & a(2) & "?0?0"))
+                Return String.Join(Chr(10), Archivio.Select(Function(a) strForm & "tvArchivio|INSERT?" & If(a(1) = "", ConstSession.NodoRadice, a(1)) & "??" & a(0) & "??" & a(2) & "?0?0"))
             Case "tvArchivio CLICK"
                 ' "tag|button": the node is renamed with the number of times it was clicked.
                 Dim strNodo As String = ev.Valore.Split("|"c)(0)
