@@ -311,7 +311,7 @@ Public Module CostantiProgramma
     ''' <summary>Between StartupPath and a kept picture or sound: "/", which Windows takes too, since
     ''' Mono's native picture loading and saving (Image.FromFile, Bitmap.Save) ignore MONO_IOMAP.</summary>
     Public Const csSOLNONEXPath As String = "/"
-    Public Const csSOLNONEXParam5 As String = "|"
+    Public Const csSOLNONEXSeparatore As String = "|"
     ''' <summary>Six characters before a file's content in a reply.</summary>
     Public Const csSOLNONEXFileContent As String = "#FILE#"
     Public Const csANDUrl As String = "%26"

@@ -146,7 +146,7 @@ Partial Public Class frmMain
     Else
       Dim strIdRic As String = ""
 
-      strIdRic = oFrm.Name & csSOLNONEXParam5 & oFrm.nIstanceID & csSOLNONEXParam5 & ctrl.Name & "???" & strPath
+      strIdRic = oFrm.Name & csSOLNONEXSeparatore & oFrm.nIstanceID & csSOLNONEXSeparatore & ctrl.Name & "???" & strPath
       strAppoggio = InviaRicevi(strIdRic)
       intPos = strAppoggio.IndexOf(csSOLNONEXFileContent)
       If intPos > -1 Then
