@@ -16,7 +16,7 @@ Public NotInheritable Class SOLNONEXParStringa
     Public Const Con_Slash As String = "/"
     Public Const Uguale As String = "="
     ''' <summary>A space written in a start string that arrives from a link.</summary>
-    Public Const Vuoto As String = "%20"
+    Public Const SpazioUrl As String = "%20"
     Public Const Sconosciuto As String = "?"
     Public Const NullChar As String = "NULL"
     ''' <summary>What frmPwd leaves after Cancel: an empty answer ends the login.</summary>

@@ -42,7 +42,7 @@ Partial Class frmMain
             iContatoreB = 0
 
             If strParAvvio = SOLNONEXParStringa.Sconosciuto Then strParAvvio = ""
-            strParAvvio = strParAvvio.Trim.Replace(SOLNONEXParStringa.Vuoto, SOLNONEXParStringa.Spazio)
+            strParAvvio = strParAvvio.Trim.Replace(SOLNONEXParStringa.SpazioUrl, SOLNONEXParStringa.Spazio)
             If strParAvvio <> "" And Not strParAvvio.StartsWith(SOLNONEXParStringa.Con_Slash) Then
 
                 posDa = strParAvvio.IndexOf(SOLNONEXParStringa.DueP)
