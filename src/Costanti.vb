@@ -137,7 +137,7 @@ Public NotInheritable Class NTSCLNMaskST
     Public Const varDD_MM_YY As String = "DD/MM/YY"
     Public Const varDD_Mmm_YYYY As String = "DD/MMM/YYYY"
     Public Const varDD_MM_YYYY As String = "dd/MM/yyyy"
-    Public Const varYY As String = "yyyy"
+    Public Const varYYYY As String = "yyyy"
 End Class
 
 Public NotInheritable Class NTSCLNMaskT

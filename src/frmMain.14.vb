@@ -161,7 +161,7 @@ Partial Public Class frmMain
                             ' example, "d.M.yyyy" becomes "dd.M.yyyy".
                             If DtFrmt.IndexOf("dd") = -1 Then DtFrmt = DtFrmt.Replace("d", "dd")
                         Case NTSCLNMaskSmartBtnST.varBtnY
-                            DtFrmt = NTSCLNMaskST.varYY
+                            DtFrmt = NTSCLNMaskST.varYYYY
                         Case NTSCLNMaskST.varDD_Mmm_YYYY
                             DtFrmt = NTSCLNMaskST.varDD_MM_YYYY
                         Case NTSCLNMaskT.varDD_MM_YY_HH_MM
