@@ -6,7 +6,7 @@ Imports System.IO
 Public Class ZALLAVEXGrid
     Inherits DevExpress.XtraGrid.GridControl
     Public oView As ZALLAVEXGridView = Nothing
-    Public xxMenu As SOLNONEXGrMenuVert
+    Public oMenuVert As SOLNONEXGrMenuVert
 
     Public Sub New()
         MyBase.New()

@@ -366,12 +366,12 @@ Public Class ZALLAVEXGridView
         Me.OptionsView.GroupFooterShowMode = GroupFooterShowMode.Hidden
 
 
-        If Not Me.GridControl Is Nothing AndAlso Not DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu Is Nothing Then
-            DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.lbSf.BorderStyle = BorderStyle.None
-            DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.lbSft.BorderStyle = BorderStyle.None
+        If Not Me.GridControl Is Nothing AndAlso Not DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert Is Nothing Then
+            DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.lbSf.BorderStyle = BorderStyle.None
+            DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.lbSft.BorderStyle = BorderStyle.None
 
-            DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.lbSf.BackColor = DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.BackColor
-            DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.lbSft.BackColor = DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.BackColor
+            DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.lbSf.BackColor = DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.BackColor
+            DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.lbSft.BackColor = DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.BackColor
 
 
         End If
@@ -428,16 +428,16 @@ Public Class ZALLAVEXGridView
         End If
 
 
-        If Not Me.GridControl Is Nothing AndAlso Not DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu Is Nothing Then
+        If Not Me.GridControl Is Nothing AndAlso Not DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert Is Nothing Then
             If Not bVistotali Then
-                DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.lbSf.BorderStyle = BorderStyle.FixedSingle
-                DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.lbSft.BorderStyle = BorderStyle.None
+                DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.lbSf.BorderStyle = BorderStyle.FixedSingle
+                DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.lbSft.BorderStyle = BorderStyle.None
             Else
-                DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.lbSf.BorderStyle = BorderStyle.None
-                DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.lbSft.BorderStyle = BorderStyle.FixedSingle
+                DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.lbSf.BorderStyle = BorderStyle.None
+                DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.lbSft.BorderStyle = BorderStyle.FixedSingle
             End If
-            DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.lbSf.BackColor = DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.BackColor
-            DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.lbSft.BackColor = DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.BackColor
+            DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.lbSf.BackColor = DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.BackColor
+            DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.lbSft.BackColor = DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.BackColor
         End If
 
         ' The sort saved by DisableColumnSortFilter is reapplied. The string is kept, so a later
@@ -1251,10 +1251,10 @@ Public Class ZALLAVEXGridView
 
             End If
 
-            If Not DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu Is Nothing Then
+            If Not DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert Is Nothing Then
 
-                If Not (DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.Top = CInt(DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.Tag)) Then
-                    DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.Top = CInt(DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.Tag)
+                If Not (DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.Top = CInt(DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.Tag)) Then
+                    DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.Top = CInt(DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.Tag)
                 End If
 
             End If
@@ -1266,14 +1266,14 @@ Public Class ZALLAVEXGridView
             Else
                 Me.OptionsView.ShowGroupPanel = True
             End If
-            If Not DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu Is Nothing Then
+            If Not DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert Is Nothing Then
                 If Me.GroupCount = 1 Then
-                    DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.Top = CInt(DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.Tag) + 21
+                    DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.Top = CInt(DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.Tag) + 21
                 Else
                     ' Tag holds the menu's base Top. One group moves the menu down 21 px. More
                     ' groups add 12 plus 10.5 per group, with CInt rounding halves to even: 2
                     ' groups give +33, and 3 groups give 12 + 32 = +44.
-                    DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.Top = CInt(DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.Tag) + 12 + CInt(Me.GroupCount * 10.5)
+                    DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.Top = CInt(DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.Tag) + 12 + CInt(Me.GroupCount * 10.5)
                 End If
             End If
 

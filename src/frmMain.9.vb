@@ -309,27 +309,27 @@ Partial Public Class frmMain
                                 ' A GRID command needs oFormBack to be set already, either by an
                                 ' earlier FORM command or by oForm.
                                 If oFormBack.Name <> "frmMenu1" Then
-                                    CType(oCtl, ZALLAVEXGrid).xxMenu = New SOLNONEXGrMenuVert()
+                                    CType(oCtl, ZALLAVEXGrid).oMenuVert = New SOLNONEXGrMenuVert()
 
-                                    CType(oCtl, ZALLAVEXGrid).xxMenu.nDpi = nDpi
+                                    CType(oCtl, ZALLAVEXGrid).oMenuVert.nDpi = nDpi
 
-                                    CType(oCtl, ZALLAVEXGrid).xxMenu.Parent = oCtl
-                                    CType(oCtl, ZALLAVEXGrid).xxMenu.grvParent = CType(oCtl, ZALLAVEXGrid).oView
-                                    CType(oCtl, ZALLAVEXGrid).xxMenu.Left = 0
-                                    CType(oCtl, ZALLAVEXGrid).xxMenu.Top = NN(24)
+                                    CType(oCtl, ZALLAVEXGrid).oMenuVert.Parent = oCtl
+                                    CType(oCtl, ZALLAVEXGrid).oMenuVert.grvParent = CType(oCtl, ZALLAVEXGrid).oView
+                                    CType(oCtl, ZALLAVEXGrid).oMenuVert.Left = 0
+                                    CType(oCtl, ZALLAVEXGrid).oMenuVert.Top = NN(24)
                                     ' The menu height ends up two NN(22) steps below the grid
                                     ' height. With a grid 300 high and NN(22) = 22, that gives
                                     ' 256. The top and bottom anchors keep that gap when the grid
                                     ' resizes.
-                                    CType(oCtl, ZALLAVEXGrid).xxMenu.Height = CType(oCtl, ZALLAVEXGrid).Height - NN(22)
-                                    CType(oCtl, ZALLAVEXGrid).xxMenu.Height -= NN(22)
+                                    CType(oCtl, ZALLAVEXGrid).oMenuVert.Height = CType(oCtl, ZALLAVEXGrid).Height - NN(22)
+                                    CType(oCtl, ZALLAVEXGrid).oMenuVert.Height -= NN(22)
                                     ' The width equals the indicator width, so the menu covers the
                                     ' indicator column.
-                                    CType(oCtl, ZALLAVEXGrid).xxMenu.Width = CType(oCtl, ZALLAVEXGrid).oView.IndicatorWidth
-                                    CType(oCtl, ZALLAVEXGrid).xxMenu.RiposizionaControlli(NN(22))
-                                    CType(oCtl, ZALLAVEXGrid).xxMenu.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left
-                                    CType(oCtl, ZALLAVEXGrid).xxMenu.BackColor = oFormBack.BackColor
-                                    CType(oCtl, ZALLAVEXGrid).xxMenu.BorderStyle = BorderStyle.None
+                                    CType(oCtl, ZALLAVEXGrid).oMenuVert.Width = CType(oCtl, ZALLAVEXGrid).oView.IndicatorWidth
+                                    CType(oCtl, ZALLAVEXGrid).oMenuVert.RiposizionaControlli(NN(22))
+                                    CType(oCtl, ZALLAVEXGrid).oMenuVert.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left
+                                    CType(oCtl, ZALLAVEXGrid).oMenuVert.BackColor = oFormBack.BackColor
+                                    CType(oCtl, ZALLAVEXGrid).oMenuVert.BorderStyle = BorderStyle.None
                                 End If
                                 'FINE NO214
 
@@ -784,7 +784,7 @@ Partial Public Class frmMain
                     Case "GRIDSHOWINDICATOR"
                         CType(CType(oCtl, ZALLAVEXGrid).DefaultView, ZALLAVEXGridView).OptionsView.ShowIndicator = CBool(valore)
                         'NO214
-                        If CType(oCtl, ZALLAVEXGrid).xxMenu IsNot Nothing Then CType(oCtl, ZALLAVEXGrid).xxMenu.Visible = CBool(valore)
+                        If CType(oCtl, ZALLAVEXGrid).oMenuVert IsNot Nothing Then CType(oCtl, ZALLAVEXGrid).oMenuVert.Visible = CBool(valore)
 
                     Case "GRIDSHOWCOLUMNHEADER"
                         CType(CType(oCtl, ZALLAVEXGrid).DefaultView, ZALLAVEXGridView).OptionsView.ShowColumnHeaders = CBool(valore)

@@ -34,8 +34,8 @@ Public Class GridTests
         g.oView.OptionsView.ShowGroupPanel = False
         g.oView.IndicatorWidth = 16
         g.DataSource = New BindingSource With {.DataSource = New DataTable("Righe")}
-        g.xxMenu = New SOLNONEXGrMenuVert With {.Parent = g, .grvParent = g.oView, .Top = 24, .Width = 16}
-        g.xxMenu.RiposizionaControlli(22)
+        g.oMenuVert = New SOLNONEXGrMenuVert With {.Parent = g, .grvParent = g.oView, .Top = 24, .Width = 16}
+        g.oMenuVert.RiposizionaControlli(22)
         If colonne Then
             For Each c In {"S;NAME=cod;INDEX=0;WIDTH=80;TEXT=Codice", "S;NAME=des;INDEX=1;WIDTH=200;TEXT=Descrizione", "Number;NAME=qta;INDEX=2;WIDTH=90;TEXT=Quantita",
                            "S;NAME=hid;INDEX=3;WIDTH=90;TEXT=Nascosta", "Number;NAME=prz;INDEX=3;WIDTH=90;TEXT=Prezzo"}
@@ -190,9 +190,9 @@ Public Class GridTests
         Dim g = Griglia(3)
         g.oView.Columns("cod").Group()
         Assert.Equal(1, g.oView.GroupCount)
-        Assert.Equal(24 + 21, g.xxMenu.Top)
+        Assert.Equal(24 + 21, g.oMenuVert.Top)
         g.oView.ClearGrouping()
-        Assert.Equal(24, g.xxMenu.Top)
+        Assert.Equal(24, g.oMenuVert.Top)
     End Sub
 
     Private Shared Function Esegui(obj As Object, nome As String, ParamArray args() As Object) As Object
