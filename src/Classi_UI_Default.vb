@@ -421,16 +421,16 @@ Public Class SoftKeyboard
     ''' Nothing until either keyboard method is first called. After that it caches whether the
     ''' machine reports itself as a tablet PC.
     ''' </summary>
-    Shared IsYet As Boolean?
+    Shared bIsTabletPC As Boolean?
 
     '-------------------------------------------------------------------------------
     Public Shared Sub ShowKeyboard()
-        If IsYet Is Nothing Then
+        If bIsTabletPC Is Nothing Then
             Dim SM_TABLETPC As Integer = 86
-            IsYet = GetSystemMetrics(SM_TABLETPC) <> 0
+            bIsTabletPC = GetSystemMetrics(SM_TABLETPC) <> 0
         End If
 
-        If IsYet Then
+        If bIsTabletPC Then
             ' Failures in process lookup or start are ignored, so showing the keyboard never
             ' throws.
             Try
@@ -454,11 +454,11 @@ Public Class SoftKeyboard
     '-------------------------------------------------------------------------------
     Public Shared Sub hideKeyBoard()
         'Gestione Keyboard
-        If IsYet Is Nothing Then
+        If bIsTabletPC Is Nothing Then
             Dim SM_TABLETPC As Integer = 86
-            IsYet = GetSystemMetrics(SM_TABLETPC) <> 0
+            bIsTabletPC = GetSystemMetrics(SM_TABLETPC) <> 0
         End If
-        If IsYet Then
+        If bIsTabletPC Then
             Dim hwnd As Integer = FindWindow("IPTip_Main_Window", "")
             ' WM_SYSCOMMAND with SC_CLOSE closes the keyboard window. It is only sent when that
             ' window exists.
