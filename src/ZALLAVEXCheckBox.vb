@@ -4,7 +4,7 @@ Public Class ZALLAVEXCheckBox
     Private cOriginalForeColor As System.Drawing.Color
 
 
-    Private Sub SOLNONEXRadioButton_Enter(sender As Object, e As EventArgs) Handles Me.Enter
+    Private Sub ZALLAVEXCheckBox_Enter(sender As Object, e As EventArgs) Handles Me.Enter
         ' Saved before recolouring so Leave can restore it.
         cOriginalForeColor = Me.ForeColor
         Me.BackColor = System.Drawing.Color.FromArgb(255, 255, 255, 155)
@@ -19,7 +19,7 @@ Public Class ZALLAVEXCheckBox
         SoftKeyboard.hideKeyBoard()
     End Sub
 
-    Private Sub SOLNONEXRadioButton_Leave(sender As Object, e As EventArgs) Handles Me.Leave
+    Private Sub ZALLAVEXCheckBox_Leave(sender As Object, e As EventArgs) Handles Me.Leave
         ' The background always goes back to transparent, not to any earlier colour.
         Me.BackColor = System.Drawing.Color.Transparent
         Me.ForeColor = cOriginalForeColor
