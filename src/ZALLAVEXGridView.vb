@@ -77,12 +77,12 @@ Public Class ZALLAVEXGridView
         g.Dispose()
 
         Dim skin As DevExpress.Skins.Skin = DevExpress.Skins.GridSkins.GetSkin(Me.LookAndFeel.ActiveLookAndFeel)
-        Dim d As DevExpress.Skins.SkinElement
-        d = skin.Item(DevExpress.Skins.GridSkins.SkinSmartFilterButton)
-        d.Image.SetImage(bit, Color.Red)
+        Dim skinElement As DevExpress.Skins.SkinElement
+        skinElement = skin.Item(DevExpress.Skins.GridSkins.SkinSmartFilterButton)
+        skinElement.Image.SetImage(bit, Color.Red)
 
-        d = skin.Item(DevExpress.Skins.GridSkins.SkinSortShape)
-        If Not d.Image Is Nothing Then d.Image.SetImage(bit, Color.Red)
+        skinElement = skin.Item(DevExpress.Skins.GridSkins.SkinSortShape)
+        If Not skinElement.Image Is Nothing Then skinElement.Image.SetImage(bit, Color.Red)
 
     End Sub
 
@@ -653,8 +653,8 @@ Public Class ZALLAVEXGridView
         'devo disegnare I filter button e order button
         Dim nHeightBtn As Integer = 36
         Dim nWidthBtn As Integer = 20
-        Dim nStartBtnX As Integer = 10
-        Dim nStartBtnY As Integer = 16
+        Dim nTopBtn As Integer = 10
+        Dim nIconSize As Integer = 16
 
 
         Dim imgBack As Image = Nothing
@@ -665,23 +665,23 @@ Public Class ZALLAVEXGridView
             ' Icon edge length by DPI. 96, 120 and any value not listed keep the default of 16 px.
             Select Case nDpi
                 Case 144
-                    nStartBtnY = 18
+                    nIconSize = 18
                 Case 168
-                    nStartBtnY = 20
+                    nIconSize = 20
                 Case 192
-                    nStartBtnY = 22
+                    nIconSize = 22
                 Case 216
-                    nStartBtnY = 26
+                    nIconSize = 26
                 Case 240
-                    nStartBtnY = 30
+                    nIconSize = 30
                 Case 288
-                    nStartBtnY = 40
+                    nIconSize = 40
                 Case 336
-                    nStartBtnY = 60
+                    nIconSize = 60
             End Select
             ' The drawing code below relies on the order of these images: 0 is filter, 1 is
             ' ascending, 2 is descending.
-            imgHeaderIcons.ImageSize = New Size(nStartBtnY, nStartBtnY)
+            imgHeaderIcons.ImageSize = New Size(nIconSize, nIconSize)
             imgHeaderIcons.Images.Add(My.Resources.BlackChangeConditions)
             imgHeaderIcons.Images.Add(My.Resources.iconfinder_Sort_Ascending_64)
             imgHeaderIcons.Images.Add(My.Resources.iconfinder_Sort_Descending_64)
@@ -695,11 +695,11 @@ Public Class ZALLAVEXGridView
             Case 96
                 nHeightBtn = 16
                 nWidthBtn = 20
-                nStartBtnX = 3
+                nTopBtn = 3
             Case 120
                 nHeightBtn = 16
                 nWidthBtn = 20
-                nStartBtnX = 2
+                nTopBtn = 2
             Case 216
                 nHeightBtn = 60
                 nWidthBtn = 30
@@ -718,9 +718,9 @@ Public Class ZALLAVEXGridView
             If TypeOf element.ElementInfo Is DevExpress.XtraEditors.Drawing.GridFilterButtonInfoArgs Then
                 If Not element.Visible Then Continue For
                 ' The filter icon sits 40 px left of the header's right edge plus a DPI
-                ' correction, with nStartBtnX as the top offset. At 96 dpi with bounds X=100 and
+                ' correction, with nTopBtn as the top offset. At 96 dpi with bounds X=100 and
                 ' Width=120 this gives X = 220 - 40 + 6 = 186, Y = 3, size 20 x 16.
-                Dim rect As Rectangle = New Rectangle(e.Bounds.Width + e.Bounds.X - 40, nStartBtnX, nWidthBtn, nHeightBtn)
+                Dim rect As Rectangle = New Rectangle(e.Bounds.Width + e.Bounds.X - 40, nTopBtn, nWidthBtn, nHeightBtn)
 
                 Select Case nDpi
                     Case 96
@@ -757,7 +757,7 @@ Public Class ZALLAVEXGridView
                 If Not element.Visible Then Continue For
                 ' Here the size is given as nHeightBtn by nWidthBtn, the reverse of the filter
                 ' icon. At 96 dpi the same header gives X = 200 and a size of 16 x 20.
-                Dim rect As Rectangle = New Rectangle(e.Bounds.Width + e.Bounds.X - 20, nStartBtnX, nHeightBtn, nWidthBtn)
+                Dim rect As Rectangle = New Rectangle(e.Bounds.Width + e.Bounds.X - 20, nTopBtn, nHeightBtn, nWidthBtn)
                 Select Case nDpi
                     Case 96
                         rect.X = rect.X - 0
@@ -823,22 +823,22 @@ Public Class ZALLAVEXGridView
         forma.Width = forma.Width * 1.2D
         ' The checked list is taken as the first child of the popup form's fourth control. The
         ' cast below throws if that layout differs.
-        Dim f As Control = forma.Controls(3).Controls(0)
-        f.Font = New Font(f.Font.Name, f.Font.Size * 1.2F, FontStyle.Regular)
+        Dim oCheckedList As Control = forma.Controls(3).Controls(0)
+        oCheckedList.Font = New Font(oCheckedList.Font.Name, oCheckedList.Font.Size * 1.2F, FontStyle.Regular)
         ' 0.2083... is 20/96, that is 20 px per 96 dpi: 144 dpi gives 30 px and 192 dpi gives 40
         ' px. The Double is rounded when it is assigned to the Integer ItemHeight.
-        DirectCast(f, DevExpress.XtraEditors.CheckedListBoxControl).ItemHeight = 0.20833333333333334 * nDpi
+        DirectCast(oCheckedList, DevExpress.XtraEditors.CheckedListBoxControl).ItemHeight = 0.20833333333333334 * nDpi
         If nDpi < 144 Then Exit Sub
         ' Above 192 dpi the CHECK_ICO_SMALL and quadrato_sq_ms images are used, and from 144 to
         ' 192 dpi the _BIG and _qd_ ones. Below 144 dpi only width, font and item height change.
         If nDpi > 192 Then
-            DirectCast(f, DevExpress.XtraEditors.CheckedListBoxControl).PictureChecked = My.Resources.CHECK_ICO_SMALL
-            DirectCast(f, DevExpress.XtraEditors.CheckedListBoxControl).PictureUnchecked = My.Resources.quadrato_sq_ms
+            DirectCast(oCheckedList, DevExpress.XtraEditors.CheckedListBoxControl).PictureChecked = My.Resources.CHECK_ICO_SMALL
+            DirectCast(oCheckedList, DevExpress.XtraEditors.CheckedListBoxControl).PictureUnchecked = My.Resources.quadrato_sq_ms
         ElseIf nDpi >= 144 Then
-            DirectCast(f, DevExpress.XtraEditors.CheckedListBoxControl).PictureChecked = My.Resources.CHECK_ICO_BIG
-            DirectCast(f, DevExpress.XtraEditors.CheckedListBoxControl).PictureUnchecked = My.Resources.quadrato_qd_ms
+            DirectCast(oCheckedList, DevExpress.XtraEditors.CheckedListBoxControl).PictureChecked = My.Resources.CHECK_ICO_BIG
+            DirectCast(oCheckedList, DevExpress.XtraEditors.CheckedListBoxControl).PictureUnchecked = My.Resources.quadrato_qd_ms
         End If
-        DirectCast(f, DevExpress.XtraEditors.CheckedListBoxControl).CheckStyle = CheckStyles.Style16
+        DirectCast(oCheckedList, DevExpress.XtraEditors.CheckedListBoxControl).CheckStyle = CheckStyles.Style16
     End Sub
 
     Public Overridable Sub SOLNONEXGridView_CustomFilterDialog(sender As Object, e As CustomFilterDialogEventArgs) Handles Me.CustomFilterDialog
