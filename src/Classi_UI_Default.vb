@@ -463,7 +463,7 @@ Public Class SoftKeyboard
             ' WM_SYSCOMMAND with SC_CLOSE closes the keyboard window. It is only sent when that
             ' window exists.
             If hwnd > 0 Then
-                SendMessage(CInt(hwnd), CUInt(WM_SYSCOMMAND), SC_CLOSE, 0)
+                SendMessage(hwnd, CUInt(WM_SYSCOMMAND), SC_CLOSE, 0)
             End If
         End If
     End Sub

@@ -201,7 +201,7 @@ Public Class ZALLAVEXGridView
             End If
         Next
         If lIndex > -1 Then
-            Return DirectCast(clm, ZALLAVEXGridColumn)
+            Return clm
         End If
         Return Nothing
     End Function
@@ -218,7 +218,7 @@ Public Class ZALLAVEXGridView
             End If
         Next
         If lIndex < 99999999 Then
-            Return DirectCast(clm, ZALLAVEXGridColumn)
+            Return clm
         End If
         Return Nothing
     End Function
