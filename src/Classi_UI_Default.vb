@@ -12,7 +12,7 @@ Imports DevExpress.XtraEditors.Repository
 
 Public Class ZALLAVEXGridColumn
 	Inherits GridColumn
-    Private _SOLNONEXTipoColonna As String = "S"
+    Private _SOLNONEXTipoColonna As String = SOLNONEX_TEXT
     Private _SOLNONEXTipoColonnaDateTime As String = "DT"
     Public strZoomTable As String = ""
     Public SOLNONEXSmartArt As Integer = -1

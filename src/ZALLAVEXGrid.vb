@@ -70,7 +70,7 @@ Public Class ZALLAVEXGrid
             End If
             CType(Me.DefaultView, ZALLAVEXGridView).FocusedColumn = hi.Column
             If CType(Me.DefaultView, ZALLAVEXGridView).FocusedColumn Is Nothing Then Exit Sub
-            If CType(CType(Me.DefaultView, ZALLAVEXGridView).FocusedColumn, ZALLAVEXGridColumn).SOLNONEXTipoColonna = "checkbox" Or CType(CType(Me.DefaultView, ZALLAVEXGridView).FocusedColumn, ZALLAVEXGridColumn).SOLNONEXTipoColonna = "button" Then Exit Sub
+            If CType(CType(Me.DefaultView, ZALLAVEXGridView).FocusedColumn, ZALLAVEXGridColumn).SOLNONEXTipoColonna = NTSCLNField.Field_CheckBox Or CType(CType(Me.DefaultView, ZALLAVEXGridView).FocusedColumn, ZALLAVEXGridColumn).SOLNONEXTipoColonna = NTSCLNField.Field_Button Then Exit Sub
             ' The insertion works on the active editor's text, so the editor is opened at the drop
             ' point first; if none opens, the drop is ignored.
             If Me.DefaultView.ActiveEditor Is Nothing Then Me.DefaultView.ShowEditorByMouse()

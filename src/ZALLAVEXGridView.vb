@@ -297,7 +297,7 @@ Public Class ZALLAVEXGridView
     End Sub
 
     Private Sub SOLNONEXGridView_CustomDrawFooterCell(sender As Object, e As FooterCellCustomDrawEventArgs) Handles Me.CustomDrawFooterCell
-        If DirectCast(e.Column, ZALLAVEXGridColumn).SOLNONEXTipoColonna = "Number" Then
+        If DirectCast(e.Column, ZALLAVEXGridColumn).SOLNONEXTipoColonna = NTSCLNField.Field_Number Then
             If IsNumeric(e.Info.Value) Then
                 ' Totals of "Number" columns are formatted as Decimal with the column's own format
                 ' string so they match the cells. With N2 under en-US, 1234.5 shows as 1,234.50.
@@ -308,7 +308,7 @@ Public Class ZALLAVEXGridView
     End Sub
 
     Private Sub SOLNONEXGridView_CustomDrawRowFooterCell(sender As Object, e As FooterCellCustomDrawEventArgs) Handles Me.CustomDrawRowFooterCell
-        If DirectCast(e.Column, ZALLAVEXGridColumn).SOLNONEXTipoColonna = "Number" Then
+        If DirectCast(e.Column, ZALLAVEXGridColumn).SOLNONEXTipoColonna = NTSCLNField.Field_Number Then
             If IsNumeric(e.Info.Value) Then
                 e.Info.DisplayText = CDec(e.Info.Value).ToString(e.Column.DisplayFormat.FormatString)
             End If
@@ -402,7 +402,7 @@ Public Class ZALLAVEXGridView
                 Me.OptionsView.ShowAutoFilterRow = True 'Abilita riga filtro automatico master riga
                 DirectCast(Me.Columns.Item(i), ZALLAVEXGridColumn).OptionsFilter.AutoFilterCondition = DevExpress.XtraGrid.Columns.AutoFilterCondition.Contains
             End If
-            If DirectCast(Me.Columns.Item(i), ZALLAVEXGridColumn).SOLNONEXTipoColonna = "Number" And bVistotali Then
+            If DirectCast(Me.Columns.Item(i), ZALLAVEXGridColumn).SOLNONEXTipoColonna = NTSCLNField.Field_Number And bVistotali Then
                 Me.Columns.Item(i).SummaryItem.DisplayFormat = "Totale = " + Me.Columns.Item(i).DisplayFormat.FormatString + " (Val Count = {2})"
                 Me.Columns.Item(i).SummaryItem.SummaryType = DevExpress.Data.SummaryItemType.Sum
             End If
