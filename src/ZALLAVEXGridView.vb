@@ -867,7 +867,7 @@ Public Class ZALLAVEXGridView
                 Case 3
                     ' The limit stays below the 65,536 rows of a legacy .xls sheet.
                     If RowCount > 65530 Then
-                        MessageBox.Show("Grid superiore alle 65.000 righe !!" & Chr(13) & Chr(10) & "Stamp in Excel Impossibile.", strMsgTitle, MessageBoxButtons.OK, MessageBoxIcon.Information)
+                        MessageBox.Show("Grid superiore alle 65.000 righe !!" & vbCrLf & "Stamp in Excel Impossibile.", strMsgTitle, MessageBoxButtons.OK, MessageBoxIcon.Information)
                         Return False
                     End If
             End Select
@@ -960,7 +960,7 @@ Public Class ZALLAVEXGridView
             ' partial file. If the delete fails, the general message below is shown instead.
             If ex.ToString.ToUpper.IndexOf("WYSIWYG") > -1 Then
                 Try
-                    MessageBox.Show("Impossibile creare file, modificare manualmente le lunghezze dalla griglia visualizzata." & Chr(13) & Chr(10) & "successivamente ripetere l'exportXls.", strMsgTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                    MessageBox.Show("Impossibile creare file, modificare manualmente le lunghezze dalla griglia visualizzata." & vbCrLf & "successivamente ripetere l'exportXls.", strMsgTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     System.IO.File.Delete(strFileExport)
                     Exit Sub
                 Catch
@@ -1050,7 +1050,7 @@ Public Class ZALLAVEXGridView
                     End If
                 Next
                 ' CR LF pairs, lone CRs and lone LFs are removed so each record stays on one line.
-                writer.WriteLine(strrow.Replace(vbCrLf, "").Replace(Chr(13), "").Replace(Chr(10), ""))
+                writer.WriteLine(strrow.Replace(vbCrLf, "").Replace(vbCr, "").Replace(vbLf, ""))
             Next
 
             writer.Flush()
