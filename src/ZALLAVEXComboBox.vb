@@ -13,16 +13,16 @@ Public Class ZALLAVEXComboBox
         Properties.AutoHeight = False
     End Sub
 
-    Private Sub ZALLAVEXComboBox_Enter(e As Object, m As EventArgs) Handles Me.Enter
+    Private Sub ZALLAVEXComboBox_Enter(sender As Object, e As EventArgs) Handles Me.Enter
         ' Pale yellow tint while focused; Leave sets it back to white.
         BackColor = Color.FromArgb(255, 255, 255, 155)
         SoftKeyboard.hideKeyBoard()
     End Sub
-    Private Sub ZALLAVEXComboBox_Leave(e As Object, m As EventArgs) Handles Me.Leave
+    Private Sub ZALLAVEXComboBox_Leave(sender As Object, e As EventArgs) Handles Me.Leave
         BackColor = Color.White
     End Sub
 
-    Private Sub ZALLAVEXComboBox_Popup(e As Object, m As EventArgs) Handles Me.Popup
+    Private Sub ZALLAVEXComboBox_Popup(sender As Object, e As EventArgs) Handles Me.Popup
         PopupForm.ListBox.Font = Font
         ' If the list opens before the control holds focus, only Enter is raised and sizing is
         ' skipped; with no form, the popup is closed instead.
@@ -60,7 +60,7 @@ Public Class ZALLAVEXComboBox
         End If
     End Sub
 
-    Private Sub ZALLAVEXComboBox_MouseDown(e As Object, m As MouseEventArgs) Handles Me.MouseDown
+    Private Sub ZALLAVEXComboBox_MouseDown(sender As Object, e As MouseEventArgs) Handles Me.MouseDown
         If (ModifierKeys And Keys.Control) = Keys.Control Then
             If (ModifierKeys And Keys.Shift) = Keys.Shift Then
                 If Not (ModifierKeys And Keys.Alt) = Keys.Alt Then ' Brutto ma è cosi

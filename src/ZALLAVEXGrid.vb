@@ -14,7 +14,7 @@ Public Class ZALLAVEXGrid
         Me.AllowDrop = True
     End Sub
 
-    Private Sub ZALLAVEXGrid_Leave(e As Object, m As System.EventArgs) Handles Me.Leave
+    Private Sub ZALLAVEXGrid_Leave(sender As Object, e As System.EventArgs) Handles Me.Leave
         If Not (Me.FindForm() Is Nothing) Then
             If Not (CType(Me.FindForm(), frmMain).frmAuto Is Nothing) Then
                 ' The popup stays open when focus has moved into it.
@@ -24,7 +24,7 @@ Public Class ZALLAVEXGrid
     End Sub
 
 
-    Private Sub ZALLAVEXGrid_Click(e As Object, m As System.EventArgs) Handles Me.Click
+    Private Sub ZALLAVEXGrid_Click(sender As Object, e As System.EventArgs) Handles Me.Click
         If Me.Enabled And Me.Visible Then
             If Me.Views.Count > 0 Then
                 Dim column As DevExpress.XtraGrid.Columns.GridColumn = CType(Me.Views(0), ZALLAVEXGridView).FocusedColumn
@@ -42,7 +42,7 @@ Public Class ZALLAVEXGrid
         SoftKeyboard.hideKeyBoard()
     End Sub
 
-    Private Sub ZALLAVEXGrid_VisibleChanged(e As Object, m As System.EventArgs) Handles Me.VisibleChanged
+    Private Sub ZALLAVEXGrid_VisibleChanged(sender As Object, e As System.EventArgs) Handles Me.VisibleChanged
         If Not (Me.FindForm() Is Nothing) And Not Me.Visible Then
             ' As in Leave: the popup is made in frmMain's Shown, so it may not exist yet.
             If Not (CType(Me.FindForm(), frmMain).frmAuto Is Nothing) Then CType(Me.FindForm(), frmMain).frmAuto.Hide()
@@ -50,43 +50,43 @@ Public Class ZALLAVEXGrid
         End If
     End Sub
 
-    Private Sub ZALLAVEXGrid_DragEnter(e As Object, m As System.Windows.Forms.DragEventArgs) Handles Me.DragEnter
-        m.Effect = DragDropEffects.Copy
+    Private Sub ZALLAVEXGrid_DragEnter(sender As Object, e As System.Windows.Forms.DragEventArgs) Handles Me.DragEnter
+        e.Effect = DragDropEffects.Copy
     End Sub
 
-    Private Sub ZALLAVEXGrid_DragDrop(e As Object, m As System.Windows.Forms.DragEventArgs) Handles Me.DragDrop
+    Private Sub ZALLAVEXGrid_DragDrop(sender As Object, e As System.Windows.Forms.DragEventArgs) Handles Me.DragDrop
         Try
 
             If Me.Enabled = False Then Exit Sub
             'Trovo la colonna in cui caccio il file come testo ovvero il path del file stesso
             If Not CType(Me.DefaultView, ZALLAVEXGridView).OptionsBehavior.Editable Then Exit Sub
-            Dim hi As GridHitInfo = Me.DefaultView.CalcHitInfo(Me.PointToClient(New Point(m.X, m.Y)))
-            If hi Is Nothing Then Exit Sub
+            Dim hitInfo As GridHitInfo = Me.DefaultView.CalcHitInfo(Me.PointToClient(New Point(e.X, e.Y)))
+            If hitInfo Is Nothing Then Exit Sub
             ' A drop may only edit the focused row; a drop on any other row is refused with an
             ' error.
-            If hi.RowHandle <> CType(Me.DefaultView, ZALLAVEXGridView).FocusedRowHandle Then
+            If hitInfo.RowHandle <> CType(Me.DefaultView, ZALLAVEXGridView).FocusedRowHandle Then
                 MessageBox.Show("Impossibile modificare contemporaneamente due righe!", "SOLNONEXWin", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
             End If
-            CType(Me.DefaultView, ZALLAVEXGridView).FocusedColumn = hi.Column
+            CType(Me.DefaultView, ZALLAVEXGridView).FocusedColumn = hitInfo.Column
             If CType(Me.DefaultView, ZALLAVEXGridView).FocusedColumn Is Nothing Then Exit Sub
             If CType(CType(Me.DefaultView, ZALLAVEXGridView).FocusedColumn, ZALLAVEXGridColumn).SOLNONEXTipoColonna = NTSCLNField.Field_CheckBox Or CType(CType(Me.DefaultView, ZALLAVEXGridView).FocusedColumn, ZALLAVEXGridColumn).SOLNONEXTipoColonna = NTSCLNField.Field_Button Then Exit Sub
             ' The insertion works on the active editor's text, so the editor is opened at the drop
             ' point first; if none opens, the drop is ignored.
             If Me.DefaultView.ActiveEditor Is Nothing Then Me.DefaultView.ShowEditorByMouse()
             If Me.DefaultView.ActiveEditor Is Nothing Then Exit Sub
-            Dim s As String = ""
-            Dim oObj As Object = m.Data.GetData(DataFormats.FileDrop)
+            Dim strDropText As String = ""
+            Dim oObj As Object = e.Data.GetData(DataFormats.FileDrop)
             If Not (oObj Is Nothing) Then
-                Dim files() As String = m.Data.GetData(DataFormats.FileDrop)
+                Dim files() As String = e.Data.GetData(DataFormats.FileDrop)
                 If files.Length > 0 Then
                     ' Only the first dropped file is used, and its path is uppercased.
-                    s = files(0).ToUpper
+                    strDropText = files(0).ToUpper
                 Else
-                    s = m.Data.GetData(DataFormats.Text).ToString
+                    strDropText = e.Data.GetData(DataFormats.Text).ToString
                 End If
             Else
-                s = m.Data.GetData(DataFormats.Text).ToString
+                strDropText = e.Data.GetData(DataFormats.Text).ToString
             End If
             ' Any editor other than a MemoEdit is handled as a ButtonEdit.
             If Me.DefaultView.ActiveEditor.GetType.ToString <> "DevExpress.XtraEditors.MemoEdit" Then
@@ -95,22 +95,22 @@ Public Class ZALLAVEXGrid
                     If CType(CType(Me.DefaultView, ZALLAVEXGridView).FocusedColumn, ZALLAVEXGridColumn).nMaxLen <> 0 Then
                         ' With nMaxLen 10, text of 6 chars and 2 selected, an 8-char drop gives
                         ' 6+8-2=12 > 10, so it is cut to 10-6+2=6 chars.
-                        If .Text.Length + s.Length - .SelectionLength > CType(CType(Me.DefaultView, ZALLAVEXGridView).FocusedColumn, ZALLAVEXGridColumn).nMaxLen Then
-                            s = s.Substring(0, CType(CType(Me.DefaultView, ZALLAVEXGridView).FocusedColumn, ZALLAVEXGridColumn).nMaxLen - .Text.Length + .SelectionLength)
+                        If .Text.Length + strDropText.Length - .SelectionLength > CType(CType(Me.DefaultView, ZALLAVEXGridView).FocusedColumn, ZALLAVEXGridColumn).nMaxLen Then
+                            strDropText = strDropText.Substring(0, CType(CType(Me.DefaultView, ZALLAVEXGridView).FocusedColumn, ZALLAVEXGridColumn).nMaxLen - .Text.Length + .SelectionLength)
                         End If
                     End If
                     ' The dropped text replaces the current selection, or goes in at the caret
                     ' when nothing is selected.
-                    .Text = .Text.Substring(0, .SelectionStart) & s & .Text.Substring(.SelectionStart + .SelectionLength)
+                    .Text = .Text.Substring(0, .SelectionStart) & strDropText & .Text.Substring(.SelectionStart + .SelectionLength)
                 End With
             Else
                 With CType(Me.DefaultView.ActiveEditor, DevExpress.XtraEditors.MemoEdit)
                     If CType(CType(Me.DefaultView, ZALLAVEXGridView).FocusedColumn, ZALLAVEXGridColumn).nMaxLen <> 0 Then
-                        If .Text.Length + s.Length - .SelectionLength > CType(CType(Me.DefaultView, ZALLAVEXGridView).FocusedColumn, ZALLAVEXGridColumn).nMaxLen Then
-                            s = s.Substring(0, CType(CType(Me.DefaultView, ZALLAVEXGridView).FocusedColumn, ZALLAVEXGridColumn).nMaxLen - .Text.Length + .SelectionLength)
+                        If .Text.Length + strDropText.Length - .SelectionLength > CType(CType(Me.DefaultView, ZALLAVEXGridView).FocusedColumn, ZALLAVEXGridColumn).nMaxLen Then
+                            strDropText = strDropText.Substring(0, CType(CType(Me.DefaultView, ZALLAVEXGridView).FocusedColumn, ZALLAVEXGridColumn).nMaxLen - .Text.Length + .SelectionLength)
                         End If
                     End If
-                    .Text = .Text.Substring(0, .SelectionStart) & s & .Text.Substring(.SelectionStart + .SelectionLength)
+                    .Text = .Text.Substring(0, .SelectionStart) & strDropText & .Text.Substring(.SelectionStart + .SelectionLength)
                 End With
             End If
         Catch ex As Exception
@@ -118,7 +118,7 @@ Public Class ZALLAVEXGrid
 
     End Sub
 
-    Private Sub ZALLAVEXGrid_MouseDown(e As Object, m As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
+    Private Sub ZALLAVEXGrid_MouseDown(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
         ' Ctrl+Shift+click, with Alt not held.
         If ((Control.ModifierKeys And Keys.Control) = Keys.Control) AndAlso ((Control.ModifierKeys And Keys.Shift) = Keys.Shift) AndAlso Not ((((Control.ModifierKeys And Keys.Alt) = Keys.Alt))) Then
             CType(Me.FindForm(), frmMain).CtrlShiftClick(Me)

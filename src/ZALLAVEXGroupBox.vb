@@ -13,10 +13,10 @@ Public Class ZALLAVEXGroupBox
         MyBase.New()
     End Sub
 
-    Private Sub ZALLAVEXGroupBox_Click(e As Object, m As EventArgs) Handles Me.Click
+    Private Sub ZALLAVEXGroupBox_Click(sender As Object, e As EventArgs) Handles Me.Click
         SoftKeyboard.hideKeyBoard()
     End Sub
-    Private Sub ZALLAVEXGroupBox_MouseDown(e As Object, m As MouseEventArgs) Handles Me.MouseDown
+    Private Sub ZALLAVEXGroupBox_MouseDown(sender As Object, e As MouseEventArgs) Handles Me.MouseDown
         ' Ctrl+Shift without Alt passes the group box to CtrlShiftClick.
         If (ModifierKeys And Keys.Control) = Keys.Control Then
             If (ModifierKeys And Keys.Shift) = Keys.Shift Then

@@ -11,15 +11,15 @@ Public Class ZALLAVEXListBox
         MyBase.New()
     End Sub
 
-    Private Sub ZALLAVEXListBox_Enter(e As Object, m As EventArgs) Handles Me.Enter
+    Private Sub ZALLAVEXListBox_Enter(sender As Object, e As EventArgs) Handles Me.Enter
         BackColor = Color.FromArgb(255, 255, 255, 155)
         SoftKeyboard.hideKeyBoard()
     End Sub
-    Private Sub ZALLAVEXListBox_Leave(e As Object, m As EventArgs) Handles Me.Leave
+    Private Sub ZALLAVEXListBox_Leave(sender As Object, e As EventArgs) Handles Me.Leave
         BackColor = Color.White
     End Sub
 
-    Private Sub ZALLAVEXListBox_MouseDown(e As Object, m As MouseEventArgs) Handles Me.MouseDown
+    Private Sub ZALLAVEXListBox_MouseDown(sender As Object, e As MouseEventArgs) Handles Me.MouseDown
         ' Ctrl+Shift without Alt passes the list box to CtrlShiftClick.
         If (ModifierKeys And Keys.Control) = Keys.Control Then
             If (ModifierKeys And Keys.Shift) = Keys.Shift Then

@@ -25,7 +25,7 @@ Public Class ZALLAVEXPanel
         BorderStyle = BorderStyles.NoBorder
     End Sub
 
-    Private Sub ZALLAVEXPanel_Click(e As Object, m As EventArgs) Handles Me.Click
+    Private Sub ZALLAVEXPanel_Click(sender As Object, e As EventArgs) Handles Me.Click
         SoftKeyboard.hideKeyBoard()
         If Me.FindForm IsNot Nothing Then
             If Me.FindForm.Name = csXForceDialog Then Exit Sub
@@ -34,7 +34,7 @@ Public Class ZALLAVEXPanel
         CType(Me.FindForm, frmMain).NascondSmartArt()
         CType(Me.FindForm, frmMain).frmAuto.Nascondi()
     End Sub
-    Private Sub ZALLAVEXPanel_MouseWheel(e As Object, m As MouseEventArgs) Handles Me.MouseWheel
+    Private Sub ZALLAVEXPanel_MouseWheel(sender As Object, e As MouseEventArgs) Handles Me.MouseWheel
         SoftKeyboard.hideKeyBoard()
         ' Each hide call has its own Try, so a failing first call still lets the second one run.
         Try
@@ -46,7 +46,7 @@ Public Class ZALLAVEXPanel
         Catch ex As Exception
         End Try
     End Sub
-    Private Sub ZALLAVEXPanel_ControlAdded(e As Object, m As ControlEventArgs) Handles Me.ControlAdded
+    Private Sub ZALLAVEXPanel_ControlAdded(sender As Object, e As ControlEventArgs) Handles Me.ControlAdded
         ' Only panels whose name ends with csBar keep arBarCtrl, the list of their child controls
         ' in the order they were first seen.
         If Me.Name.EndsWith(csBar) Then
@@ -60,7 +60,7 @@ Public Class ZALLAVEXPanel
             Next
         End If
     End Sub
-    Private Sub ZALLAVEXPanel_ControlRemoved(e As Object, m As ControlEventArgs) Handles Me.ControlRemoved
+    Private Sub ZALLAVEXPanel_ControlRemoved(sender As Object, e As ControlEventArgs) Handles Me.ControlRemoved
         If Me.Name.EndsWith(csBar) Then
             If arBarCtrl Is Nothing Then arBarCtrl = New List(Of Control)
 ' RemoveAt shifts the later indexes, so the scan restarts from zero until no stale entry is left.
@@ -169,7 +169,7 @@ RestartDelete:
         MyBase.Dispose(disposing)
     End Sub
 
-    Private Sub ZALLAVEXPanel_MouseDown(e As Object, m As MouseEventArgs) Handles Me.MouseDown
+    Private Sub ZALLAVEXPanel_MouseDown(sender As Object, e As MouseEventArgs) Handles Me.MouseDown
         ' Ctrl+Shift without Alt hands the panel to the main window; Ctrl+Alt+Shift is ignored.
         If (ModifierKeys And Keys.Control) = Keys.Control Then
             If (ModifierKeys And Keys.Shift) = Keys.Shift Then

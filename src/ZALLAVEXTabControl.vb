@@ -8,7 +8,7 @@ Public Class ZALLAVEXTabControl
         MyBase.New()
     End Sub
 
-    Private Sub SOLNONEXTabControl_Enter(e As Object, m As EventArgs) Handles Me.Enter
+    Private Sub SOLNONEXTabControl_Enter(sender As Object, e As EventArgs) Handles Me.Enter
         SoftKeyboard.hideKeyBoard()
     End Sub
 
@@ -53,7 +53,7 @@ Public Class ZALLAVEXTabControl
         End If
     End Sub
 
-    Private Sub ZALLAVEXTabControl_MouseDown(e As Object, m As MouseEventArgs) Handles Me.MouseDown
+    Private Sub ZALLAVEXTabControl_MouseDown(sender As Object, e As MouseEventArgs) Handles Me.MouseDown
         If (ModifierKeys And Keys.Control) = Keys.Control Then
             If (ModifierKeys And Keys.Shift) = Keys.Shift Then
                 If Not (ModifierKeys And Keys.Alt) = Keys.Alt Then ' Brutto ma è cosi

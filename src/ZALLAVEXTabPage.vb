@@ -15,11 +15,11 @@ Public Class ZALLAVEXTabPage
     Public Sub SetEnable(ByVal bEnab As Boolean)
         Me.PageEnabled = bEnab
     End Sub
-    Private Sub ZALLAVEXTabPage_Click(e As Object, m As EventArgs) Handles Me.Click
+    Private Sub ZALLAVEXTabPage_Click(sender As Object, e As EventArgs) Handles Me.Click
         SoftKeyboard.hideKeyBoard()
     End Sub
 
-    Private Sub ZALLAVEXTabPage_MouseDown(e As Object, m As MouseEventArgs) Handles Me.MouseDown
+    Private Sub ZALLAVEXTabPage_MouseDown(sender As Object, e As MouseEventArgs) Handles Me.MouseDown
         ' Ctrl+Shift without Alt passes the page to CtrlShiftClick.
         If (ModifierKeys And Keys.Control) = Keys.Control Then
             If (ModifierKeys And Keys.Shift) = Keys.Shift Then
