@@ -380,13 +380,13 @@ Public Class ZALLAVEXAlertPopUp
         e.AlertForm.OpacityLevel = 0.9
         '-
         Dim skin As Object = DevExpress.Skins.BarSkins.GetSkin(e.AlertForm.LookAndFeel)
-        ' ss is declared Object, so these member accesses are late-bound and compile only with
-        ' Option Strict Off.
-        Dim ss As Object = skin("SkinAlertWindowHeader")
-        ss.Image.Clear = Color.White
+        ' oHeaderElement is declared Object, so these member accesses are late-bound and compile
+        ' only with Option Strict Off.
+        Dim oHeaderElement As Object = skin("SkinAlertWindowHeader")
+        oHeaderElement.Image.Clear = Color.White
         '-
-        Dim g As Graphics = Graphics.FromImage(ss.Image.Image)
-        Dim rect As Rectangle = New Rectangle(0, 0, ss.Image.Image.Width, ss.Image.Image.Height)
+        Dim g As Graphics = Graphics.FromImage(oHeaderElement.Image.Image)
+        Dim rect As Rectangle = New Rectangle(0, 0, oHeaderElement.Image.Image.Width, oHeaderElement.Image.Image.Height)
         Dim gradBrush As LinearGradientBrush = _
             New LinearGradientBrush( _
                 rect, _

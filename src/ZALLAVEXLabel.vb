@@ -29,22 +29,22 @@ Public Class ZALLAVEXLabel
         ' apart from the Ctrl+Shift mouse-down.
         If (Control.ModifierKeys And Keys.Alt) = 0 AndAlso (Control.ModifierKeys And Keys.Control) = 0 AndAlso (Control.ModifierKeys And Keys.Shift) = 0 Then
             Clipboard.SetText(Me.Text)
-            Dim OBJTESTO As New DevExpress.XtraBars.Alerter.AlertInfo("", "")
-            OBJTESTO.Caption = " Label text copied"
-            OBJTESTO.Text = Me.Text
-            Dim AL = New ZALLAVEXAlertPopUp
-            AL.ShowPinButton = True
-            AL.ShowToolTips = True
-            AL.ShowCloseButton = True
-            AL.AppearanceCaption.Font = New Drawing.Font(AL.AppearanceCaption.Font.FontFamily, 10)
+            Dim oAlertInfo As New DevExpress.XtraBars.Alerter.AlertInfo("", "")
+            oAlertInfo.Caption = " Label text copied"
+            oAlertInfo.Text = Me.Text
+            Dim oAlert = New ZALLAVEXAlertPopUp
+            oAlert.ShowPinButton = True
+            oAlert.ShowToolTips = True
+            oAlert.ShowCloseButton = True
+            oAlert.AppearanceCaption.Font = New Drawing.Font(oAlert.AppearanceCaption.Font.FontFamily, 10)
             ' The text font also takes the caption's family, so both lines show at 10 points.
-            AL.AppearanceText.Font = New Drawing.Font(AL.AppearanceCaption.Font.FontFamily, 10)
-            AL.AutoHeight = True
-            AL.AllowHtmlText = True
+            oAlert.AppearanceText.Font = New Drawing.Font(oAlert.AppearanceCaption.Font.FontFamily, 10)
+            oAlert.AutoHeight = True
+            oAlert.AllowHtmlText = True
             ' 999,999,999 ms is about 11.6 days, so the popup effectively stays until it is
             ' closed.
-            AL.AutoFormDelay = 999999999
-            AL.Show(Nothing, OBJTESTO)
+            oAlert.AutoFormDelay = 999999999
+            oAlert.Show(Nothing, oAlertInfo)
         End If
 
     End Sub
