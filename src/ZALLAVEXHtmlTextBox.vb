@@ -13,7 +13,7 @@ Public Class ZALLAVEXHtmlTextBox
         Me.ActiveViewType = DevExpress.XtraRichEdit.RichEditViewType.Simple
     End Sub
 
-    Public Sub SOLNONEXTextBox_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
+    Public Sub ZALLAVEXHtmlTextBox_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
         If Me.Enabled And Me.Visible Then
             SoftKeyboard.ShowKeyboard()
         Else
@@ -21,7 +21,7 @@ Public Class ZALLAVEXHtmlTextBox
         End If
     End Sub
 
-    Private Sub SOLNONEXTextBox_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Me.MouseDown
+    Private Sub ZALLAVEXHtmlTextBox_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Me.MouseDown
         ' Ctrl+Shift+click without Alt hands the control to the form, which is assumed to be a
         ' frmMain.
         If (Control.ModifierKeys And Keys.Control) = Keys.Control AndAlso (Control.ModifierKeys And Keys.Shift) = Keys.Shift AndAlso Not (Control.ModifierKeys And Keys.Alt) = Keys.Alt Then
