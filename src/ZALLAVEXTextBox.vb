@@ -31,7 +31,7 @@ Public Class ZALLAVEXTextBox
     ''' Zero means no limit is applied on Leave or on drop.
     ''' </summary>
     Public nMaxLen As Integer
-    Private SelectAllTextBox As Boolean = True
+    Private bSelectAllOnMouseUp As Boolean = True
     Public bMemo As Boolean = False
     Public TipoDatetime As String = "-"
     '==========================================================================================================================================
@@ -109,7 +109,7 @@ Public Class ZALLAVEXTextBox
         End If
         ' This arms the one-time select-all in MouseUp, so the click that gave focus does not
         ' collapse the selection.
-        SelectAllTextBox = True
+        bSelectAllOnMouseUp = True
     End Sub
     Private Sub SOLNONEXTextBox_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Me.MouseDown
         ' Ctrl+Shift+click without Alt hands the control to the form. The cast assumes the form is
@@ -119,11 +119,11 @@ Public Class ZALLAVEXTextBox
         End If
     End Sub
     Public Sub SOLNONEXTextBox_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
-        If SelectAllTextBox Then
+        If bSelectAllOnMouseUp Then
             ' Only the first mouse-up after Enter does this, and only if the click left nothing
             ' selected; later clicks place the caret normally.
             If Me.SelectionLength = 0 And Me.bMemo = False Then Me.SelectAll()
-            SelectAllTextBox = False
+            bSelectAllOnMouseUp = False
         End If
         If Me.Enabled And Me.Visible Then
             SoftKeyboard.ShowKeyboard()
