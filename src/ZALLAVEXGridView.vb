@@ -446,16 +446,16 @@ Public Class ZALLAVEXGridView
             Try
                 ' Splitting "colA=n|colB=m|" on "|" leaves a trailing empty entry. That entry
                 ' splits on "=" into one element and is skipped by the length check below.
-                Dim strV() As String = strLastGridSort.Split("|")
-                Dim strSor() As String = Nothing
-                For i = 0 To strV.Length - 1
-                    strSor = strV(i).Split("=")
-                    If strSor.Length > 1 Then
+                Dim arSortEntries() As String = strLastGridSort.Split("|")
+                Dim arSortPair() As String = Nothing
+                For i = 0 To arSortEntries.Length - 1
+                    arSortPair = arSortEntries(i).Split("=")
+                    If arSortPair.Length > 1 Then
                         ' Columns are looked up by Name, as MemLastGridSortSend saved them (the
                         ' string indexer would look for a FieldName). Any failure here, such as a
                         ' name no longer in Columns or a non-numeric order, is swallowed by the
                         ' empty Catch and abandons the remaining entries.
-                        Me.Columns.ColumnByName(strSor(0)).SortOrder = CType(CInt(strSor(1)), DevExpress.Data.ColumnSortOrder)
+                        Me.Columns.ColumnByName(arSortPair(0)).SortOrder = CType(CInt(arSortPair(1)), DevExpress.Data.ColumnSortOrder)
                     End If
                 Next
             Catch
