@@ -12,7 +12,7 @@ Imports DevExpress.XtraEditors.Repository
 
 Public Class ZALLAVEXGridColumn
 	Inherits GridColumn
-    Private _SOLNONEXTipoColonna As String = "S"
+    Private _SOLNONEXTipoColonna As String = SOLNONEX_TEXT
     Private _SOLNONEXTipoColonnaDateTime As String = "DT"
     Public strZoomTable As String = ""
     Public SOLNONEXSmartArt As Integer = -1
@@ -380,13 +380,13 @@ Public Class ZALLAVEXAlertPopUp
         e.AlertForm.OpacityLevel = 0.9
         '-
         Dim skin As Object = DevExpress.Skins.BarSkins.GetSkin(e.AlertForm.LookAndFeel)
-        ' ss is declared Object, so these member accesses are late-bound and compile only with
-        ' Option Strict Off.
-        Dim ss As Object = skin("SkinAlertWindowHeader")
-        ss.Image.Clear = Color.White
+        ' oHeaderElement is declared Object, so these member accesses are late-bound and compile
+        ' only with Option Strict Off.
+        Dim oHeaderElement As Object = skin("SkinAlertWindowHeader")
+        oHeaderElement.Image.Clear = Color.White
         '-
-        Dim g As Graphics = Graphics.FromImage(ss.Image.Image)
-        Dim rect As Rectangle = New Rectangle(0, 0, ss.Image.Image.Width, ss.Image.Image.Height)
+        Dim g As Graphics = Graphics.FromImage(oHeaderElement.Image.Image)
+        Dim rect As Rectangle = New Rectangle(0, 0, oHeaderElement.Image.Image.Width, oHeaderElement.Image.Image.Height)
         Dim gradBrush As LinearGradientBrush = _
             New LinearGradientBrush( _
                 rect, _
@@ -421,16 +421,16 @@ Public Class SoftKeyboard
     ''' Nothing until either keyboard method is first called. After that it caches whether the
     ''' machine reports itself as a tablet PC.
     ''' </summary>
-    Shared IsYet As Boolean?
+    Shared bIsTabletPC As Boolean?
 
     '-------------------------------------------------------------------------------
     Public Shared Sub ShowKeyboard()
-        If IsYet Is Nothing Then
+        If bIsTabletPC Is Nothing Then
             Dim SM_TABLETPC As Integer = 86
-            IsYet = GetSystemMetrics(SM_TABLETPC) <> 0
+            bIsTabletPC = GetSystemMetrics(SM_TABLETPC) <> 0
         End If
 
-        If IsYet Then
+        If bIsTabletPC Then
             ' Failures in process lookup or start are ignored, so showing the keyboard never
             ' throws.
             Try
@@ -454,16 +454,16 @@ Public Class SoftKeyboard
     '-------------------------------------------------------------------------------
     Public Shared Sub hideKeyBoard()
         'Gestione Keyboard
-        If IsYet Is Nothing Then
+        If bIsTabletPC Is Nothing Then
             Dim SM_TABLETPC As Integer = 86
-            IsYet = GetSystemMetrics(SM_TABLETPC) <> 0
+            bIsTabletPC = GetSystemMetrics(SM_TABLETPC) <> 0
         End If
-        If IsYet Then
+        If bIsTabletPC Then
             Dim hwnd As Integer = FindWindow("IPTip_Main_Window", "")
             ' WM_SYSCOMMAND with SC_CLOSE closes the keyboard window. It is only sent when that
             ' window exists.
             If hwnd > 0 Then
-                SendMessage(CInt(hwnd), CUInt(WM_SYSCOMMAND), SC_CLOSE, 0)
+                SendMessage(hwnd, CUInt(WM_SYSCOMMAND), SC_CLOSE, 0)
             End If
         End If
     End Sub

@@ -77,12 +77,12 @@ Public Class ZALLAVEXGridView
         g.Dispose()
 
         Dim skin As DevExpress.Skins.Skin = DevExpress.Skins.GridSkins.GetSkin(Me.LookAndFeel.ActiveLookAndFeel)
-        Dim d As DevExpress.Skins.SkinElement
-        d = skin.Item(DevExpress.Skins.GridSkins.SkinSmartFilterButton)
-        d.Image.SetImage(bit, Color.Red)
+        Dim skinElement As DevExpress.Skins.SkinElement
+        skinElement = skin.Item(DevExpress.Skins.GridSkins.SkinSmartFilterButton)
+        skinElement.Image.SetImage(bit, Color.Red)
 
-        d = skin.Item(DevExpress.Skins.GridSkins.SkinSortShape)
-        If Not d.Image Is Nothing Then d.Image.SetImage(bit, Color.Red)
+        skinElement = skin.Item(DevExpress.Skins.GridSkins.SkinSortShape)
+        If Not skinElement.Image Is Nothing Then skinElement.Image.SetImage(bit, Color.Red)
 
     End Sub
 
@@ -201,7 +201,7 @@ Public Class ZALLAVEXGridView
             End If
         Next
         If lIndex > -1 Then
-            Return DirectCast(clm, ZALLAVEXGridColumn)
+            Return clm
         End If
         Return Nothing
     End Function
@@ -218,7 +218,7 @@ Public Class ZALLAVEXGridView
             End If
         Next
         If lIndex < 99999999 Then
-            Return DirectCast(clm, ZALLAVEXGridColumn)
+            Return clm
         End If
         Return Nothing
     End Function
@@ -297,7 +297,7 @@ Public Class ZALLAVEXGridView
     End Sub
 
     Private Sub SOLNONEXGridView_CustomDrawFooterCell(sender As Object, e As FooterCellCustomDrawEventArgs) Handles Me.CustomDrawFooterCell
-        If DirectCast(e.Column, ZALLAVEXGridColumn).SOLNONEXTipoColonna = "Number" Then
+        If DirectCast(e.Column, ZALLAVEXGridColumn).SOLNONEXTipoColonna = NTSCLNField.Field_Number Then
             If IsNumeric(e.Info.Value) Then
                 ' Totals of "Number" columns are formatted as Decimal with the column's own format
                 ' string so they match the cells. With N2 under en-US, 1234.5 shows as 1,234.50.
@@ -308,7 +308,7 @@ Public Class ZALLAVEXGridView
     End Sub
 
     Private Sub SOLNONEXGridView_CustomDrawRowFooterCell(sender As Object, e As FooterCellCustomDrawEventArgs) Handles Me.CustomDrawRowFooterCell
-        If DirectCast(e.Column, ZALLAVEXGridColumn).SOLNONEXTipoColonna = "Number" Then
+        If DirectCast(e.Column, ZALLAVEXGridColumn).SOLNONEXTipoColonna = NTSCLNField.Field_Number Then
             If IsNumeric(e.Info.Value) Then
                 e.Info.DisplayText = CDec(e.Info.Value).ToString(e.Column.DisplayFormat.FormatString)
             End If
@@ -366,12 +366,12 @@ Public Class ZALLAVEXGridView
         Me.OptionsView.GroupFooterShowMode = GroupFooterShowMode.Hidden
 
 
-        If Not Me.GridControl Is Nothing AndAlso Not DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu Is Nothing Then
-            DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.lbSf.BorderStyle = BorderStyle.None
-            DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.lbSft.BorderStyle = BorderStyle.None
+        If Not Me.GridControl Is Nothing AndAlso Not DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert Is Nothing Then
+            DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.lbSf.BorderStyle = BorderStyle.None
+            DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.lbSft.BorderStyle = BorderStyle.None
 
-            DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.lbSf.BackColor = DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.BackColor
-            DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.lbSft.BackColor = DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.BackColor
+            DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.lbSf.BackColor = DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.BackColor
+            DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.lbSft.BackColor = DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.BackColor
 
 
         End If
@@ -402,7 +402,7 @@ Public Class ZALLAVEXGridView
                 Me.OptionsView.ShowAutoFilterRow = True 'Abilita riga filtro automatico master riga
                 DirectCast(Me.Columns.Item(i), ZALLAVEXGridColumn).OptionsFilter.AutoFilterCondition = DevExpress.XtraGrid.Columns.AutoFilterCondition.Contains
             End If
-            If DirectCast(Me.Columns.Item(i), ZALLAVEXGridColumn).SOLNONEXTipoColonna = "Number" And bVistotali Then
+            If DirectCast(Me.Columns.Item(i), ZALLAVEXGridColumn).SOLNONEXTipoColonna = NTSCLNField.Field_Number And bVistotali Then
                 Me.Columns.Item(i).SummaryItem.DisplayFormat = "Totale = " + Me.Columns.Item(i).DisplayFormat.FormatString + " (Val Count = {2})"
                 Me.Columns.Item(i).SummaryItem.SummaryType = DevExpress.Data.SummaryItemType.Sum
             End If
@@ -428,16 +428,16 @@ Public Class ZALLAVEXGridView
         End If
 
 
-        If Not Me.GridControl Is Nothing AndAlso Not DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu Is Nothing Then
+        If Not Me.GridControl Is Nothing AndAlso Not DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert Is Nothing Then
             If Not bVistotali Then
-                DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.lbSf.BorderStyle = BorderStyle.FixedSingle
-                DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.lbSft.BorderStyle = BorderStyle.None
+                DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.lbSf.BorderStyle = BorderStyle.FixedSingle
+                DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.lbSft.BorderStyle = BorderStyle.None
             Else
-                DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.lbSf.BorderStyle = BorderStyle.None
-                DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.lbSft.BorderStyle = BorderStyle.FixedSingle
+                DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.lbSf.BorderStyle = BorderStyle.None
+                DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.lbSft.BorderStyle = BorderStyle.FixedSingle
             End If
-            DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.lbSf.BackColor = DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.BackColor
-            DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.lbSft.BackColor = DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.BackColor
+            DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.lbSf.BackColor = DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.BackColor
+            DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.lbSft.BackColor = DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.BackColor
         End If
 
         ' The sort saved by DisableColumnSortFilter is reapplied. The string is kept, so a later
@@ -446,16 +446,16 @@ Public Class ZALLAVEXGridView
             Try
                 ' Splitting "colA=n|colB=m|" on "|" leaves a trailing empty entry. That entry
                 ' splits on "=" into one element and is skipped by the length check below.
-                Dim strV() As String = strLastGridSort.Split("|")
-                Dim strSor() As String = Nothing
-                For i = 0 To strV.Length - 1
-                    strSor = strV(i).Split("=")
-                    If strSor.Length > 1 Then
+                Dim arSortEntries() As String = strLastGridSort.Split("|")
+                Dim arSortPair() As String = Nothing
+                For i = 0 To arSortEntries.Length - 1
+                    arSortPair = arSortEntries(i).Split("=")
+                    If arSortPair.Length > 1 Then
                         ' Columns are looked up by Name, as MemLastGridSortSend saved them (the
                         ' string indexer would look for a FieldName). Any failure here, such as a
                         ' name no longer in Columns or a non-numeric order, is swallowed by the
                         ' empty Catch and abandons the remaining entries.
-                        Me.Columns.ColumnByName(strSor(0)).SortOrder = CType(CInt(strSor(1)), DevExpress.Data.ColumnSortOrder)
+                        Me.Columns.ColumnByName(arSortPair(0)).SortOrder = CType(CInt(arSortPair(1)), DevExpress.Data.ColumnSortOrder)
                     End If
                 Next
             Catch
@@ -653,8 +653,8 @@ Public Class ZALLAVEXGridView
         'devo disegnare I filter button e order button
         Dim nHeightBtn As Integer = 36
         Dim nWidthBtn As Integer = 20
-        Dim nStartBtnX As Integer = 10
-        Dim nStartBtnY As Integer = 16
+        Dim nTopBtn As Integer = 10
+        Dim nIconSize As Integer = 16
 
 
         Dim imgBack As Image = Nothing
@@ -665,23 +665,23 @@ Public Class ZALLAVEXGridView
             ' Icon edge length by DPI. 96, 120 and any value not listed keep the default of 16 px.
             Select Case nDpi
                 Case 144
-                    nStartBtnY = 18
+                    nIconSize = 18
                 Case 168
-                    nStartBtnY = 20
+                    nIconSize = 20
                 Case 192
-                    nStartBtnY = 22
+                    nIconSize = 22
                 Case 216
-                    nStartBtnY = 26
+                    nIconSize = 26
                 Case 240
-                    nStartBtnY = 30
+                    nIconSize = 30
                 Case 288
-                    nStartBtnY = 40
+                    nIconSize = 40
                 Case 336
-                    nStartBtnY = 60
+                    nIconSize = 60
             End Select
             ' The drawing code below relies on the order of these images: 0 is filter, 1 is
             ' ascending, 2 is descending.
-            imgHeaderIcons.ImageSize = New Size(nStartBtnY, nStartBtnY)
+            imgHeaderIcons.ImageSize = New Size(nIconSize, nIconSize)
             imgHeaderIcons.Images.Add(My.Resources.BlackChangeConditions)
             imgHeaderIcons.Images.Add(My.Resources.iconfinder_Sort_Ascending_64)
             imgHeaderIcons.Images.Add(My.Resources.iconfinder_Sort_Descending_64)
@@ -695,11 +695,11 @@ Public Class ZALLAVEXGridView
             Case 96
                 nHeightBtn = 16
                 nWidthBtn = 20
-                nStartBtnX = 3
+                nTopBtn = 3
             Case 120
                 nHeightBtn = 16
                 nWidthBtn = 20
-                nStartBtnX = 2
+                nTopBtn = 2
             Case 216
                 nHeightBtn = 60
                 nWidthBtn = 30
@@ -718,9 +718,9 @@ Public Class ZALLAVEXGridView
             If TypeOf element.ElementInfo Is DevExpress.XtraEditors.Drawing.GridFilterButtonInfoArgs Then
                 If Not element.Visible Then Continue For
                 ' The filter icon sits 40 px left of the header's right edge plus a DPI
-                ' correction, with nStartBtnX as the top offset. At 96 dpi with bounds X=100 and
+                ' correction, with nTopBtn as the top offset. At 96 dpi with bounds X=100 and
                 ' Width=120 this gives X = 220 - 40 + 6 = 186, Y = 3, size 20 x 16.
-                Dim rect As Rectangle = New Rectangle(e.Bounds.Width + e.Bounds.X - 40, nStartBtnX, nWidthBtn, nHeightBtn)
+                Dim rect As Rectangle = New Rectangle(e.Bounds.Width + e.Bounds.X - 40, nTopBtn, nWidthBtn, nHeightBtn)
 
                 Select Case nDpi
                     Case 96
@@ -757,7 +757,7 @@ Public Class ZALLAVEXGridView
                 If Not element.Visible Then Continue For
                 ' Here the size is given as nHeightBtn by nWidthBtn, the reverse of the filter
                 ' icon. At 96 dpi the same header gives X = 200 and a size of 16 x 20.
-                Dim rect As Rectangle = New Rectangle(e.Bounds.Width + e.Bounds.X - 20, nStartBtnX, nHeightBtn, nWidthBtn)
+                Dim rect As Rectangle = New Rectangle(e.Bounds.Width + e.Bounds.X - 20, nTopBtn, nHeightBtn, nWidthBtn)
                 Select Case nDpi
                     Case 96
                         rect.X = rect.X - 0
@@ -823,22 +823,22 @@ Public Class ZALLAVEXGridView
         forma.Width = forma.Width * 1.2D
         ' The checked list is taken as the first child of the popup form's fourth control. The
         ' cast below throws if that layout differs.
-        Dim f As Control = forma.Controls(3).Controls(0)
-        f.Font = New Font(f.Font.Name, f.Font.Size * 1.2F, FontStyle.Regular)
+        Dim oCheckedList As Control = forma.Controls(3).Controls(0)
+        oCheckedList.Font = New Font(oCheckedList.Font.Name, oCheckedList.Font.Size * 1.2F, FontStyle.Regular)
         ' 0.2083... is 20/96, that is 20 px per 96 dpi: 144 dpi gives 30 px and 192 dpi gives 40
         ' px. The Double is rounded when it is assigned to the Integer ItemHeight.
-        DirectCast(f, DevExpress.XtraEditors.CheckedListBoxControl).ItemHeight = 0.20833333333333334 * nDpi
+        DirectCast(oCheckedList, DevExpress.XtraEditors.CheckedListBoxControl).ItemHeight = 0.20833333333333334 * nDpi
         If nDpi < 144 Then Exit Sub
         ' Above 192 dpi the CHECK_ICO_SMALL and quadrato_sq_ms images are used, and from 144 to
         ' 192 dpi the _BIG and _qd_ ones. Below 144 dpi only width, font and item height change.
         If nDpi > 192 Then
-            DirectCast(f, DevExpress.XtraEditors.CheckedListBoxControl).PictureChecked = My.Resources.CHECK_ICO_SMALL
-            DirectCast(f, DevExpress.XtraEditors.CheckedListBoxControl).PictureUnchecked = My.Resources.quadrato_sq_ms
+            DirectCast(oCheckedList, DevExpress.XtraEditors.CheckedListBoxControl).PictureChecked = My.Resources.CHECK_ICO_SMALL
+            DirectCast(oCheckedList, DevExpress.XtraEditors.CheckedListBoxControl).PictureUnchecked = My.Resources.quadrato_sq_ms
         ElseIf nDpi >= 144 Then
-            DirectCast(f, DevExpress.XtraEditors.CheckedListBoxControl).PictureChecked = My.Resources.CHECK_ICO_BIG
-            DirectCast(f, DevExpress.XtraEditors.CheckedListBoxControl).PictureUnchecked = My.Resources.quadrato_qd_ms
+            DirectCast(oCheckedList, DevExpress.XtraEditors.CheckedListBoxControl).PictureChecked = My.Resources.CHECK_ICO_BIG
+            DirectCast(oCheckedList, DevExpress.XtraEditors.CheckedListBoxControl).PictureUnchecked = My.Resources.quadrato_qd_ms
         End If
-        DirectCast(f, DevExpress.XtraEditors.CheckedListBoxControl).CheckStyle = CheckStyles.Style16
+        DirectCast(oCheckedList, DevExpress.XtraEditors.CheckedListBoxControl).CheckStyle = CheckStyles.Style16
     End Sub
 
     Public Overridable Sub SOLNONEXGridView_CustomFilterDialog(sender As Object, e As CustomFilterDialogEventArgs) Handles Me.CustomFilterDialog
@@ -867,7 +867,7 @@ Public Class ZALLAVEXGridView
                 Case 3
                     ' The limit stays below the 65,536 rows of a legacy .xls sheet.
                     If RowCount > 65530 Then
-                        MessageBox.Show("Grid superiore alle 65.000 righe !!" & Chr(13) & Chr(10) & "Stamp in Excel Impossibile.", strMsgTitle, MessageBoxButtons.OK, MessageBoxIcon.Information)
+                        MessageBox.Show("Grid superiore alle 65.000 righe !!" & vbCrLf & "Stamp in Excel Impossibile.", strMsgTitle, MessageBoxButtons.OK, MessageBoxIcon.Information)
                         Return False
                     End If
             End Select
@@ -960,7 +960,7 @@ Public Class ZALLAVEXGridView
             ' partial file. If the delete fails, the general message below is shown instead.
             If ex.ToString.ToUpper.IndexOf("WYSIWYG") > -1 Then
                 Try
-                    MessageBox.Show("Impossibile creare file, modificare manualmente le lunghezze dalla griglia visualizzata." & Chr(13) & Chr(10) & "successivamente ripetere l'exportXls.", strMsgTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                    MessageBox.Show("Impossibile creare file, modificare manualmente le lunghezze dalla griglia visualizzata." & vbCrLf & "successivamente ripetere l'exportXls.", strMsgTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     System.IO.File.Delete(strFileExport)
                     Exit Sub
                 Catch
@@ -1050,7 +1050,7 @@ Public Class ZALLAVEXGridView
                     End If
                 Next
                 ' CR LF pairs, lone CRs and lone LFs are removed so each record stays on one line.
-                writer.WriteLine(strrow.Replace(vbCrLf, "").Replace(Chr(13), "").Replace(Chr(10), ""))
+                writer.WriteLine(strrow.Replace(vbCrLf, "").Replace(vbCr, "").Replace(vbLf, ""))
             Next
 
             writer.Flush()
@@ -1251,10 +1251,10 @@ Public Class ZALLAVEXGridView
 
             End If
 
-            If Not DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu Is Nothing Then
+            If Not DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert Is Nothing Then
 
-                If Not (DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.Top = CInt(DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.Tag)) Then
-                    DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.Top = CInt(DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.Tag)
+                If Not (DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.Top = CInt(DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.Tag)) Then
+                    DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.Top = CInt(DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.Tag)
                 End If
 
             End If
@@ -1266,14 +1266,14 @@ Public Class ZALLAVEXGridView
             Else
                 Me.OptionsView.ShowGroupPanel = True
             End If
-            If Not DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu Is Nothing Then
+            If Not DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert Is Nothing Then
                 If Me.GroupCount = 1 Then
-                    DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.Top = CInt(DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.Tag) + 21
+                    DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.Top = CInt(DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.Tag) + 21
                 Else
                     ' Tag holds the menu's base Top. One group moves the menu down 21 px. More
                     ' groups add 12 plus 10.5 per group, with CInt rounding halves to even: 2
                     ' groups give +33, and 3 groups give 12 + 32 = +44.
-                    DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.Top = CInt(DirectCast(Me.GridControl, ZALLAVEXGrid).xxMenu.Tag) + 12 + CInt(Me.GroupCount * 10.5)
+                    DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.Top = CInt(DirectCast(Me.GridControl, ZALLAVEXGrid).oMenuVert.Tag) + 12 + CInt(Me.GroupCount * 10.5)
                 End If
             End If
 
