@@ -10,7 +10,7 @@ Imports DevExpress.XtraRichEdit.API.Native
 Partial Public Class frmMain
     Inherits NTSFORM
 
-    ''' <summary>Another name of HaqsTpkdKI, set while a reply refills a grid; nothing uses it.</summary>
+    ''' <summary>Another name of bInRebindGrid, set while a reply refills a grid; nothing uses it.</summary>
     Private kUHrioFw71 As Boolean
 
 #Region "SetDataInControl"
@@ -210,9 +210,9 @@ Partial Public Class frmMain
             ' The scroll position is kept across the rebind, and -1 means there is no scroll bar.
             Dim nScrollV_PreviousValue As Integer = -1
             If grGrid.oView.SOLNONEXVscrollBar IsNot Nothing Then nScrollV_PreviousValue = grGrid.oView.SOLNONEXVscrollBar.Value
-            HaqsTpkdKI = True
+            bInRebindGrid = True
             grGrid.DataSource.DataSource = dt.Copy()
-            HaqsTpkdKI = False
+            bInRebindGrid = False
             ' The previous row is restored only if it still exists after the batch.
             If n0 > -1 And n0 < dt.Rows.Count And grGrid.DataSource.Position <> n0 Then grGrid.DataSource.Position = n0
 

@@ -119,7 +119,7 @@ Partial Public Class frmMain
 #Region "Funzioni di Visualizzazione a Video"
 
     Public Sub DisponiComandiToolbar(ByRef oToolbar As System.Windows.Forms.Control)
-        If oUYsOfyCgf Then Exit Sub
+        If bInCreaChild Then Exit Sub
         If pnChild.Visible = False Then
             If Timer3.Tag Is Nothing Then
                 Dim aNewArray As New ArrayList
@@ -149,7 +149,7 @@ Partial Public Class frmMain
     Private Sub liChilds_SelectedValueChanged(sender As Object, e As EventArgs) Handles liChilds.SelectedIndexChanged
         Dim ichild As Integer = 0
         Try
-            If oUYsOfyCgf Then Exit Sub
+            If bInCreaChild Then Exit Sub
             If liChilds.SelectedIndex > -1 Then
                 Dim strSelFrm As String
                 Dim nUbound As Integer

@@ -12,8 +12,8 @@ Partial Public Class frmMain
 
 #Region "Variabili"
     ''' <summary>
-    ''' bInCaricamento, bInChiusura and bInAggiornamento are other names of oUYsOfyCgf (a layout
-    ''' being built), kgMsaoMf3K and HaqsTpkdKI, which the handlers read; nothing uses these.
+    ''' bInCaricamento, bInChiusura and bInAggiornamento are other names of bInCreaChild (a layout
+    ''' being built), bSospendiEventi and bInRebindGrid, which the handlers read; nothing uses these.
     ''' While bInRiempimentoCombo is set, combo selection is not sent.
     ''' </summary>
     Private bInCaricamento As Boolean
@@ -41,9 +41,9 @@ Partial Public Class frmMain
             NascondSmartArt()
             NascondiComboGrid()
 
-            If oUYsOfyCgf = True Then Exit Sub
-            If kgMsaoMf3K = True Then Exit Sub
-            If HaqsTpkdKI = True Then Exit Sub
+            If bInCreaChild = True Then Exit Sub
+            If bSospendiEventi = True Then Exit Sub
+            If bInRebindGrid = True Then Exit Sub
 
             If Not (frmAuto Is Nothing) Then
                 ' Moving focus into the autocomplete form does not count as leaving the control.
@@ -120,9 +120,9 @@ Partial Public Class frmMain
     ''' </summary>
     Private Sub Combo_SelectedIndexChanged(ByVal e As System.Object, ByVal m As System.EventArgs)
         Try
-            If oUYsOfyCgf = True Then Exit Sub
-            If kgMsaoMf3K = True Then Exit Sub
-            If HaqsTpkdKI = True Then Exit Sub
+            If bInCreaChild = True Then Exit Sub
+            If bSospendiEventi = True Then Exit Sub
+            If bInRebindGrid = True Then Exit Sub
             If bInRiempimentoCombo = True Then Exit Sub
 
             Dim parametri As String = trd_T40.prm_098
@@ -146,9 +146,9 @@ Partial Public Class frmMain
     Private Sub Check_CheckedChanged(ByVal e As System.Object, ByVal m As System.EventArgs)
         Try
             ChiudiMenuToolbar()
-            If oUYsOfyCgf = True Then Exit Sub
-            If kgMsaoMf3K = True Then Exit Sub
-            If HaqsTpkdKI = True Then Exit Sub
+            If bInCreaChild = True Then Exit Sub
+            If bSospendiEventi = True Then Exit Sub
+            If bInRebindGrid = True Then Exit Sub
 
             Dim parametri As String = trd_T40.prm_098
             Dim txt As String = ""
@@ -175,9 +175,9 @@ Partial Public Class frmMain
 
     Private Sub Combo_Enter(ByVal e As System.Object, ByVal m As System.EventArgs)
         Try
-            If oUYsOfyCgf = True Then Exit Sub
-            If kgMsaoMf3K = True Then Exit Sub
-            If HaqsTpkdKI = True Then Exit Sub
+            If bInCreaChild = True Then Exit Sub
+            If bSospendiEventi = True Then Exit Sub
+            If bInRebindGrid = True Then Exit Sub
 
             Dim cbx As ZALLAVEXComboBox = CType(e, ZALLAVEXComboBox)
             ' Items are loaded on entry only when exactly one is present; a combo with none or
@@ -198,9 +198,9 @@ Partial Public Class frmMain
     Private Sub Combo_CaricaVoci(ByVal e As System.Object, ByVal m As System.EventArgs)
         Try
             ChiudiMenuToolbar()
-            If oUYsOfyCgf = True Then Exit Sub
-            If kgMsaoMf3K = True Then Exit Sub
-            If HaqsTpkdKI = True Then Exit Sub
+            If bInCreaChild = True Then Exit Sub
+            If bSospendiEventi = True Then Exit Sub
+            If bInRebindGrid = True Then Exit Sub
 
             Dim parametri As String = trd_T40.prm_098
             Dim txt As String = ""
@@ -253,9 +253,9 @@ Partial Public Class frmMain
     ''' </summary>
     Private Sub Controllo_MouseClick(ByVal e As Object, ByVal m As MouseEventArgs)
         Try
-            If oUYsOfyCgf = True Then Exit Sub
-            If kgMsaoMf3K = True Then Exit Sub
-            If HaqsTpkdKI = True Then Exit Sub
+            If bInCreaChild = True Then Exit Sub
+            If bSospendiEventi = True Then Exit Sub
+            If bInRebindGrid = True Then Exit Sub
 
             Dim parametri As String = trd_T40.prm_098
             Dim txt As String = ""

@@ -94,9 +94,9 @@ Partial Public Class frmMain
 
             ' Any of these three flags stops the edit from being forwarded. The combo and new-row
             ' handlers check the same ones.
-            If oUYsOfyCgf Then Exit Sub
-            If kgMsaoMf3K Then Exit Sub
-            If HaqsTpkdKI Then Exit Sub
+            If bInCreaChild Then Exit Sub
+            If bSospendiEventi Then Exit Sub
+            If bInRebindGrid Then Exit Sub
 
             Dim lstrCmd As String = SOLNONEXCore.mdl_Language.TranslateMSG(14782)
             Dim lstrRisposta As String = ""
@@ -186,9 +186,9 @@ Partial Public Class frmMain
                 Exit Sub
             End If
 
-            If oUYsOfyCgf Then Exit Sub
-            If kgMsaoMf3K Then Exit Sub
-            If HaqsTpkdKI Then Exit Sub
+            If bInCreaChild Then Exit Sub
+            If bSospendiEventi Then Exit Sub
+            If bInRebindGrid Then Exit Sub
 
             Dim strCmd As String = SOLNONEXCore.mdl_Language.TranslateMSG(14782)
             Dim strRisposta As String = ""
@@ -361,9 +361,9 @@ Partial Public Class frmMain
 
         If Me.cUPsHc25mt Then Exit Sub
 
-        If oUYsOfyCgf Then Exit Sub
-        If kgMsaoMf3K Then Exit Sub
-        If HaqsTpkdKI Then Exit Sub
+        If bInCreaChild Then Exit Sub
+        If bSospendiEventi Then Exit Sub
+        If bInRebindGrid Then Exit Sub
 
         Dim strCmd As String = SOLNONEXCore.mdl_Language.TranslateMSG(14782)
         Dim strRisposta As String = ""

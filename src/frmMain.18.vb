@@ -238,9 +238,9 @@ Partial Public Class frmMain
 
     Private Sub GridView_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         ' If any of these three flags is set, the click is ignored.
-        If oUYsOfyCgf Then Exit Sub
-        If kgMsaoMf3K Then Exit Sub
-        If HaqsTpkdKI Then Exit Sub
+        If bInCreaChild Then Exit Sub
+        If bSospendiEventi Then Exit Sub
+        If bInRebindGrid Then Exit Sub
         Dim LPX_oGrid As ZALLAVEXGrid = Nothing
         LPX_oGrid = DirectCast(DirectCast(sender, ZALLAVEXGridView).GridControl, ZALLAVEXGrid)
         ' A left click in the top-left corner, where the indicator column meets the column header

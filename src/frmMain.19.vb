@@ -8,9 +8,9 @@ Partial Public Class frmMain
 
     Private Sub mEventTextBoxEnter(e As Object, m As System.EventArgs)
         Try
-            If oUYsOfyCgf Then Exit Sub
-            If kgMsaoMf3K Then Exit Sub
-            If HaqsTpkdKI Then Exit Sub
+            If bInCreaChild Then Exit Sub
+            If bSospendiEventi Then Exit Sub
+            If bInRebindGrid Then Exit Sub
 
             Dim mess As String = "entrato in mEventTextBoxEnterTastierino"
             Dim answer As String
@@ -170,10 +170,10 @@ Partial Public Class frmMain
 
             NascondSmartArt()
             NascondiComboGrid()
-            If oUYsOfyCgf Then Exit Sub
-            If kgMsaoMf3K Then Exit Sub
+            If bInCreaChild Then Exit Sub
+            If bSospendiEventi Then Exit Sub
 
-            If HaqsTpkdKI Then Exit Sub
+            If bInRebindGrid Then Exit Sub
 
             Dim strControlToSend As String = ""
             Dim strControlState As String = ""
@@ -213,10 +213,10 @@ Partial Public Class frmMain
                 Exit Sub
             End If
 
-            If oUYsOfyCgf Then Exit Sub
-            If kgMsaoMf3K Then Exit Sub
+            If bInCreaChild Then Exit Sub
+            If bSospendiEventi Then Exit Sub
 
-            If HaqsTpkdKI Then Exit Sub
+            If bInRebindGrid Then Exit Sub
 
             If m3ms3guA9o Then Exit Sub
 
@@ -244,10 +244,10 @@ Partial Public Class frmMain
 
     Private Sub ControlloGotFocus(e As Object, m As System.EventArgs)
         Try
-            If HaqsTpkdKI Then Exit Sub
+            If bInRebindGrid Then Exit Sub
             NascondiComboGrid()
-            ' Clearing kgMsaoMf3K first keeps it from stopping the two calls below.
-            kgMsaoMf3K = False
+            ' Clearing bSospendiEventi first keeps it from stopping the two calls below.
+            bSospendiEventi = False
             GridFilter(e, Nothing)
             mEventGridViewFocusedRowChanged(e, Nothing)
         Catch ex As Exception
@@ -257,10 +257,10 @@ Partial Public Class frmMain
     Private Sub GridFilter(e As Object, m As System.EventArgs)
         ChiudiMenuToolbar()
         NascondiComboGrid()
-        If oUYsOfyCgf Then Exit Sub
-        If kgMsaoMf3K Then Exit Sub
+        If bInCreaChild Then Exit Sub
+        If bSospendiEventi Then Exit Sub
 
-        If HaqsTpkdKI Then Exit Sub
+        If bInRebindGrid Then Exit Sub
 
         If m3ms3guA9o Then Exit Sub
 
@@ -314,10 +314,10 @@ Partial Public Class frmMain
     Private Sub GridColumnWidthChanged(e As Object, m As DevExpress.XtraGrid.Views.Base.ColumnEventArgs)
         ChiudiMenuToolbar()
         NascondiComboGrid()
-        If oUYsOfyCgf Then Exit Sub
-        If kgMsaoMf3K Then Exit Sub
+        If bInCreaChild Then Exit Sub
+        If bSospendiEventi Then Exit Sub
 
-        If HaqsTpkdKI Then Exit Sub
+        If bInRebindGrid Then Exit Sub
 
         Dim strControlToSend As String = ""
         Dim strControlState As String = ""

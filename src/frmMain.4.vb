@@ -5,9 +5,9 @@ Imports System.Net.Sockets
 Partial Public Class frmMain
     Inherits NTSFORM
 
-    Private HaqsTpkdKI As Boolean
-    Private kgMsaoMf3K As Boolean
-    Private oUYsOfyCgf As Boolean
+    Private bInRebindGrid As Boolean
+    Private bSospendiEventi As Boolean
+    Private bInCreaChild As Boolean
 
     Private b35sL71tM3 As ListView
 
@@ -47,11 +47,11 @@ Partial Public Class frmMain
 
             ChiudiMenuToolbar()
 
-            If Me.oUYsOfyCgf = True Then Exit Sub
+            If Me.bInCreaChild = True Then Exit Sub
 
-            If Me.kgMsaoMf3K = True Then Exit Sub
+            If Me.bSospendiEventi = True Then Exit Sub
 
-            If Me.HaqsTpkdKI = True Then Exit Sub
+            If Me.bInRebindGrid = True Then Exit Sub
 
             s = CStr("BagReadProcessing")
             txt = ""

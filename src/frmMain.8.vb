@@ -90,14 +90,14 @@ Partial Public Class frmMain
     Private Function LanciaStoredProcedure(strNome As String, nIstance As Integer) As Boolean
 
         Try
-            kgMsaoMf3K = False
+            bSospendiEventi = False
 
             Dim sMessage As String
             sMessage = strNome & eSFm2vGuYq(3328) & nIstance & eSFm2vGuYq(3328) & strNome & eSFm2vGuYq(23840)
             Dim ris As String = InviaRicevi(sMessage)
             ProcessServerMessage(ris)
 
-            If oUYsOfyCgf Then
+            If bInCreaChild Then
                 ' se è un cambio strutturale gestisce quella funzionalità lasciando tutto lo stack dei form aperti e attivo in sessione.
             Else
                 frmMain_ControlStateChanged(pnChild.Controls(0), Nothing)

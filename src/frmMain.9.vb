@@ -31,7 +31,7 @@ Partial Public Class frmMain
 
         ' Stays True for the whole build and is set back to False in the Finally block, also after
         ' an error.
-        oUYsOfyCgf = True
+        bInCreaChild = True
 
         Dim lstGrid As New ArrayList
         Dim lstTreeview As New ArrayList
@@ -557,10 +557,10 @@ Partial Public Class frmMain
                             SetLocation(oCtl, valore)
                         End If
                     Case "SIZE"
-                        ' VCisq8wUAu is True exactly while SetSize runs.
-                        Me.VCisq8wUAu = True
+                        ' bInSetSize is True exactly while SetSize runs.
+                        Me.bInSetSize = True
                         SetSize(oCtl, valore)
-                        Me.VCisq8wUAu = False
+                        Me.bInSetSize = False
                         If oPnZoom Is Nothing = False Then
                             If oPnZoom.Name = oCtl.Name And oPnZoom.Dock = DockStyle.None Then
                                 oPnZoom.BringToFront()
@@ -1108,12 +1108,12 @@ Partial Public Class frmMain
                 SetImage(CType(oFormInput, NTSUIFORM), Drowz("CTL"), Drowz("INPUTVALUE").ToString, False)
             Next
             ' One server request per grid, in the form
-            ' "form|instance|control|BUILTONCREATION=True", with kgMsaoMf3K reset before each one.
+            ' "form|instance|control|BUILTONCREATION=True", with bSospendiEventi reset before each one.
             ' Groups are expanded only after the reply has been processed.
             For n = 0 To lstGrid.Count - 1
                 Dim oFrm As Control = FindFormFromControl(lstGrid(n))
                 Dim TTT As String = oFrm.Name & "|" & CType(oFrm, NTSUIFORM).nIstanceID & "|" & CType(lstGrid(n), ZALLAVEXGrid).Name & "|BUILTONCREATION=True"
-                kgMsaoMf3K = False
+                bSospendiEventi = False
                 strRespond = InviaRicevi(TTT)
                 ProcessServerMessage(strRespond)
                 If CType(CType(lstGrid(n), ZALLAVEXGrid).DefaultView, ZALLAVEXGridView).GroupedColumns.Count > 0 Then
@@ -1123,7 +1123,7 @@ Partial Public Class frmMain
             For n = 0 To lstTreeview.Count - 1
                 Dim oFrm As Control = FindFormFromControl(lstTreeview(n))
                 Dim TTT As String = oFrm.Name & "|" & CType(oFrm, NTSUIFORM).nIstanceID & "|" & CType(lstTreeview(n), ZALLAVEXTreeView).Name & "|BUILTONCREATION=True"
-                kgMsaoMf3K = False
+                bSospendiEventi = False
                 strRespond = InviaRicevi(TTT)
                 ProcessServerMessage(strRespond)
             Next n
@@ -1177,7 +1177,7 @@ Partial Public Class frmMain
 
                 End If
                 ' Time of the last completed menu build.
-                XM2r7nNcmg = Now
+                dtFineCreaChild = Now
 
             Else
                 If oFormBack Is Nothing = False Then
@@ -1209,7 +1209,7 @@ Partial Public Class frmMain
                 End If
             End If
 
-            oUYsOfyCgf = False
+            bInCreaChild = False
             If Not oCmdCC Is Nothing Then
                 DisponiComandiToolbar(oCmdCC)
                 oCmdCC = Nothing

@@ -29,25 +29,25 @@ Partial Public Class frmMain
     Private Sub frmMain_ControlStateChanged(ByVal e As Object, ByVal m As System.EventArgs)
         Try
             ChiudiMenuToolbar()
-            If kgMsaoMf3K Then Exit Sub
-            If HaqsTpkdKI Then Exit Sub
+            If bSospendiEventi Then Exit Sub
+            If bInRebindGrid Then Exit Sub
             If KC8swbEy2u Then Exit Sub
             If c4brFuxikV Then Exit Sub
             ' Nested If: this exits only when both flags are set.
-            If oUYsOfyCgf Then If VCisq8wUAu Then Exit Sub
+            If bInCreaChild Then If bInSetSize Then Exit Sub
             ' Placeholder. Every path that reaches the send replaces it.
             Dim sKey As [String] = "FRMDATA201882579"
             Dim sRet As [String] = ""
             ' Types are matched by exact full name, so subclasses of these controls never match.
             If e.GetType().ToString() = "SytaVan.NTSUIFORM" Then
                 ' A form is skipped only when both flags are set; other controls are skipped on
-                ' oUYsOfyCgf alone.
-                If oUYsOfyCgf And S72rwm5tHo Then Exit Sub
+                ' bInCreaChild alone.
+                If bInCreaChild And S72rwm5tHo Then Exit Sub
                 ' A zero width or height is never reported.
                 If CType(e, Control).Height = 0 Or CType(e, Control).Width = 0 Then Exit Sub
                 sKey = [String].Concat(CType(e, Control).Name, "@", CType(e, NTSUIFORM).nIstanceID.ToString(), "@", CType(e, Control).Name, "@", "Height=", CStr(NN2(CType(e, Control).Height)), "@", "Width=", CStr(NN2(CType(e, Control).Width)))
             Else
-                If oUYsOfyCgf Then Exit Sub
+                If bInCreaChild Then Exit Sub
                 If e.GetType().ToString() = "SytaVan.ZALLAVEXPanel" Then
                     ' Fill-docked panels are never reported. For Left/Right docking only the width
                     ' is compared, and for Top/Bottom only the height. When that dimension is
@@ -90,9 +90,9 @@ Partial Public Class frmMain
     Public Sub CTRL_SendKeys(ByRef oCtrl As Control, ByVal strKey As String)
         Try
             ChiudiMenuToolbar()
-            If oUYsOfyCgf Then Exit Sub
-            If kgMsaoMf3K Then Exit Sub
-            If HaqsTpkdKI Then Exit Sub
+            If bInCreaChild Then Exit Sub
+            If bSospendiEventi Then Exit Sub
+            If bInRebindGrid Then Exit Sub
             Dim sKey As [String] = "FRMDATA201882579"
             Dim sRet As [String] = ""
             Dim oFrm As NTSUIFORM = FindFormFromControl(oCtrl)
@@ -127,9 +127,9 @@ Partial Public Class frmMain
     Private Sub frmMain_MouseUP(ByVal e As Object, ByVal m As System.Windows.Forms.MouseEventArgs)
         Try
             ChiudiMenuToolbar()
-            If oUYsOfyCgf Then Exit Sub
-            If kgMsaoMf3K Then Exit Sub
-            If HaqsTpkdKI Then Exit Sub
+            If bInCreaChild Then Exit Sub
+            If bSospendiEventi Then Exit Sub
+            If bInRebindGrid Then Exit Sub
             Dim sKey As [String] = "FRMDATA201882579"
             Dim sRet As [String] = ""
             ' Only the left button is handled.
@@ -190,8 +190,8 @@ Partial Public Class frmMain
                         Exit Sub
                     End If
                 End If
-                ' Clicks within 500 ms of XM2r7nNcmg are dropped.
-                If Date.Now.Subtract(XM2r7nNcmg).TotalMilliseconds < 500 Then Exit Sub
+                ' Clicks within 500 ms of dtFineCreaChild are dropped.
+                If Date.Now.Subtract(dtFineCreaChild).TotalMilliseconds < 500 Then Exit Sub
                 If sName.StartsWith("GRD_") Or sName.StartsWith("RWL") Then
                     Dim bRetSolnonexProperties As Boolean = True
                     ' For RWL controls the message names the parent grid. For GRD_ controls it
@@ -271,9 +271,9 @@ Partial Public Class frmMain
     End Sub
     Private Sub frmMain_MouseDown(ByVal e As Object, ByVal m As System.Windows.Forms.MouseEventArgs)
         Try
-            If oUYsOfyCgf Then Exit Sub
-            If kgMsaoMf3K Then Exit Sub
-            If HaqsTpkdKI Then Exit Sub
+            If bInCreaChild Then Exit Sub
+            If bSospendiEventi Then Exit Sub
+            If bInRebindGrid Then Exit Sub
             If m.Button <> Windows.Forms.MouseButtons.Left Then Exit Sub
             Dim sKey As [String] = "FRMDATA201882579"
             Dim sRet As [String] = ""
@@ -295,10 +295,10 @@ Partial Public Class frmMain
         Try
             ChiudiMenuToolbar()
             NascondiComboGrid()
-            If oUYsOfyCgf Then Exit Sub
+            If bInCreaChild Then Exit Sub
             If QGBscwmitY Then Exit Sub
-            If kgMsaoMf3K Then Exit Sub
-            If HaqsTpkdKI Then Exit Sub
+            If bSospendiEventi Then Exit Sub
+            If bInRebindGrid Then Exit Sub
             If e Is Nothing Then Exit Sub
             ' Focus returning from the auto form while it is visible and focused is not reported.
             ' Once it has a selection, it is not reported either, unless its parent is a text box
@@ -340,6 +340,6 @@ Partial Public Class frmMain
     End Sub
 
     Private KC8swbEy2u As Boolean
-    Private VCisq8wUAu As Boolean
-    Private XM2r7nNcmg As Date
+    Private bInSetSize As Boolean
+    Private dtFineCreaChild As Date
 End Class
