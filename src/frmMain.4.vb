@@ -11,7 +11,7 @@ Partial Public Class frmMain
 
     Private b35sL71tM3 As ListView
 
-    Private c4brFuxikV As Boolean
+    Private bInResizeForm As Boolean
 
     Private jEwrGlaJWp As Date
 
@@ -644,12 +644,12 @@ Partial Public Class frmMain
     Private Sub frmMain_Move(ByVal e As Object, ByVal m As EventArgs) Handles Me.ResizeBegin
         ' Stays True while the user moves or resizes the window (from ResizeBegin, which a move
         ' raises too, until ResizeEnd): size reports wait for the end.
-        Me.c4brFuxikV = True
+        Me.bInResizeForm = True
     End Sub
     Private Sub frmMain_ResizeEnd(ByVal e As Object, ByVal m As EventArgs) Handles Me.ResizeEnd
         Dim ctr As Control
 
-        Me.c4brFuxikV = False
+        Me.bInResizeForm = False
 
         ' Drawing is suspended while the last child gets focus again, so the refocus is not drawn
         ' piece by piece.

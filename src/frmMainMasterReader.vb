@@ -19,7 +19,7 @@ Partial Public Class frmMain
 #Region "Variabili Modulo"
 #End Region
 #Region "Variabili"
-    Private S72rwm5tHo As Boolean
+    Private bIgnoraSizeForm As Boolean
 #End Region
 
     ''' <summary>
@@ -31,8 +31,8 @@ Partial Public Class frmMain
             ChiudiMenuToolbar()
             If bSospendiEventi Then Exit Sub
             If bInRebindGrid Then Exit Sub
-            If KC8swbEy2u Then Exit Sub
-            If c4brFuxikV Then Exit Sub
+            If bSospendiSize Then Exit Sub
+            If bInResizeForm Then Exit Sub
             ' Nested If: this exits only when both flags are set.
             If bInCreaChild Then If bInSetSize Then Exit Sub
             ' Placeholder. Every path that reaches the send replaces it.
@@ -42,7 +42,7 @@ Partial Public Class frmMain
             If e.GetType().ToString() = "SytaVan.NTSUIFORM" Then
                 ' A form is skipped only when both flags are set; other controls are skipped on
                 ' bInCreaChild alone.
-                If bInCreaChild And S72rwm5tHo Then Exit Sub
+                If bInCreaChild And bIgnoraSizeForm Then Exit Sub
                 ' A zero width or height is never reported.
                 If CType(e, Control).Height = 0 Or CType(e, Control).Width = 0 Then Exit Sub
                 sKey = [String].Concat(CType(e, Control).Name, "@", CType(e, NTSUIFORM).nIstanceID.ToString(), "@", CType(e, Control).Name, "@", "Height=", CStr(NN2(CType(e, Control).Height)), "@", "Width=", CStr(NN2(CType(e, Control).Width)))
@@ -339,7 +339,7 @@ Partial Public Class frmMain
         End Try
     End Sub
 
-    Private KC8swbEy2u As Boolean
+    Private bSospendiSize As Boolean
     Private bInSetSize As Boolean
     Private dtFineCreaChild As Date
 End Class
