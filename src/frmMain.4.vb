@@ -17,12 +17,12 @@ Partial Public Class frmMain
 
     Private nngrN1MdXn As Boolean
 
-    Private itLrZl5A6q As String
-    Private iq1rP7srSU As Boolean
-    Private hOYrjRgO7d As Thread
+    Private strElencoStampanti As String
+    Private bFineStampanti As Boolean
+    Private thStampanti As Thread
     Private KsprEK2wg8 As Boolean
     Private X56rQc5Jen As String
-    Private uS2rfhQcv7 As Integer
+    Private nTentativiStampanti As Integer
     Private PAnramR8Uq As Boolean
 
     Private Sub frmMain_KeyDown(ByVal e As Object, ByVal m As KeyEventArgs) Handles Me.KeyDown
@@ -537,32 +537,32 @@ Partial Public Class frmMain
 
             ' Set before the abort so GetPrinters treats the interruption as a requested stop
             ' rather than a failure to retry.
-            Me.iq1rP7srSU = True
+            Me.bFineStampanti = True
 
             'Fermo il thread delle stampanti
-            If Me.hOYrjRgO7d IsNot Nothing Then
-                Me.hOYrjRgO7d.Abort()
+            If Me.thStampanti IsNot Nothing Then
+                Me.thStampanti.Abort()
             End If
-            Me.hOYrjRgO7d = Nothing
+            Me.thStampanti = Nothing
 
         Catch ex As Exception
         End Try
     End Sub
     ''' <summary>
-    ''' Builds a text description of every installed printer and its paper sources into itLrZl5A6q.
-    ''' itLrZl5A6q is cleared first and only filled when enumeration completes.
+    ''' Builds a text description of every installed printer and its paper sources into strElencoStampanti.
+    ''' strElencoStampanti is cleared first and only filled when enumeration completes.
     ''' </summary>
     Public Sub GetPrinters()
         Dim s As String = ""
         While True
             Try
-                ' When running on hOYrjRgO7d, each pass first waits 5 seconds.
-                If Me.hOYrjRgO7d IsNot Nothing Then
+                ' When running on thStampanti, each pass first waits 5 seconds.
+                If Me.thStampanti IsNot Nothing Then
                     Thread.Sleep(5000)
                 End If
 
                 s = ""
-                Me.itLrZl5A6q = ""
+                Me.strElencoStampanti = ""
                 Dim defaultPrintersSetting As New System.Drawing.Printing.PrinterSettings()
                 For i As Integer = 0 To System.Drawing.Printing.PrinterSettings.InstalledPrinters.Count - 1
                     defaultPrintersSetting.PrinterName = System.Drawing.Printing.PrinterSettings.InstalledPrinters(i)
@@ -581,28 +581,28 @@ Partial Public Class frmMain
                     End Try
                 Next
 
-                Me.itLrZl5A6q = s
-                Me.iq1rP7srSU = True
-                If Me.hOYrjRgO7d IsNot Nothing Then
-                    Me.hOYrjRgO7d.Abort()
-                    Me.hOYrjRgO7d = Nothing
+                Me.strElencoStampanti = s
+                Me.bFineStampanti = True
+                If Me.thStampanti IsNot Nothing Then
+                    Me.thStampanti.Abort()
+                    Me.thStampanti = Nothing
                 End If
             Catch ex As Exception
-                If Me.iq1rP7srSU Then
-                    Me.hOYrjRgO7d = Nothing
+                If Me.bFineStampanti Then
+                    Me.thStampanti = Nothing
                     Exit Sub
                 Else
                     'Succedeva che sul Windows 10 senza emulatore di stampante erroneamente
                     ' l'enumerazione delle stampanti non partisse, riprovo alcune volte
-                    Me.uS2rfhQcv7 += 1
+                    Me.nTentativiStampanti += 1
                     ' The counter is a field and is never reset, so the retry budget is shared
                     ' across calls. For example, a failure whose counter reaches 7 gives up, after
                     ' the earlier failures have already retried.
-                    If Me.uS2rfhQcv7 > 6 Then
-                        Me.iq1rP7srSU = True
-                        If Me.hOYrjRgO7d IsNot Nothing Then
-                            Me.hOYrjRgO7d.Abort()
-                            Me.hOYrjRgO7d = Nothing
+                    If Me.nTentativiStampanti > 6 Then
+                        Me.bFineStampanti = True
+                        If Me.thStampanti IsNot Nothing Then
+                            Me.thStampanti.Abort()
+                            Me.thStampanti = Nothing
                         End If
                     Else
                         Continue While

@@ -284,8 +284,8 @@ Partial Class frmMain
                     cmdBarLogin.BringToFront()
                     cmdBarLogin.Left = pnLeft.Width - cmdBarLogin.Width
 
-                    hOYrjRgO7d = New Threading.Thread(AddressOf GetPrinters)
-                    hOYrjRgO7d.Start()
+                    thStampanti = New Threading.Thread(AddressOf GetPrinters)
+                    thStampanti.Start()
 
                     Exit Do
 
