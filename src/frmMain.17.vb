@@ -181,7 +181,7 @@ Partial Public Class frmMain
         Try
 
             ' Works as a toggle: a call while the list is open only closes it, with no request.
-            If b35sL71tM3 IsNot Nothing Then
+            If lvComboGrid IsNot Nothing Then
                 NascondiComboGrid()
                 Exit Sub
             End If
@@ -207,13 +207,13 @@ Partial Public Class frmMain
 
                 Dim ArrVoci() As String = strRisposta.Split("|"c)
 
-                b35sL71tM3 = New ListView
-                b35sL71tM3.HeaderStyle = ColumnHeaderStyle.None
-                b35sL71tM3.Columns.Add("")
-                b35sL71tM3.View = System.Windows.Forms.View.Details
-                b35sL71tM3.SmallImageList = New System.Windows.Forms.ImageList
-                b35sL71tM3.Tag = oGrid
-                b35sL71tM3.Name = SOLNONEXCore.mdl_Language.TranslateMSG(28870)
+                lvComboGrid = New ListView
+                lvComboGrid.HeaderStyle = ColumnHeaderStyle.None
+                lvComboGrid.Columns.Add("")
+                lvComboGrid.View = System.Windows.Forms.View.Details
+                lvComboGrid.SmallImageList = New System.Windows.Forms.ImageList
+                lvComboGrid.Tag = oGrid
+                lvComboGrid.Name = SOLNONEXCore.mdl_Language.TranslateMSG(28870)
 
                 Dim ctl As Control
 
@@ -222,71 +222,71 @@ Partial Public Class frmMain
                 ' counts every piece.
                 For I As Integer = 0 To ArrVoci.Length - 1
                     If ArrVoci(I).EndsWith(SOLNONEXCore.mdl_Language.TranslateMSG(28780)) Then
-                        b35sL71tM3.Items.Add(ArrVoci(I).Substring(0, ArrVoci(I).Length - 5))
+                        lvComboGrid.Items.Add(ArrVoci(I).Substring(0, ArrVoci(I).Length - 5))
                         Exit For
                     Else
-                        b35sL71tM3.Items.Add(ArrVoci(I))
+                        lvComboGrid.Items.Add(ArrVoci(I))
                     End If
                 Next
 
-                b35sL71tM3.Text = CType(sender, Control).Text
-                b35sL71tM3.Top = CType(sender, Control).Top + CType(sender, Control).Height
-                b35sL71tM3.Left = CType(sender, Control).Left
+                lvComboGrid.Text = CType(sender, Control).Text
+                lvComboGrid.Top = CType(sender, Control).Top + CType(sender, Control).Height
+                lvComboGrid.Left = CType(sender, Control).Left
 
                 ' Ancestor offsets are added until the control whose parent is this form, giving
                 ' form coordinates. The sender must sit inside this form, or the walk runs out of
                 ' parents.
                 ctl = (CType(sender, Control).Parent)
                 Do While ctl.Parent.Name <> MyBase.Name
-                    b35sL71tM3.Top += ctl.Top
-                    b35sL71tM3.Left += ctl.Left
+                    lvComboGrid.Top += ctl.Top
+                    lvComboGrid.Left += ctl.Left
                     ctl = ctl.Parent
                 Loop
 
-                b35sL71tM3.Width = (CType(sender, Control).Width)
-                b35sL71tM3.Scrollable = False
+                lvComboGrid.Width = (CType(sender, Control).Width)
+                lvComboGrid.Scrollable = False
 
                 ' The list widens to its preferred size but stops at the right edge of the primary
                 ' screen's working area.
-                If b35sL71tM3.PreferredSize.Width > b35sL71tM3.Width Then
-                    Dim nWidth As Integer = b35sL71tM3.PreferredSize.Width
-                    If b35sL71tM3.Left + nWidth > System.Windows.Forms.Screen.PrimaryScreen.WorkingArea.Width Then
-                        nWidth = System.Windows.Forms.Screen.PrimaryScreen.WorkingArea.Width - b35sL71tM3.Left
+                If lvComboGrid.PreferredSize.Width > lvComboGrid.Width Then
+                    Dim nWidth As Integer = lvComboGrid.PreferredSize.Width
+                    If lvComboGrid.Left + nWidth > System.Windows.Forms.Screen.PrimaryScreen.WorkingArea.Width Then
+                        nWidth = System.Windows.Forms.Screen.PrimaryScreen.WorkingArea.Width - lvComboGrid.Left
                     End If
-                    b35sL71tM3.Width = nWidth
+                    lvComboGrid.Width = nWidth
                 End If
 
-                b35sL71tM3.Font = New System.Drawing.Font(b35sL71tM3.Font.Name, 10)
-                b35sL71tM3.SmallImageList.ImageSize = New System.Drawing.Size(1, 12)
+                lvComboGrid.Font = New System.Drawing.Font(lvComboGrid.Font.Name, 10)
+                lvComboGrid.SmallImageList.ImageSize = New System.Drawing.Size(1, 12)
 
-                b35sL71tM3.Columns(0).Width = b35sL71tM3.Width
+                lvComboGrid.Columns(0).Width = lvComboGrid.Width
 
                 ' Each row is 18 units, plus one row of margin, capped at 200. For example, 10
                 ' items give 198 and fit without scrolling; 11 give 216, so the height becomes 200
                 ' with scrolling.
                 If (ArrVoci.Length + 1) * 18 > 200 Then
-                    b35sL71tM3.Scrollable = True
-                    b35sL71tM3.Height = NN(200)
+                    lvComboGrid.Scrollable = True
+                    lvComboGrid.Height = NN(200)
                 Else
-                    b35sL71tM3.Height = NN((ArrVoci.Length + 1) * 18)
+                    lvComboGrid.Height = NN((ArrVoci.Length + 1) * 18)
                 End If
 
-                b35sL71tM3.Parent = Me
+                lvComboGrid.Parent = Me
 
                 ' If the list would end within 40 of the form's bottom, it opens above the editor
                 ' instead: the list height and the editor height are both subtracted from Top.
-                If b35sL71tM3.Top + b35sL71tM3.Height + 40 > Me.ClientSize.Height Then
-                    b35sL71tM3.Top = b35sL71tM3.Top - (b35sL71tM3.Height) - (CType(sender, Control).Height)
+                If lvComboGrid.Top + lvComboGrid.Height + 40 > Me.ClientSize.Height Then
+                    lvComboGrid.Top = lvComboGrid.Top - (lvComboGrid.Height) - (CType(sender, Control).Height)
                 End If
 
                 ' The cursor goes back to where it was before the server round trip.
                 System.Windows.Forms.Cursor.Position = oMousePos
                 ' The handler is attached only after filling, and NascondiComboGrid removes it
                 ' again.
-                AddHandler b35sL71tM3.SelectedIndexChanged, AddressOf ComboGrid_SelectedIndexChanged
+                AddHandler lvComboGrid.SelectedIndexChanged, AddressOf ComboGrid_SelectedIndexChanged
 
-                b35sL71tM3.BringToFront()
-                b35sL71tM3.Focus()
+                lvComboGrid.BringToFront()
+                lvComboGrid.Focus()
             End If
 
         Catch Excp As Exception
@@ -296,12 +296,12 @@ Partial Public Class frmMain
     End Sub
 
     Public Sub NascondiComboGrid()
-        If b35sL71tM3 Is Nothing Then Exit Sub
-        RemoveHandler b35sL71tM3.SelectedIndexChanged, AddressOf ComboGrid_SelectedIndexChanged
-        b35sL71tM3.Tag = Nothing
+        If lvComboGrid Is Nothing Then Exit Sub
+        RemoveHandler lvComboGrid.SelectedIndexChanged, AddressOf ComboGrid_SelectedIndexChanged
+        lvComboGrid.Tag = Nothing
 
-        b35sL71tM3.Dispose()
-        b35sL71tM3 = Nothing
+        lvComboGrid.Dispose()
+        lvComboGrid = Nothing
 
     End Sub
 
@@ -325,15 +325,15 @@ Partial Public Class frmMain
             End If
             oLVTemp.Items.Add(oLvItem.Text)
         Next
-        ' The grid is held in oLVTemp.Tag so it stays reachable even if b35sL71tM3 is cleared
+        ' The grid is held in oLVTemp.Tag so it stays reachable even if lvComboGrid is cleared
         ' before the value is written.
-        oLVTemp.Tag = CType(b35sL71tM3.Tag, ZALLAVEXGrid)
+        oLVTemp.Tag = CType(lvComboGrid.Tag, ZALLAVEXGrid)
 
         ' A negative row handle is the new-item row. It is activated first, with e as Nothing so
         ' no editor is opened. MNZ6A4kKV4 is detached meanwhile so the focus move doesn't reach
         ' it.
         If GriRowHandle(CType(oListView.Tag, ZALLAVEXGrid).oView, False, 0) < 0 Then
-            RemoveHandler CType(CType(b35sL71tM3.Tag, ZALLAVEXGrid).oView, DevExpress.XtraGrid.Views.Base.ColumnView).FocusedRowChanged, AddressOf mEventGridViewFocusedRowChanged
+            RemoveHandler CType(CType(lvComboGrid.Tag, ZALLAVEXGrid).oView, DevExpress.XtraGrid.Views.Base.ColumnView).FocusedRowChanged, AddressOf mEventGridViewFocusedRowChanged
             CTRL_ColAttivaNuovaRiga(CType(oListView.Tag, ZALLAVEXGrid), Nothing)
             AddHandler CType(CType(oLVTemp.Tag, ZALLAVEXGrid).oView, DevExpress.XtraGrid.Views.Base.ColumnView).FocusedRowChanged, AddressOf mEventGridViewFocusedRowChanged
         End If

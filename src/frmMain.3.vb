@@ -99,7 +99,7 @@ Partial Public Class frmMain
       End If
 
       TTLMSG &= TRIS & FileVersionInfo.GetVersionInfo(MyBase.GetType.Module.FullyQualifiedName).FileMajorPart.ToString
-      X56rQc5Jen = FileVersionInfo.GetVersionInfo(MyBase.GetType.Module.FullyQualifiedName).FileVersion
+      strVersioneFile = FileVersionInfo.GetVersionInfo(MyBase.GetType.Module.FullyQualifiedName).FileVersion
 
       bTest = False
       Try

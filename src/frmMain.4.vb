@@ -9,21 +9,21 @@ Partial Public Class frmMain
     Private bSospendiEventi As Boolean
     Private bInCreaChild As Boolean
 
-    Private b35sL71tM3 As ListView
+    Private lvComboGrid As ListView
 
     Private bInResizeForm As Boolean
 
-    Private jEwrGlaJWp As Date
+    Private dtUltimoTasto As Date
 
     Private nngrN1MdXn As Boolean
 
     Private strElencoStampanti As String
     Private bFineStampanti As Boolean
     Private thStampanti As Thread
-    Private KsprEK2wg8 As Boolean
-    Private X56rQc5Jen As String
+    Private bNoAvanzaEnter As Boolean
+    Private strVersioneFile As String
     Private nTentativiStampanti As Integer
-    Private PAnramR8Uq As Boolean
+    Private bRispostaConDopo As Boolean
 
     Private Sub frmMain_KeyDown(ByVal e As Object, ByVal m As KeyEventArgs) Handles Me.KeyDown
         Dim s As String
@@ -73,7 +73,7 @@ Partial Public Class frmMain
             End If
 
             'Verifico se il lettore di barcode ha inserito qualcosa ma ancora non viene processato dal sistema
-            dblTempo = DateTime.Now.Subtract(Me.jEwrGlaJWp).TotalMilliseconds
+            dblTempo = DateTime.Now.Subtract(Me.dtUltimoTasto).TotalMilliseconds
             ' A burst counts as barcode input while a read is already flagged or the last key came
             ' under 35 ms ago. Each key must also arrive within 50 ms and not be Cancel, Back or
             ' an arrow. For example, keys 20 ms apart are buffered into strKeyDown, and a key 60
@@ -92,7 +92,7 @@ Partial Public Class frmMain
                     ' F8 inside a burst is swallowed and restarts the timer, so the burst
                     ' continues.
                     If m.KeyData = Windows.Forms.Keys.F8 Then
-                        Me.jEwrGlaJWp = DateTime.Now
+                        Me.dtUltimoTasto = DateTime.Now
                         m.Handled = True
                         Exit Sub
                     End If
@@ -112,7 +112,7 @@ Partial Public Class frmMain
                  (m.KeyCode <> Windows.Forms.Keys.Right) And
                  (m.KeyCode <> Windows.Forms.Keys.Left) And
                  (m.KeyCode <> Windows.Forms.Keys.Back)) Then
-                Me.jEwrGlaJWp = DateTime.Now
+                Me.dtUltimoTasto = DateTime.Now
             End If
 
             ' Past this point only keys with a modifier, or plain F1–F12 and Escape, go on. Plain
@@ -240,7 +240,7 @@ Partial Public Class frmMain
 
                 ' Escape unloads the form only when all of these hold: lvMenuPopup is not showing,
                 ' this window has no parent, the form is neither the start nor the confirm form,
-                ' no combo popup is open and b35sL71tM3 is not visible. A visible list is hidden
+                ' no combo popup is open and lvComboGrid is not visible. A visible list is hidden
                 ' instead and the form stays open.
                 If frm.Name <> Costanti.NameFormPartenza And frm.Name <> Costanti.NameFormConferma Then
 
@@ -250,8 +250,8 @@ Partial Public Class frmMain
                             bIsAltF2 = False
                         End If
                     End If
-                    If Me.b35sL71tM3 IsNot Nothing Then
-                        If Me.b35sL71tM3.Visible = True Then
+                    If Me.lvComboGrid IsNot Nothing Then
+                        If Me.lvComboGrid.Visible = True Then
                             bIsAltF2 = False
                             Me.NascondiComboGrid()
                         End If
@@ -394,10 +394,10 @@ Partial Public Class frmMain
                     ctrlEN.Enabled = True AndAlso
                     ctrlEN.Visible = True Then
 
-                    Me.PAnramR8Uq = False
+                    Me.bRispostaConDopo = False
                     CTRL_SendKeys(ctrlEN, "{ENTER}")
                     If CType(ctrlEN, ZALLAVEXTextBox).ContainsFocus Then
-                        Me.PAnramR8Uq = False
+                        Me.bRispostaConDopo = False
                     End If
                 End If
 
@@ -406,17 +406,17 @@ Partial Public Class frmMain
                     End If
                 End If
 
-                ' Grids get Enter only when the version X56rQc5Jen (year.release.build.revision)
+                ' Grids get Enter only when the version strVersioneFile (year.release.build.revision)
                 ' is at least 2015.3. Tree columns in an editable view are skipped.
                 If TypeOf (ctrlEN) Is ZALLAVEXGrid AndAlso
-                   New Version(Me.X56rQc5Jen) >= New Version(2015, 3) Then
+                   New Version(Me.strVersioneFile) >= New Version(2015, 3) Then
                     Dim vistaGrid As ZALLAVEXGridView = CType(CType(ctrlEN, ZALLAVEXGrid).DefaultView, ZALLAVEXGridView)
                     Dim colonnaGrid As ZALLAVEXGridColumn = CType(vistaGrid.FocusedColumn, ZALLAVEXGridColumn)
                     If ctrlEN.Enabled And ctrlEN.Visible AndAlso
                         colonnaGrid IsNot Nothing AndAlso
                         (colonnaGrid.SOLNONEXTipoColonna <> Costanti.XMLTipoTREE Or
                          vistaGrid.Editable = False) Then
-                        Me.PAnramR8Uq = False
+                        Me.bRispostaConDopo = False
                         CTRL_SendKeys(ctrlEN, "{ENTER}")
                     End If
                 End If
@@ -432,7 +432,7 @@ Partial Public Class frmMain
                    ctrlEN.GetType.ToString.IndexOf("SytaVan.SOLNONEXTextBox") = -1 Then
 
                     If ctrlEN.GetType.ToString.IndexOf("ZALLAVEXTextBox") > -1 Then
-                        If Me.KsprEK2wg8 = True Then
+                        If Me.bNoAvanzaEnter = True Then
 
                         Else
                             If CType(ctrlEN, ZALLAVEXTextBox).bMemo = False Then
@@ -442,15 +442,15 @@ Partial Public Class frmMain
 
                                 Else
                                     ' Focus advances only if it has not already moved away, no
-                                    ' barcode burst is running and PAnramR8Uq is not set. The flag
+                                    ' barcode burst is running and bRispostaConDopo is not set. The flag
                                     ' is then cleared.
                                     If bDoFastEnter = False Then
-                                        If Me.PAnramR8Uq = True Then
+                                        If Me.bRispostaConDopo = True Then
 
                                         Else
                                             Me.SelectNextControl(ctrlEN, True, True, True, True)
                                         End If
-                                        Me.PAnramR8Uq = False
+                                        Me.bRispostaConDopo = False
                                     Else
                                         If CType(ctrlEN, ZALLAVEXTextBox).Text = Costanti.Vuoto Then CType(ctrlEN, ZALLAVEXTextBox).Text = ""
                                         CType(ctrlEN, ZALLAVEXTextBox).SelectAll()
@@ -465,7 +465,7 @@ Partial Public Class frmMain
                                 If ctrlEN.GetType.ToString.IndexOf("SytaVan.ZALLAVEXValoriFissi_") > -1 Then
 
                                 Else
-                                    If Me.KsprEK2wg8 = True Then
+                                    If Me.bNoAvanzaEnter = True Then
 
                                     Else
                                         Dim ctrlCombo As Control = SOLNONEXFindControlFocused(Me)
@@ -473,13 +473,13 @@ Partial Public Class frmMain
                                             'Non eseguo quando il controllo con il focus è differente
                                         Else
                                             If bDoFastEnter = False Then
-                                                If Me.PAnramR8Uq = True Then
+                                                If Me.bRispostaConDopo = True Then
 
                                                 Else
                                                     Me.SelectNextControl(ctrlEN, True, True, True, True)
                                                 End If
                                             End If
-                                            Me.PAnramR8Uq = False
+                                            Me.bRispostaConDopo = False
                                         End If
                                     End If
                                 End If
@@ -489,8 +489,8 @@ Partial Public Class frmMain
                 End If
             End If
         End If
-        ' Reached on every path except the two early exits, so KsprEK2wg8 can stay set after them.
-        Me.KsprEK2wg8 = False
+        ' Reached on every path except the two early exits, so bNoAvanzaEnter can stay set after them.
+        Me.bNoAvanzaEnter = False
     End Sub
     Private Sub frmMain_Click(ByVal e As Object, ByVal m As EventArgs) Handles Me.Click
         If (Control.ModifierKeys And Keys.Control) = Keys.Control AndAlso

@@ -117,7 +117,7 @@ Partial Public Class frmMain
             ' The flag is set before the reply is processed, so it is already true while
             ' ProcessServerMessage runs.
             If sRet.Contains("@DOPO") Then
-                PAnramR8Uq = True
+                bRispostaConDopo = True
             End If
             ProcessServerMessage(sRet)
         Catch ex As Exception
