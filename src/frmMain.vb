@@ -156,27 +156,27 @@ Partial Public Class frmMain
 
 #Region "Spegnimento PC"
     ''' <summary>
-    ''' Passing True for p1 resets the system menu to its default and returns no handle, so only
+    ''' Passing True for bRevert resets the system menu to its default and returns no handle, so only
     ''' False gives a menu that InsertMenu and RemoveMenu can edit.
     ''' </summary>
     <DllImport("user32.dll", EntryPoint:="GetSystemMenu")>
-    Private Shared Function GetSystemMenu(p0 As IntPtr, p1 As Boolean) As IntPtr
+    Private Shared Function GetSystemMenu(hWnd As IntPtr, bRevert As Boolean) As IntPtr
     End Function
 
     ''' <summary>
-    ''' A DllImport with no CharSet is ANSI by default, so this binds InsertMenuA and p4 is passed
+    ''' A DllImport with no CharSet is ANSI by default, so this binds InsertMenuA and lpNewItem is passed
     ''' as ANSI text.
     ''' </summary>
     <DllImport("user32.dll", EntryPoint:="InsertMenu")>
-    Private Shared Function InsertMenu(p0 As IntPtr, p1 As Integer, p2 As Integer, p3 As Integer, p4 As String) As Boolean
+    Private Shared Function InsertMenu(hMenu As IntPtr, uPosition As Integer, uFlags As Integer, uIDNewItem As Integer, lpNewItem As String) As Boolean
     End Function
 
     <DllImport("user32.dll", EntryPoint:="GetMenuItemCount")>
-    Private Shared Function GetMenuItemCount(p0 As IntPtr) As Integer
+    Private Shared Function GetMenuItemCount(hMenu As IntPtr) As Integer
     End Function
 
     <DllImport("user32.dll", EntryPoint:="RemoveMenu")>
-    Private Shared Function RemoveMenu(p0 As IntPtr, p1 As Integer, p2 As Integer) As Integer
+    Private Shared Function RemoveMenu(hMenu As IntPtr, uPosition As Integer, uFlags As Integer) As Integer
     End Function
 #End Region
 

@@ -9,11 +9,11 @@ Partial Public Class frmMain
     Inherits NTSFORM
 #Region "Dichiarazioni API"
     ''' <summary>
-    ''' Used by the mouse-up handler to find the window under the pointer at release time, so that a
-    ''' press on a button or picture box that ends elsewhere is not sent.
+    ''' The same user32 function as WindowFromPoint (frmMain.vb), which the mouse-up handler calls
+    ''' to find the window under the pointer at release time; nothing calls this declaration.
     ''' </summary>
     <DllImport("user32.dll", EntryPoint:="WindowFromPoint")>
-    Private Shared Function WoHS05UgJZ(ByVal p0 As System.Drawing.Point) As IntPtr
+    Private Shared Function GetWindowFromPoint(ByVal pt As System.Drawing.Point) As IntPtr
     End Function
 #End Region
 #Region "Variabili Modulo"
