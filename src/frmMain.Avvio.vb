@@ -31,7 +31,7 @@ Partial Public Class frmMain
       For i As Integer = 0 To nQta
         ' Every argument is followed by TRIS, so the joined string always ends with the separator
         ' until it is trimmed.
-        sParametri = sParametri & New String(My.Application.CommandLineArgs(i).ToCharArray()) & TRIS
+        sParametri = sParametri & My.Application.CommandLineArgs(i) & TRIS
       Next
       ' /MAX is removed so that it alone does not count as login parameters in the checks below.
       If sParametri.Contains("/MAX") Then
@@ -224,8 +224,8 @@ Partial Public Class frmMain
         For Each cst As DevExpress.Skins.SkinContainer In DevExpress.Skins.SkinManager.Default.Skins
           If cst.SkinName.StartsWith(STYLENTS) Or cst.SkinName.StartsWith(STYLELIGHT) Then
             ' The check stops a skin that is already listed from being added twice.
-            If Not cbStyle.Properties.Items.Contains(cst.SkinName.ToString) Then
-              cbStyle.Properties.Items.Add(cst.SkinName.ToString)
+            If Not cbStyle.Properties.Items.Contains(cst.SkinName) Then
+              cbStyle.Properties.Items.Add(cst.SkinName)
             End If
           End If
         Next

@@ -53,7 +53,7 @@ Partial Public Class frmMain
 
             If Me.bInRebindGrid = True Then Exit Sub
 
-            s = CStr("BagReadProcessing")
+            s = "BagReadProcessing"
             txt = ""
 
             If m.Control = True And m.Shift = True And m.Alt = True Then
@@ -181,7 +181,7 @@ Partial Public Class frmMain
                     (TypeOf (ctrAltF1) Is ZALLAVEXTextBox AndAlso CType(ctrAltF1, ZALLAVEXTextBox).bMemo)) Then
 
                 Else
-                    ctrAltF1 = CType(SOLNONEXFindControlByName(frm, "__AUTOMATICO"), Control)
+                    ctrAltF1 = SOLNONEXFindControlByName(frm, "__AUTOMATICO")
                     If ctrAltF1 IsNot Nothing Then
                         ctrAltF1.Focus()
                         m.Handled = True
@@ -260,7 +260,7 @@ Partial Public Class frmMain
                     If bIsAltF2 = True Then
                         ' Fields are separated by Chr(22): form name, instance id, form name
                         ' again, "unload".
-                        s = frm.Name & Chr(22) & frm.nIstanceID.ToString & Chr(22) & frm.Name & Chr(22) & CStr("unload")
+                        s = frm.Name & Chr(22) & frm.nIstanceID.ToString & Chr(22) & frm.Name & Chr(22) & "unload"
                         txt = InviaRicevi(s)
                         ProcessServerMessage(txt)
                         Exit Sub
@@ -358,7 +358,7 @@ Partial Public Class frmMain
 
                         ' Fields are the name, the instance id and the fourth column of the first
                         ' matching row (TESTO, e.g. "Salva"), followed by "(".
-                        s = CType(ctrMouse, NTSUIFORM).Name & Chr(22) & CType(ctrMouse, NTSUIFORM).nIstanceID.ToString & Chr(22) & elencoShortCut(0)(3).ToString & CStr("(")
+                        s = CType(ctrMouse, NTSUIFORM).Name & Chr(22) & CType(ctrMouse, NTSUIFORM).nIstanceID.ToString & Chr(22) & elencoShortCut(0)(3).ToString & "("
                         txt = InviaRicevi(s)
                         ProcessServerMessage(txt)
                         Exit While

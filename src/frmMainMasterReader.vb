@@ -218,7 +218,7 @@ Partial Public Class frmMain
                                         Else
                                             dtEdit.Text = CDate(CType(Ctrl, ZALLAVEXTextBox).Text).ToShortDateString()
                                         End If
-                                        dtEdit.Parent = CType(Ctrl, Control)
+                                        dtEdit.Parent = Ctrl
                                         ' On a date field, the picker replaces the click message;
                                         ' nothing is sent.
                                         dtEdit.ShowPopup()
@@ -231,7 +231,7 @@ Partial Public Class frmMain
                         Next Ctrl
                     Else
                         If DirectCast(CType(CType(e, Control).Parent, ZALLAVEXGrid).oView, ColumnView).FocusedColumn IsNot Nothing Then
-                            If DirectCast(DirectCast(DirectCast(CType(e, Control).Parent, ZALLAVEXGrid).oView, ColumnView).FocusedColumn, ZALLAVEXGridColumn).SOLNONEXTipoColonna() = "DataBox" Then
+                            If DirectCast(DirectCast(DirectCast(CType(e, Control).Parent, ZALLAVEXGrid).oView, ColumnView).FocusedColumn, ZALLAVEXGridColumn).SOLNONEXTipoColonna() = NTSCLNField.Field_Date Then
                                 If dtEdit Is Nothing Then CreaDtEdit()
                                 If Not IsDate(DirectCast(CType(e, Control).Parent, ZALLAVEXGrid).oView.EditingValue) Then
                                     dtEdit.Text = Date.Now.ToShortDateString()
