@@ -33,15 +33,15 @@ Partial Public Class frmMain
         Dim ctrMouse As System.Windows.Forms.Control
         Dim frm As NTSUIFORM
         Dim ctrAltF1 As Control
-        Dim bIsAltF2 As Boolean
+        Dim bEscChiudeForm As Boolean
 
         ' Con Control+Shift+Alt+Click su un controllo viene mostrata in un messagebox
         ' la gerarchia dei controlli sotto la posizione del mouse
-        bIsAltF2 = True
+        bEscChiudeForm = True
         Try
             If Me.lvMenuPopup IsNot Nothing Then
                 If Me.lvMenuPopup.Visible Then
-                    bIsAltF2 = False
+                    bEscChiudeForm = False
                 End If
             End If
 
@@ -231,7 +231,7 @@ Partial Public Class frmMain
             If frm Is Nothing Then Exit Sub
 
             'EXIT
-            If bIsAltF2 = True AndAlso
+            If bEscChiudeForm = True AndAlso
                 m.KeyCode = Windows.Forms.Keys.Escape AndAlso
                 m.Shift = False AndAlso
                 m.Control = False AndAlso
@@ -247,17 +247,17 @@ Partial Public Class frmMain
                     'Verifico se mi trovo su di una combobox con la tendina aperta
                     If ctr IsNot Nothing AndAlso TypeOf (ctr) Is ZALLAVEXComboBox Then
                         If CType(ctr, ZALLAVEXComboBox).IsPopupOpen Then
-                            bIsAltF2 = False
+                            bEscChiudeForm = False
                         End If
                     End If
                     If Me.lvComboGrid IsNot Nothing Then
                         If Me.lvComboGrid.Visible = True Then
-                            bIsAltF2 = False
+                            bEscChiudeForm = False
                             Me.NascondiComboGrid()
                         End If
                     End If
 
-                    If bIsAltF2 = True Then
+                    If bEscChiudeForm = True Then
                         ' Fields are separated by Chr(22): form name, instance id, form name
                         ' again, "unload".
                         s = frm.Name & Chr(22) & frm.nIstanceID.ToString & Chr(22) & frm.Name & Chr(22) & "unload"
@@ -373,7 +373,7 @@ Partial Public Class frmMain
             MessageBox.Show(Me, exc.ToString, Me.TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End Try
     End Sub
-    Private Sub frmMain_KeyPress(ByVal e As Object, ByVal m As KeyEventArgs) Handles Me.KeyUp
+    Private Sub frmMain_KeyUp(ByVal e As Object, ByVal m As KeyEventArgs) Handles Me.KeyUp
         ' Taken before anything else runs. During a barcode burst, Enter selects the field text
         ' instead of moving to the next control.
         Dim bDoFastEnter As Boolean = Me.bInReadBarcode

@@ -140,11 +140,11 @@ Partial Public Class frmMain
                 'Empty 
             Else
                 If (e.GetType().ToString() = "SytaVan.ZALLAVEXButton") Or (e.GetType().ToString() = "SytaVan.ZALLAVEXPictureBox") Then
-                    Dim oPoint As System.IntPtr = WindowFromPoint(Control.MousePosition)
+                    Dim hWndPunto As System.IntPtr = WindowFromPoint(Control.MousePosition)
                     ' If no window is found, the hit test is skipped and the click is still sent.
                     ' A window that is not a .NET control exits.
-                    If oPoint <> IntPtr.Zero Then
-                        Dim oControlFromPoint As System.Windows.Forms.Control = System.Windows.Forms.Control.FromHandle(oPoint)
+                    If hWndPunto <> IntPtr.Zero Then
+                        Dim oControlFromPoint As System.Windows.Forms.Control = System.Windows.Forms.Control.FromHandle(hWndPunto)
                         If Not oControlFromPoint Is Nothing AndAlso oControlFromPoint.Name = CType(e, Control).Name Then
                         Else
                             Exit Sub

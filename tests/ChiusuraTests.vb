@@ -34,7 +34,7 @@ Public Class ChiusuraTests
             b.ApriSessione("1")
             Dim ck As Control = b.Frm.SOLNONEXFindControlByName(b.Frm.pnChild, "ckAttivo")
             ck.Focus()
-            Chiama(b.Frm, "frmMain_KeyPress", b.Frm, New KeyEventArgs(Keys.Enter))
+            Chiama(b.Frm, "frmMain_KeyUp", b.Frm, New KeyEventArgs(Keys.Enter))
             Assert.Equal("rbPrivato", b.Frm.SOLNONEXFindControlFocused(b.Frm.pnChild).Name)
         End Using
     End Sub
