@@ -9,17 +9,17 @@ Partial Public Class frmMain
     Inherits NTSFORM
 #Region "Dichiarazioni API"
     ''' <summary>
-    ''' Used by the mouse-up handler to find the window under the pointer at release time, so that a
-    ''' press on a button or picture box that ends elsewhere is not sent.
+    ''' The same user32 function as WindowFromPoint (frmMain.vb), which the mouse-up handler calls
+    ''' to find the window under the pointer at release time; nothing calls this declaration.
     ''' </summary>
     <DllImport("user32.dll", EntryPoint:="WindowFromPoint")>
-    Private Shared Function WoHS05UgJZ(ByVal p0 As System.Drawing.Point) As IntPtr
+    Private Shared Function GetWindowFromPoint(ByVal pt As System.Drawing.Point) As IntPtr
     End Function
 #End Region
 #Region "Variabili Modulo"
 #End Region
 #Region "Variabili"
-    Private S72rwm5tHo As Boolean
+    Private bIgnoraSizeForm As Boolean
 #End Region
 
     ''' <summary>
@@ -29,25 +29,25 @@ Partial Public Class frmMain
     Private Sub frmMain_ControlStateChanged(ByVal e As Object, ByVal m As System.EventArgs)
         Try
             ChiudiMenuToolbar()
-            If kgMsaoMf3K Then Exit Sub
-            If HaqsTpkdKI Then Exit Sub
-            If KC8swbEy2u Then Exit Sub
-            If c4brFuxikV Then Exit Sub
+            If bSospendiEventi Then Exit Sub
+            If bInRebindGrid Then Exit Sub
+            If bSospendiSize Then Exit Sub
+            If bInResizeForm Then Exit Sub
             ' Nested If: this exits only when both flags are set.
-            If oUYsOfyCgf Then If VCisq8wUAu Then Exit Sub
+            If bInCreaChild Then If bInSetSize Then Exit Sub
             ' Placeholder. Every path that reaches the send replaces it.
             Dim sKey As [String] = "FRMDATA201882579"
             Dim sRet As [String] = ""
             ' Types are matched by exact full name, so subclasses of these controls never match.
             If e.GetType().ToString() = "SytaVan.NTSUIFORM" Then
                 ' A form is skipped only when both flags are set; other controls are skipped on
-                ' oUYsOfyCgf alone.
-                If oUYsOfyCgf And S72rwm5tHo Then Exit Sub
+                ' bInCreaChild alone.
+                If bInCreaChild And bIgnoraSizeForm Then Exit Sub
                 ' A zero width or height is never reported.
                 If CType(e, Control).Height = 0 Or CType(e, Control).Width = 0 Then Exit Sub
                 sKey = [String].Concat(CType(e, Control).Name, "@", CType(e, NTSUIFORM).nIstanceID.ToString(), "@", CType(e, Control).Name, "@", "Height=", CStr(NN2(CType(e, Control).Height)), "@", "Width=", CStr(NN2(CType(e, Control).Width)))
             Else
-                If oUYsOfyCgf Then Exit Sub
+                If bInCreaChild Then Exit Sub
                 If e.GetType().ToString() = "SytaVan.ZALLAVEXPanel" Then
                     ' Fill-docked panels are never reported. For Left/Right docking only the width
                     ' is compared, and for Top/Bottom only the height. When that dimension is
@@ -90,9 +90,9 @@ Partial Public Class frmMain
     Public Sub CTRL_SendKeys(ByRef oCtrl As Control, ByVal strKey As String)
         Try
             ChiudiMenuToolbar()
-            If oUYsOfyCgf Then Exit Sub
-            If kgMsaoMf3K Then Exit Sub
-            If HaqsTpkdKI Then Exit Sub
+            If bInCreaChild Then Exit Sub
+            If bSospendiEventi Then Exit Sub
+            If bInRebindGrid Then Exit Sub
             Dim sKey As [String] = "FRMDATA201882579"
             Dim sRet As [String] = ""
             Dim oFrm As NTSUIFORM = FindFormFromControl(oCtrl)
@@ -117,7 +117,7 @@ Partial Public Class frmMain
             ' The flag is set before the reply is processed, so it is already true while
             ' ProcessServerMessage runs.
             If sRet.Contains("@DOPO") Then
-                PAnramR8Uq = True
+                bRispostaConDopo = True
             End If
             ProcessServerMessage(sRet)
         Catch ex As Exception
@@ -127,9 +127,9 @@ Partial Public Class frmMain
     Private Sub frmMain_MouseUP(ByVal e As Object, ByVal m As System.Windows.Forms.MouseEventArgs)
         Try
             ChiudiMenuToolbar()
-            If oUYsOfyCgf Then Exit Sub
-            If kgMsaoMf3K Then Exit Sub
-            If HaqsTpkdKI Then Exit Sub
+            If bInCreaChild Then Exit Sub
+            If bSospendiEventi Then Exit Sub
+            If bInRebindGrid Then Exit Sub
             Dim sKey As [String] = "FRMDATA201882579"
             Dim sRet As [String] = ""
             ' Only the left button is handled.
@@ -140,11 +140,11 @@ Partial Public Class frmMain
                 'Empty 
             Else
                 If (e.GetType().ToString() = "SytaVan.ZALLAVEXButton") Or (e.GetType().ToString() = "SytaVan.ZALLAVEXPictureBox") Then
-                    Dim oPoint As System.IntPtr = WindowFromPoint(Control.MousePosition)
+                    Dim hWndPunto As System.IntPtr = WindowFromPoint(Control.MousePosition)
                     ' If no window is found, the hit test is skipped and the click is still sent.
                     ' A window that is not a .NET control exits.
-                    If oPoint <> IntPtr.Zero Then
-                        Dim oControlFromPoint As System.Windows.Forms.Control = System.Windows.Forms.Control.FromHandle(oPoint)
+                    If hWndPunto <> IntPtr.Zero Then
+                        Dim oControlFromPoint As System.Windows.Forms.Control = System.Windows.Forms.Control.FromHandle(hWndPunto)
                         If Not oControlFromPoint Is Nothing AndAlso oControlFromPoint.Name = CType(e, Control).Name Then
                         Else
                             Exit Sub
@@ -190,8 +190,8 @@ Partial Public Class frmMain
                         Exit Sub
                     End If
                 End If
-                ' Clicks within 500 ms of XM2r7nNcmg are dropped.
-                If Date.Now.Subtract(XM2r7nNcmg).TotalMilliseconds < 500 Then Exit Sub
+                ' Clicks within 500 ms of dtFineCreaChild are dropped.
+                If Date.Now.Subtract(dtFineCreaChild).TotalMilliseconds < 500 Then Exit Sub
                 If sName.StartsWith("GRD_") Or sName.StartsWith("RWL") Then
                     Dim bRetSolnonexProperties As Boolean = True
                     ' For RWL controls the message names the parent grid. For GRD_ controls it
@@ -218,7 +218,7 @@ Partial Public Class frmMain
                                         Else
                                             dtEdit.Text = CDate(CType(Ctrl, ZALLAVEXTextBox).Text).ToShortDateString()
                                         End If
-                                        dtEdit.Parent = CType(Ctrl, Control)
+                                        dtEdit.Parent = Ctrl
                                         ' On a date field, the picker replaces the click message;
                                         ' nothing is sent.
                                         dtEdit.ShowPopup()
@@ -231,7 +231,7 @@ Partial Public Class frmMain
                         Next Ctrl
                     Else
                         If DirectCast(CType(CType(e, Control).Parent, ZALLAVEXGrid).oView, ColumnView).FocusedColumn IsNot Nothing Then
-                            If DirectCast(DirectCast(DirectCast(CType(e, Control).Parent, ZALLAVEXGrid).oView, ColumnView).FocusedColumn, ZALLAVEXGridColumn).SOLNONEXTipoColonna() = "DataBox" Then
+                            If DirectCast(DirectCast(DirectCast(CType(e, Control).Parent, ZALLAVEXGrid).oView, ColumnView).FocusedColumn, ZALLAVEXGridColumn).SOLNONEXTipoColonna() = NTSCLNField.Field_Date Then
                                 If dtEdit Is Nothing Then CreaDtEdit()
                                 If Not IsDate(DirectCast(CType(e, Control).Parent, ZALLAVEXGrid).oView.EditingValue) Then
                                     dtEdit.Text = Date.Now.ToShortDateString()
@@ -271,9 +271,9 @@ Partial Public Class frmMain
     End Sub
     Private Sub frmMain_MouseDown(ByVal e As Object, ByVal m As System.Windows.Forms.MouseEventArgs)
         Try
-            If oUYsOfyCgf Then Exit Sub
-            If kgMsaoMf3K Then Exit Sub
-            If HaqsTpkdKI Then Exit Sub
+            If bInCreaChild Then Exit Sub
+            If bSospendiEventi Then Exit Sub
+            If bInRebindGrid Then Exit Sub
             If m.Button <> Windows.Forms.MouseButtons.Left Then Exit Sub
             Dim sKey As [String] = "FRMDATA201882579"
             Dim sRet As [String] = ""
@@ -295,10 +295,10 @@ Partial Public Class frmMain
         Try
             ChiudiMenuToolbar()
             NascondiComboGrid()
-            If oUYsOfyCgf Then Exit Sub
+            If bInCreaChild Then Exit Sub
             If QGBscwmitY Then Exit Sub
-            If kgMsaoMf3K Then Exit Sub
-            If HaqsTpkdKI Then Exit Sub
+            If bSospendiEventi Then Exit Sub
+            If bInRebindGrid Then Exit Sub
             If e Is Nothing Then Exit Sub
             ' Focus returning from the auto form while it is visible and focused is not reported.
             ' Once it has a selection, it is not reported either, unless its parent is a text box
@@ -339,7 +339,7 @@ Partial Public Class frmMain
         End Try
     End Sub
 
-    Private KC8swbEy2u As Boolean
-    Private VCisq8wUAu As Boolean
-    Private XM2r7nNcmg As Date
+    Private bSospendiSize As Boolean
+    Private bInSetSize As Boolean
+    Private dtFineCreaChild As Date
 End Class

@@ -5,25 +5,25 @@ Imports System.Net.Sockets
 Partial Public Class frmMain
     Inherits NTSFORM
 
-    Private HaqsTpkdKI As Boolean
-    Private kgMsaoMf3K As Boolean
-    Private oUYsOfyCgf As Boolean
+    Private bInRebindGrid As Boolean
+    Private bSospendiEventi As Boolean
+    Private bInCreaChild As Boolean
 
-    Private b35sL71tM3 As ListView
+    Private lvComboGrid As ListView
 
-    Private c4brFuxikV As Boolean
+    Private bInResizeForm As Boolean
 
-    Private jEwrGlaJWp As Date
+    Private dtUltimoTasto As Date
 
     Private nngrN1MdXn As Boolean
 
-    Private itLrZl5A6q As String
-    Private iq1rP7srSU As Boolean
-    Private hOYrjRgO7d As Thread
-    Private KsprEK2wg8 As Boolean
-    Private X56rQc5Jen As String
-    Private uS2rfhQcv7 As Integer
-    Private PAnramR8Uq As Boolean
+    Private strElencoStampanti As String
+    Private bFineStampanti As Boolean
+    Private thStampanti As Thread
+    Private bNoAvanzaEnter As Boolean
+    Private strVersioneFile As String
+    Private nTentativiStampanti As Integer
+    Private bRispostaConDopo As Boolean
 
     Private Sub frmMain_KeyDown(ByVal e As Object, ByVal m As KeyEventArgs) Handles Me.KeyDown
         Dim s As String
@@ -33,27 +33,27 @@ Partial Public Class frmMain
         Dim ctrMouse As System.Windows.Forms.Control
         Dim frm As NTSUIFORM
         Dim ctrAltF1 As Control
-        Dim bIsAltF2 As Boolean
+        Dim bEscChiudeForm As Boolean
 
         ' Con Control+Shift+Alt+Click su un controllo viene mostrata in un messagebox
         ' la gerarchia dei controlli sotto la posizione del mouse
-        bIsAltF2 = True
+        bEscChiudeForm = True
         Try
             If Me.lvMenuPopup IsNot Nothing Then
                 If Me.lvMenuPopup.Visible Then
-                    bIsAltF2 = False
+                    bEscChiudeForm = False
                 End If
             End If
 
             ChiudiMenuToolbar()
 
-            If Me.oUYsOfyCgf = True Then Exit Sub
+            If Me.bInCreaChild = True Then Exit Sub
 
-            If Me.kgMsaoMf3K = True Then Exit Sub
+            If Me.bSospendiEventi = True Then Exit Sub
 
-            If Me.HaqsTpkdKI = True Then Exit Sub
+            If Me.bInRebindGrid = True Then Exit Sub
 
-            s = CStr("BagReadProcessing")
+            s = "BagReadProcessing"
             txt = ""
 
             If m.Control = True And m.Shift = True And m.Alt = True Then
@@ -73,7 +73,7 @@ Partial Public Class frmMain
             End If
 
             'Verifico se il lettore di barcode ha inserito qualcosa ma ancora non viene processato dal sistema
-            dblTempo = DateTime.Now.Subtract(Me.jEwrGlaJWp).TotalMilliseconds
+            dblTempo = DateTime.Now.Subtract(Me.dtUltimoTasto).TotalMilliseconds
             ' A burst counts as barcode input while a read is already flagged or the last key came
             ' under 35 ms ago. Each key must also arrive within 50 ms and not be Cancel, Back or
             ' an arrow. For example, keys 20 ms apart are buffered into strKeyDown, and a key 60
@@ -92,7 +92,7 @@ Partial Public Class frmMain
                     ' F8 inside a burst is swallowed and restarts the timer, so the burst
                     ' continues.
                     If m.KeyData = Windows.Forms.Keys.F8 Then
-                        Me.jEwrGlaJWp = DateTime.Now
+                        Me.dtUltimoTasto = DateTime.Now
                         m.Handled = True
                         Exit Sub
                     End If
@@ -112,7 +112,7 @@ Partial Public Class frmMain
                  (m.KeyCode <> Windows.Forms.Keys.Right) And
                  (m.KeyCode <> Windows.Forms.Keys.Left) And
                  (m.KeyCode <> Windows.Forms.Keys.Back)) Then
-                Me.jEwrGlaJWp = DateTime.Now
+                Me.dtUltimoTasto = DateTime.Now
             End If
 
             ' Past this point only keys with a modifier, or plain F1–F12 and Escape, go on. Plain
@@ -181,7 +181,7 @@ Partial Public Class frmMain
                     (TypeOf (ctrAltF1) Is ZALLAVEXTextBox AndAlso CType(ctrAltF1, ZALLAVEXTextBox).bMemo)) Then
 
                 Else
-                    ctrAltF1 = CType(SOLNONEXFindControlByName(frm, "__AUTOMATICO"), Control)
+                    ctrAltF1 = SOLNONEXFindControlByName(frm, "__AUTOMATICO")
                     If ctrAltF1 IsNot Nothing Then
                         ctrAltF1.Focus()
                         m.Handled = True
@@ -231,7 +231,7 @@ Partial Public Class frmMain
             If frm Is Nothing Then Exit Sub
 
             'EXIT
-            If bIsAltF2 = True AndAlso
+            If bEscChiudeForm = True AndAlso
                 m.KeyCode = Windows.Forms.Keys.Escape AndAlso
                 m.Shift = False AndAlso
                 m.Control = False AndAlso
@@ -240,27 +240,27 @@ Partial Public Class frmMain
 
                 ' Escape unloads the form only when all of these hold: lvMenuPopup is not showing,
                 ' this window has no parent, the form is neither the start nor the confirm form,
-                ' no combo popup is open and b35sL71tM3 is not visible. A visible list is hidden
+                ' no combo popup is open and lvComboGrid is not visible. A visible list is hidden
                 ' instead and the form stays open.
                 If frm.Name <> Costanti.NameFormPartenza And frm.Name <> Costanti.NameFormConferma Then
 
                     'Verifico se mi trovo su di una combobox con la tendina aperta
                     If ctr IsNot Nothing AndAlso TypeOf (ctr) Is ZALLAVEXComboBox Then
                         If CType(ctr, ZALLAVEXComboBox).IsPopupOpen Then
-                            bIsAltF2 = False
+                            bEscChiudeForm = False
                         End If
                     End If
-                    If Me.b35sL71tM3 IsNot Nothing Then
-                        If Me.b35sL71tM3.Visible = True Then
-                            bIsAltF2 = False
+                    If Me.lvComboGrid IsNot Nothing Then
+                        If Me.lvComboGrid.Visible = True Then
+                            bEscChiudeForm = False
                             Me.NascondiComboGrid()
                         End If
                     End If
 
-                    If bIsAltF2 = True Then
+                    If bEscChiudeForm = True Then
                         ' Fields are separated by Chr(22): form name, instance id, form name
                         ' again, "unload".
-                        s = frm.Name & Chr(22) & frm.nIstanceID.ToString & Chr(22) & frm.Name & Chr(22) & CStr("unload")
+                        s = frm.Name & Chr(22) & frm.nIstanceID.ToString & Chr(22) & frm.Name & Chr(22) & "unload"
                         txt = InviaRicevi(s)
                         ProcessServerMessage(txt)
                         Exit Sub
@@ -358,7 +358,7 @@ Partial Public Class frmMain
 
                         ' Fields are the name, the instance id and the fourth column of the first
                         ' matching row (TESTO, e.g. "Salva"), followed by "(".
-                        s = CType(ctrMouse, NTSUIFORM).Name & Chr(22) & CType(ctrMouse, NTSUIFORM).nIstanceID.ToString & Chr(22) & elencoShortCut(0)(3).ToString & CStr("(")
+                        s = CType(ctrMouse, NTSUIFORM).Name & Chr(22) & CType(ctrMouse, NTSUIFORM).nIstanceID.ToString & Chr(22) & elencoShortCut(0)(3).ToString & "("
                         txt = InviaRicevi(s)
                         ProcessServerMessage(txt)
                         Exit While
@@ -373,7 +373,7 @@ Partial Public Class frmMain
             MessageBox.Show(Me, exc.ToString, Me.TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End Try
     End Sub
-    Private Sub frmMain_KeyPress(ByVal e As Object, ByVal m As KeyEventArgs) Handles Me.KeyUp
+    Private Sub frmMain_KeyUp(ByVal e As Object, ByVal m As KeyEventArgs) Handles Me.KeyUp
         ' Taken before anything else runs. During a barcode burst, Enter selects the field text
         ' instead of moving to the next control.
         Dim bDoFastEnter As Boolean = Me.bInReadBarcode
@@ -394,10 +394,10 @@ Partial Public Class frmMain
                     ctrlEN.Enabled = True AndAlso
                     ctrlEN.Visible = True Then
 
-                    Me.PAnramR8Uq = False
+                    Me.bRispostaConDopo = False
                     CTRL_SendKeys(ctrlEN, "{ENTER}")
                     If CType(ctrlEN, ZALLAVEXTextBox).ContainsFocus Then
-                        Me.PAnramR8Uq = False
+                        Me.bRispostaConDopo = False
                     End If
                 End If
 
@@ -406,17 +406,17 @@ Partial Public Class frmMain
                     End If
                 End If
 
-                ' Grids get Enter only when the version X56rQc5Jen (year.release.build.revision)
+                ' Grids get Enter only when the version strVersioneFile (year.release.build.revision)
                 ' is at least 2015.3. Tree columns in an editable view are skipped.
                 If TypeOf (ctrlEN) Is ZALLAVEXGrid AndAlso
-                   New Version(Me.X56rQc5Jen) >= New Version(2015, 3) Then
+                   New Version(Me.strVersioneFile) >= New Version(2015, 3) Then
                     Dim vistaGrid As ZALLAVEXGridView = CType(CType(ctrlEN, ZALLAVEXGrid).DefaultView, ZALLAVEXGridView)
                     Dim colonnaGrid As ZALLAVEXGridColumn = CType(vistaGrid.FocusedColumn, ZALLAVEXGridColumn)
                     If ctrlEN.Enabled And ctrlEN.Visible AndAlso
                         colonnaGrid IsNot Nothing AndAlso
                         (colonnaGrid.SOLNONEXTipoColonna <> Costanti.XMLTipoTREE Or
                          vistaGrid.Editable = False) Then
-                        Me.PAnramR8Uq = False
+                        Me.bRispostaConDopo = False
                         CTRL_SendKeys(ctrlEN, "{ENTER}")
                     End If
                 End If
@@ -432,7 +432,7 @@ Partial Public Class frmMain
                    ctrlEN.GetType.ToString.IndexOf("SytaVan.SOLNONEXTextBox") = -1 Then
 
                     If ctrlEN.GetType.ToString.IndexOf("ZALLAVEXTextBox") > -1 Then
-                        If Me.KsprEK2wg8 = True Then
+                        If Me.bNoAvanzaEnter = True Then
 
                         Else
                             If CType(ctrlEN, ZALLAVEXTextBox).bMemo = False Then
@@ -442,15 +442,15 @@ Partial Public Class frmMain
 
                                 Else
                                     ' Focus advances only if it has not already moved away, no
-                                    ' barcode burst is running and PAnramR8Uq is not set. The flag
+                                    ' barcode burst is running and bRispostaConDopo is not set. The flag
                                     ' is then cleared.
                                     If bDoFastEnter = False Then
-                                        If Me.PAnramR8Uq = True Then
+                                        If Me.bRispostaConDopo = True Then
 
                                         Else
                                             Me.SelectNextControl(ctrlEN, True, True, True, True)
                                         End If
-                                        Me.PAnramR8Uq = False
+                                        Me.bRispostaConDopo = False
                                     Else
                                         If CType(ctrlEN, ZALLAVEXTextBox).Text = Costanti.Vuoto Then CType(ctrlEN, ZALLAVEXTextBox).Text = ""
                                         CType(ctrlEN, ZALLAVEXTextBox).SelectAll()
@@ -465,7 +465,7 @@ Partial Public Class frmMain
                                 If ctrlEN.GetType.ToString.IndexOf("SytaVan.ZALLAVEXValoriFissi_") > -1 Then
 
                                 Else
-                                    If Me.KsprEK2wg8 = True Then
+                                    If Me.bNoAvanzaEnter = True Then
 
                                     Else
                                         Dim ctrlCombo As Control = SOLNONEXFindControlFocused(Me)
@@ -473,13 +473,13 @@ Partial Public Class frmMain
                                             'Non eseguo quando il controllo con il focus è differente
                                         Else
                                             If bDoFastEnter = False Then
-                                                If Me.PAnramR8Uq = True Then
+                                                If Me.bRispostaConDopo = True Then
 
                                                 Else
                                                     Me.SelectNextControl(ctrlEN, True, True, True, True)
                                                 End If
                                             End If
-                                            Me.PAnramR8Uq = False
+                                            Me.bRispostaConDopo = False
                                         End If
                                     End If
                                 End If
@@ -489,8 +489,8 @@ Partial Public Class frmMain
                 End If
             End If
         End If
-        ' Reached on every path except the two early exits, so KsprEK2wg8 can stay set after them.
-        Me.KsprEK2wg8 = False
+        ' Reached on every path except the two early exits, so bNoAvanzaEnter can stay set after them.
+        Me.bNoAvanzaEnter = False
     End Sub
     Private Sub frmMain_Click(ByVal e As Object, ByVal m As EventArgs) Handles Me.Click
         If (Control.ModifierKeys And Keys.Control) = Keys.Control AndAlso
@@ -537,32 +537,32 @@ Partial Public Class frmMain
 
             ' Set before the abort so GetPrinters treats the interruption as a requested stop
             ' rather than a failure to retry.
-            Me.iq1rP7srSU = True
+            Me.bFineStampanti = True
 
             'Fermo il thread delle stampanti
-            If Me.hOYrjRgO7d IsNot Nothing Then
-                Me.hOYrjRgO7d.Abort()
+            If Me.thStampanti IsNot Nothing Then
+                Me.thStampanti.Abort()
             End If
-            Me.hOYrjRgO7d = Nothing
+            Me.thStampanti = Nothing
 
         Catch ex As Exception
         End Try
     End Sub
     ''' <summary>
-    ''' Builds a text description of every installed printer and its paper sources into itLrZl5A6q.
-    ''' itLrZl5A6q is cleared first and only filled when enumeration completes.
+    ''' Builds a text description of every installed printer and its paper sources into strElencoStampanti.
+    ''' strElencoStampanti is cleared first and only filled when enumeration completes.
     ''' </summary>
     Public Sub GetPrinters()
         Dim s As String = ""
         While True
             Try
-                ' When running on hOYrjRgO7d, each pass first waits 5 seconds.
-                If Me.hOYrjRgO7d IsNot Nothing Then
+                ' When running on thStampanti, each pass first waits 5 seconds.
+                If Me.thStampanti IsNot Nothing Then
                     Thread.Sleep(5000)
                 End If
 
                 s = ""
-                Me.itLrZl5A6q = ""
+                Me.strElencoStampanti = ""
                 Dim defaultPrintersSetting As New System.Drawing.Printing.PrinterSettings()
                 For i As Integer = 0 To System.Drawing.Printing.PrinterSettings.InstalledPrinters.Count - 1
                     defaultPrintersSetting.PrinterName = System.Drawing.Printing.PrinterSettings.InstalledPrinters(i)
@@ -581,28 +581,28 @@ Partial Public Class frmMain
                     End Try
                 Next
 
-                Me.itLrZl5A6q = s
-                Me.iq1rP7srSU = True
-                If Me.hOYrjRgO7d IsNot Nothing Then
-                    Me.hOYrjRgO7d.Abort()
-                    Me.hOYrjRgO7d = Nothing
+                Me.strElencoStampanti = s
+                Me.bFineStampanti = True
+                If Me.thStampanti IsNot Nothing Then
+                    Me.thStampanti.Abort()
+                    Me.thStampanti = Nothing
                 End If
             Catch ex As Exception
-                If Me.iq1rP7srSU Then
-                    Me.hOYrjRgO7d = Nothing
+                If Me.bFineStampanti Then
+                    Me.thStampanti = Nothing
                     Exit Sub
                 Else
                     'Succedeva che sul Windows 10 senza emulatore di stampante erroneamente
                     ' l'enumerazione delle stampanti non partisse, riprovo alcune volte
-                    Me.uS2rfhQcv7 += 1
+                    Me.nTentativiStampanti += 1
                     ' The counter is a field and is never reset, so the retry budget is shared
                     ' across calls. For example, a failure whose counter reaches 7 gives up, after
                     ' the earlier failures have already retried.
-                    If Me.uS2rfhQcv7 > 6 Then
-                        Me.iq1rP7srSU = True
-                        If Me.hOYrjRgO7d IsNot Nothing Then
-                            Me.hOYrjRgO7d.Abort()
-                            Me.hOYrjRgO7d = Nothing
+                    If Me.nTentativiStampanti > 6 Then
+                        Me.bFineStampanti = True
+                        If Me.thStampanti IsNot Nothing Then
+                            Me.thStampanti.Abort()
+                            Me.thStampanti = Nothing
                         End If
                     Else
                         Continue While
@@ -644,12 +644,12 @@ Partial Public Class frmMain
     Private Sub frmMain_Move(ByVal e As Object, ByVal m As EventArgs) Handles Me.ResizeBegin
         ' Stays True while the user moves or resizes the window (from ResizeBegin, which a move
         ' raises too, until ResizeEnd): size reports wait for the end.
-        Me.c4brFuxikV = True
+        Me.bInResizeForm = True
     End Sub
     Private Sub frmMain_ResizeEnd(ByVal e As Object, ByVal m As EventArgs) Handles Me.ResizeEnd
         Dim ctr As Control
 
-        Me.c4brFuxikV = False
+        Me.bInResizeForm = False
 
         ' Drawing is suspended while the last child gets focus again, so the refocus is not drawn
         ' piece by piece.
