@@ -18,15 +18,15 @@ Partial Public Class frmMain
     ''' <summary>
     ''' True only while CTRL_ColAttivaNuovaRiga is talking to the server.
     ''' </summary>
-    Private cUPsHc25mt As Boolean
+    Private bInAttivaNuovaRiga As Boolean
     ''' <summary>
     ''' Set by KeyDown when it handled the key, cleared by the next KeyUp.
     ''' </summary>
-    Private zZasyTYOub As Boolean
+    Private bKeyDownGestito As Boolean
     ''' <summary>
-    ''' Minimum text length before KeyUp calls yQv6jChmTK.
+    ''' Minimum text length before KeyUp calls mEventTextBoxEnter.
     ''' </summary>
-    Private Q9lrYD2NEW As Integer = 2
+    Private nMinLenAutocomplete As Integer = 2
 
     Private Sub ToolbarMenu_MouseUp(ByVal sender As Object, ByVal e As System.EventArgs)
         '************************************************************************
@@ -147,7 +147,7 @@ Partial Public Class frmMain
 
             If lstrValueToSend <> "" Then
                 ' Contains is a substring match against the listed type codes. Only non-empty
-                ' values in columns with nMaxLen 0 or over 100 reach UFO67hEyVC.
+                ' values in columns with nMaxLen 0 or over 100 reach MemorizzaTestoMemo.
                 If SOLNONEXCore.mdl_Language.TranslateMSG(28964).Contains(CType(e.Column, ZALLAVEXGridColumn).SOLNONEXTipoColonna) Then
                     If CType(e.Column, ZALLAVEXGridColumn).nMaxLen = 0 Or CType(e.Column, ZALLAVEXGridColumn).nMaxLen > 100 Then
                         MemorizzaTestoMemo(lstrValueToSend)
@@ -330,8 +330,8 @@ Partial Public Class frmMain
         oLVTemp.Tag = CType(b35sL71tM3.Tag, ZALLAVEXGrid)
 
         ' A negative row handle is the new-item row. It is activated first, with e as Nothing so
-        ' no editor is opened. MNZ6A4kKV4 is detached meanwhile so the focus move doesn't reach
-        ' it.
+        ' no editor is opened. mEventGridViewFocusedRowChanged is detached meanwhile so the focus
+        ' move doesn't reach it.
         If GriRowHandle(CType(oListView.Tag, ZALLAVEXGrid).oView, False, 0) < 0 Then
             RemoveHandler CType(CType(b35sL71tM3.Tag, ZALLAVEXGrid).oView, DevExpress.XtraGrid.Views.Base.ColumnView).FocusedRowChanged, AddressOf mEventGridViewFocusedRowChanged
             CTRL_ColAttivaNuovaRiga(CType(oListView.Tag, ZALLAVEXGrid), Nothing)
@@ -359,7 +359,7 @@ Partial Public Class frmMain
         '*** Attivare la nuova riga
         '************************************************************************
 
-        If Me.cUPsHc25mt Then Exit Sub
+        If Me.bInAttivaNuovaRiga Then Exit Sub
 
         If oUYsOfyCgf Then Exit Sub
         If kgMsaoMf3K Then Exit Sub
@@ -383,7 +383,7 @@ Partial Public Class frmMain
 
         ' Set for the whole round trip so that a nested call, from reply processing or editor
         ' events, returns at once.
-        Me.cUPsHc25mt = True
+        Me.bInAttivaNuovaRiga = True
         ' Cleared in Finally also when the round trip, the reply or the editor update throws, so
         ' that later new rows are still announced.
         Try
@@ -402,7 +402,7 @@ Partial Public Class frmMain
             ' Calls from code stop once the server knows. Only a call from an editor reopens it and
             ' replays the typed input.
             If e Is Nothing Then
-                Me.cUPsHc25mt = False
+                Me.bInAttivaNuovaRiga = False
                 Exit Sub
             End If
 
@@ -446,7 +446,7 @@ Partial Public Class frmMain
             End If
 
         Finally
-            Me.cUPsHc25mt = False
+            Me.bInAttivaNuovaRiga = False
         End Try
 
     End Sub
@@ -470,8 +470,8 @@ Partial Public Class frmMain
         '*** Click sul pulsante del ButtonEdit della griglia
         '************************************************************************
         Dim objButtonEdit As DevExpress.XtraEditors.ButtonEdit = CType(sender, DevExpress.XtraEditors.ButtonEdit)
-        ' The name is set to the prefix plus the focused column before msWSMjxwyT runs, and
-        ' msWSMjxwyT gets a synthetic single left click at (0,0).
+        ' The name is set to the prefix plus the focused column before frmMain_MouseUP runs, and
+        ' frmMain_MouseUP gets a synthetic single left click at (0,0).
         objButtonEdit.Name = SOLNONEXCore.mdl_Language.TranslateMSG(28552) & CType(CType(objButtonEdit.Parent, ZALLAVEXGrid).oView, DevExpress.XtraGrid.Views.Base.ColumnView).FocusedColumn.Name
 
         frmMain_MouseUP(sender, New System.Windows.Forms.MouseEventArgs(Windows.Forms.MouseButtons.Left, 1, 0, 0, 0))
@@ -494,7 +494,7 @@ Partial Public Class frmMain
             If CType(CType(objButtonEdit.Parent, ZALLAVEXGrid).FindForm(), frmMain).frmAuto IsNot Nothing AndAlso CType(CType(objButtonEdit.Parent, ZALLAVEXGrid).FindForm(), frmMain).frmAuto.Visible = True Then
                 CType(CType(objButtonEdit.Parent, ZALLAVEXGrid).FindForm(), frmMain).AutocompletaSpostaGiu()
                 e.Handled = True
-                Me.zZasyTYOub = True
+                Me.bKeyDownGestito = True
                 Exit Sub
             End If
         End If
@@ -503,7 +503,7 @@ Partial Public Class frmMain
             If CType(CType(objButtonEdit.Parent, ZALLAVEXGrid).FindForm(), frmMain).frmAuto IsNot Nothing AndAlso CType(CType(objButtonEdit.Parent, ZALLAVEXGrid).FindForm(), frmMain).frmAuto.Visible = True Then
                 CType(CType(objButtonEdit.Parent, ZALLAVEXGrid).FindForm(), frmMain).AutocompletaSpostaSu()
                 e.Handled = True
-                Me.zZasyTYOub = True
+                Me.bKeyDownGestito = True
                 Exit Sub
             End If
         End If
@@ -523,7 +523,7 @@ Partial Public Class frmMain
                 e.Handled = True
                 '    'NO ENTER!!!
 
-                Me.zZasyTYOub = True
+                Me.bKeyDownGestito = True
                 ' The grid moves to the next column only when a non-empty value was taken.
                 If CType(sender, DevExpress.XtraEditors.ButtonEdit).Text.Trim <> "" Then CType(objButtonEdit.Parent, ZALLAVEXGrid).oView.SOLNONEXMoveNextColunn()
 
@@ -551,8 +551,8 @@ Partial Public Class frmMain
         '*** Rilascio tasto sul ButtonEdit della griglia
         '************************************************************************
 
-        If zZasyTYOub = True Then
-            zZasyTYOub = False
+        If bKeyDownGestito = True Then
+            bKeyDownGestito = False
             Exit Sub
         End If
 
@@ -561,10 +561,10 @@ Partial Public Class frmMain
 
         ctrlMe.Name = CType(CType(ctrlMe.Parent, ZALLAVEXGrid).oView, DevExpress.XtraGrid.Views.Base.ColumnView).FocusedColumn.Name
 
-        If Not (ctrlMe.Text.Length < Q9lrYD2NEW) Then
+        If Not (ctrlMe.Text.Length < nMinLenAutocomplete) Then
             ' Enter and Backspace pass; other codes below Select (Tab, Space, Escape, arrows,
             ' paging) and F1 to F11 (above Divide, below F12) do not. Neither do keys with Ctrl,
-            ' Alt or Shift. For example, "A" (65) calls yQv6jChmTK once the length is reached;
+            ' Alt or Shift. For example, "A" (65) calls mEventTextBoxEnter once the length is reached;
             ' Down (40) does not.
             If ((e.KeyData <> System.Windows.Forms.Keys.Enter) And (e.KeyData <> System.Windows.Forms.Keys.Back) And (CType(e.KeyData, System.Windows.Forms.Keys) < System.Windows.Forms.Keys.Select)) Or ((CType(e.KeyData, System.Windows.Forms.Keys) > System.Windows.Forms.Keys.Divide) And (CType(e.KeyData, System.Windows.Forms.Keys) < System.Windows.Forms.Keys.F12)) Or (e.Control = True) Or (e.Alt = True) Or (e.Shift = True) Then
                 Exit Sub

@@ -33,7 +33,7 @@ Partial Public Class frmMain
             ' cncntcd in cmbCODCONTOGRDATESTU.
             If e.GetType().ToString = "SytaVan.ZALLAVEXTextBox" Then
                 'caso speciale textbox
-                If CType(e, ZALLAVEXTextBox).Text.Length >= Q9lrYD2NEW And CType(e, ZALLAVEXTextBox).ContainsFocus And ((Not CType(e, ZALLAVEXTextBox).oCmdZoom Is Nothing Or CType(e, ZALLAVEXTextBox).Name = "txtPRESTA" And CType(e, ZALLAVEXTextBox).Parent.Name = "cmbRISC") Or (CType(e, ZALLAVEXTextBox).Name = "txtcdcntgs" And CType(e, ZALLAVEXTextBox).Parent.Name = "cmbPIANCONTO") Or (CType(e, ZALLAVEXTextBox).Name = "cncntcd" And CType(e, ZALLAVEXTextBox).Parent.Name = "cmbCODCONTOGRDATESTU")) Then
+                If CType(e, ZALLAVEXTextBox).Text.Length >= nMinLenAutocomplete And CType(e, ZALLAVEXTextBox).ContainsFocus And ((Not CType(e, ZALLAVEXTextBox).oCmdZoom Is Nothing Or CType(e, ZALLAVEXTextBox).Name = "txtPRESTA" And CType(e, ZALLAVEXTextBox).Parent.Name = "cmbRISC") Or (CType(e, ZALLAVEXTextBox).Name = "txtcdcntgs" And CType(e, ZALLAVEXTextBox).Parent.Name = "cmbPIANCONTO") Or (CType(e, ZALLAVEXTextBox).Name = "cncntcd" And CType(e, ZALLAVEXTextBox).Parent.Name = "cmbCODCONTOGRDATESTU")) Then
                     strTableZoom = CType(e, ZALLAVEXTextBox).strZoomTable
                     If strTableZoom = "" Then
                         ' An empty zoom table falls back to "artico".
@@ -41,10 +41,10 @@ Partial Public Class frmMain
                     End If
 
                     strTesto = CType(e, TextBox).Text
-                    ' The outer test allows length >= Q9lrYD2NEW but local filtering needs
-                    ' strictly more. With Q9lrYD2NEW = 3, three characters go to the server and a
+                    ' The outer test allows length >= nMinLenAutocomplete but local filtering needs
+                    ' strictly more. With nMinLenAutocomplete = 3, three characters go to the server and a
                     ' fourth filters locally, if the list is visible.
-                    If Not bInReadBarcode AndAlso strTesto.Length > Q9lrYD2NEW AndAlso frmAuto.Visible AndAlso Not DlZrCjQOVo AndAlso Not strTesto.Contains("in Visualizza .4-A9z") And Not "CONTAINS STRINGHE TABELLE".Contains("<" + strTableZoom + "<") Then
+                    If Not bInReadBarcode AndAlso strTesto.Length > nMinLenAutocomplete AndAlso frmAuto.Visible AndAlso Not DlZrCjQOVo AndAlso Not strTesto.Contains("in Visualizza .4-A9z") And Not "CONTAINS STRINGHE TABELLE".Contains("<" + strTableZoom + "<") Then
                         ' The loaded list is reused only while the text still starts with its
                         ' initial filter, ignoring case. The length test stops Substring from
                         ' running past the text: filter "AB" with text "abc1" matches, and text
@@ -101,13 +101,13 @@ Partial Public Class frmMain
             ' The editor's Parent is cast to ZALLAVEXGrid with an ZALLAVEXGridView, and the zoom table
             ' comes from the focused column. There is no "artico" fallback here.
             If e.GetType().ToString = "DevExpress.XtraEditors.ButtonEdit" Then
-                If CType(e, ButtonEdit).Text.Length >= Q9lrYD2NEW And CType(e, ButtonEdit).ContainsFocus Then
+                If CType(e, ButtonEdit).Text.Length >= nMinLenAutocomplete And CType(e, ButtonEdit).ContainsFocus Then
                     strTableZoom = CType(CType(CType(CType(e, ButtonEdit).Parent, ZALLAVEXGrid).DefaultView, ZALLAVEXGridView).FocusedColumn, ZALLAVEXGridColumn).strZoomTable
                     strTesto = CType(e, ButtonEdit).Text
 
                     ' Unlike the text box branch, the barcode flag is not checked before local
                     ' filtering.
-                    If strTesto.Length > Q9lrYD2NEW And frmAuto.Visible And Not DlZrCjQOVo And Not strTesto.Contains("in Visualizza .4-A9z") And Not "CONTAINS STRINGHE TABELLE".Contains("<" + strTableZoom + "<") Then
+                    If strTesto.Length > nMinLenAutocomplete And frmAuto.Visible And Not DlZrCjQOVo And Not strTesto.Contains("in Visualizza .4-A9z") And Not "CONTAINS STRINGHE TABELLE".Contains("<" + strTableZoom + "<") Then
                         If frmAuto.strFiltroQueryIniziale.Length <= strTesto.Length AndAlso frmAuto.strFiltroQueryIniziale.ToUpper = strTesto.Substring(0, frmAuto.strFiltroQueryIniziale.Length).ToUpper Then
                             If frmAuto.dsData.Tables.Count > 0 AndAlso strTableZoom = frmAuto.dsData.Tables(0).TableName Then
                                 nwidth = 0
