@@ -3,8 +3,10 @@ Imports DevExpress.XtraEditors
 Partial Public Class frmMain
     Inherits NTSFORM
 
-    Dim m3ms3guA9o As Boolean
-    Dim DlZrCjQOVo As Boolean
+    ''' <summary>When set, grid row and filter changes are not sent; nothing sets it.</summary>
+    Dim bNoInvioRigaFiltro As Boolean
+    ''' <summary>When set, the autocomplete list is never filtered locally; nothing sets it.</summary>
+    Dim bNoFiltroLocale As Boolean
 
     Private Sub mEventTextBoxEnter(e As Object, m As System.EventArgs)
         Try
@@ -44,7 +46,7 @@ Partial Public Class frmMain
                     ' The outer test allows length >= nMinLenAutocomplete but local filtering needs
                     ' strictly more. With nMinLenAutocomplete = 3, three characters go to the server and a
                     ' fourth filters locally, if the list is visible.
-                    If Not bInReadBarcode AndAlso strTesto.Length > nMinLenAutocomplete AndAlso frmAuto.Visible AndAlso Not DlZrCjQOVo AndAlso Not strTesto.Contains("in Visualizza .4-A9z") And Not "CONTAINS STRINGHE TABELLE".Contains("<" + strTableZoom + "<") Then
+                    If Not bInReadBarcode AndAlso strTesto.Length > nMinLenAutocomplete AndAlso frmAuto.Visible AndAlso Not bNoFiltroLocale AndAlso Not strTesto.Contains("in Visualizza .4-A9z") And Not "CONTAINS STRINGHE TABELLE".Contains("<" + strTableZoom + "<") Then
                         ' The loaded list is reused only while the text still starts with its
                         ' initial filter, ignoring case. The length test stops Substring from
                         ' running past the text: filter "AB" with text "abc1" matches, and text
@@ -107,7 +109,7 @@ Partial Public Class frmMain
 
                     ' Unlike the text box branch, the barcode flag is not checked before local
                     ' filtering.
-                    If strTesto.Length > nMinLenAutocomplete And frmAuto.Visible And Not DlZrCjQOVo And Not strTesto.Contains("in Visualizza .4-A9z") And Not "CONTAINS STRINGHE TABELLE".Contains("<" + strTableZoom + "<") Then
+                    If strTesto.Length > nMinLenAutocomplete And frmAuto.Visible And Not bNoFiltroLocale And Not strTesto.Contains("in Visualizza .4-A9z") And Not "CONTAINS STRINGHE TABELLE".Contains("<" + strTableZoom + "<") Then
                         If frmAuto.strFiltroQueryIniziale.Length <= strTesto.Length AndAlso frmAuto.strFiltroQueryIniziale.ToUpper = strTesto.Substring(0, frmAuto.strFiltroQueryIniziale.Length).ToUpper Then
                             If frmAuto.dsData.Tables.Count > 0 AndAlso strTableZoom = frmAuto.dsData.Tables(0).TableName Then
                                 nwidth = 0
@@ -218,7 +220,7 @@ Partial Public Class frmMain
 
             If HaqsTpkdKI Then Exit Sub
 
-            If m3ms3guA9o Then Exit Sub
+            If bNoInvioRigaFiltro Then Exit Sub
 
 
             Dim strControlToSend As String = ""
@@ -262,7 +264,7 @@ Partial Public Class frmMain
 
         If HaqsTpkdKI Then Exit Sub
 
-        If m3ms3guA9o Then Exit Sub
+        If bNoInvioRigaFiltro Then Exit Sub
 
         Dim strControlToSend As String = ""
         Dim strControlState As String = ""
