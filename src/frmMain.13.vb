@@ -11,7 +11,7 @@ Partial Public Class frmMain
     Inherits NTSFORM
 
     ''' <summary>Another name of HaqsTpkdKI, set while a reply refills a grid; nothing uses it.</summary>
-    Private kUHrioFw71 As Boolean
+    Private bInRicaricaGriglia As Boolean
 
 #Region "SetDataInControl"
 
