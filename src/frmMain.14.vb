@@ -29,7 +29,7 @@ Partial Public Class frmMain
 
 #Region "Variables"
     Dim GrigliaColorRowSelected As Color
-    Private SKCodeList As New List(Of String)
+    Private lstFileInCoda As New List(Of String)
 #End Region
 
 #Region "GRID Column Creation"
@@ -283,14 +283,14 @@ Partial Public Class frmMain
                 nFileCounter = oFileDialog.FileNames.Length
 
                 ' The server is told the full count, including the first file. Only files 1..n-1
-                ' go into SKCodeList; file 0 is copied directly below.
+                ' go into lstFileInCoda; file 0 is copied directly below.
                 SetQueueFile(sender, nFileCounter)
 
-                ' CopyFile drains SKCodeList only on a skip. After a successful copy the list is
+                ' CopyFile drains lstFileInCoda only on a skip. After a successful copy the list is
                 ' left as it is here.
-                SKCodeList.Clear()
+                lstFileInCoda.Clear()
                 For i As Integer = 1 To oFileDialog.FileNames.Length - 1
-                    SKCodeList.Add(oFileDialog.FileNames(i))
+                    lstFileInCoda.Add(oFileDialog.FileNames(i))
                 Next
 
                 strFile = oFileDialog.FileNames(0)
@@ -386,9 +386,9 @@ Partial Public Class frmMain
 ' next queued file, so one rejected file never stops the rest of the batch. When the queue is
 ' empty it sends the operations request instead.
 NextFile:
-            If SKCodeList.Count > 0 Then
-                Dim strNextFile As String = SKCodeList(0)
-                SKCodeList.RemoveAt(0)
+            If lstFileInCoda.Count > 0 Then
+                Dim strNextFile As String = lstFileInCoda(0)
+                lstFileInCoda.RemoveAt(0)
                 ' Queued files are checked against the same nMaxMbSize. Each run of skipped
                 ' files nests one more call deep.
                 Dim strNextFileName As String = CopyFile(FORM, strNextFile, Directory, nMaxMbSize)

@@ -11,8 +11,10 @@ Partial Public Class frmMain
 #End Region
 
 #Region "Definizionie proprietà"
-    Dim ddZr6DWR0l As Color
-    Dim SJOrTpI2QK As List(Of String)
+    ''' <summary>Back colour given to the autocomplete list; nothing sets it, so it is Color.Empty.</summary>
+    Dim AutocompleteBackColor As Color
+    ''' <summary>A list of strings that is never created, filled or read.</summary>
+    Dim lstStringhe As List(Of String)
 #End Region
 
 #Region "Connessione al server"
@@ -56,11 +58,11 @@ Partial Public Class frmMain
             fs.Close()
             fs = Nothing
 
-            If SKCodeList.Count > 0 Then
+            If lstFileInCoda.Count > 0 Then
                 Dim strfileDB As String
                 Dim strOutDir As String = o.Substring(0, Math.Max(o.LastIndexOf(NTSCLNMask.varSep), 0))
-                strfileDB = SKCodeList(0)
-                SKCodeList.RemoveAt(0)
+                strfileDB = lstFileInCoda(0)
+                lstFileInCoda.RemoveAt(0)
                 Dim strfilDir As String = CopyFile(otility, strfileDB, strOutDir, nMaxMbSize)
                 If strfilDir.Trim <> "" Then
                     DownloadChunkFileToDB(otility, strfileDB, strfilDir, nMaxMbSize)
@@ -379,7 +381,7 @@ Partial Public Class frmMain
             oStreamOut = Nothing
             If Not oDs Is Nothing Then
                 If oDs.Tables.Count > 0 Then
-                    frmAuto.BackColor = Me.ddZr6DWR0l
+                    frmAuto.BackColor = Me.AutocompleteBackColor
                     If oCtrl.GetType.ToString = "SytaVan.ZALLAVEXGrid" Then
                         CType(CType(CType(oCtrl, ZALLAVEXGrid).DefaultView, ZALLAVEXGridView).FocusedColumn, ZALLAVEXGridColumn).strZoomTable = oDs.Tables(0).TableName
                         If Not CType(CType(oCtrl, ZALLAVEXGrid).DefaultView, ZALLAVEXGridView).ActiveEditor Is Nothing Then

@@ -299,11 +299,11 @@ post:
             End If
             gForm = FindFormFromControl(CType(sender, Control))
             SetQueueFile(gForm, strFiles.Length)
-            ' The first file is handled at once. The rest are kept in SKCodeList, starting from
+            ' The first file is handled at once. The rest are kept in lstFileInCoda, starting from
             ' index 1.
-            SKCodeList.Clear()
+            lstFileInCoda.Clear()
             For i = 1 To strFiles.Length - 1
-                SKCodeList.Add(strFiles(i))
+                lstFileInCoda.Add(strFiles(i))
             Next
             If strFiles.Length > 0 Then
                 Dim strResult As String = CopyFile(gForm, strFiles(0), strContextMenu, 10)

@@ -163,7 +163,7 @@ Public Class FileTests
         Try
             ' As UploadFile has them from its dialog: the others queued, the first given to
             ' CopyFile with the caller's limit (OK, then Yes to each long upload).
-            Dim lstCoda = CType(Campo(b.Frm, "SKCodeList"), List(Of String))
+            Dim lstCoda = CType(Campo(b.Frm, "lstFileInCoda"), List(Of String))
             lstCoda.Clear()
             lstCoda.AddRange(strFile.Skip(1))
             b.Risposte.Enqueue("OK")
