@@ -17,7 +17,7 @@ Partial Public Class ServerApplicativo
         New String() {"B201", "Rondella 10 mm"},
         New String() {"C300", "Vite legno 4x40"}}
 
-    ''' <summary>The client's marker between the control and the typed text (frmMain.19).</summary>
+    ''' <summary>The client's marker between the control and the typed text (frmMain.FocusFiltro).</summary>
     Private Const MARCA_TESTO As String = "(-*ntsupdate*-)"
 
     Private Sub RegistraTesti()
