@@ -309,7 +309,7 @@ post:
                 Dim strResult As String = CopyFile(gForm, strFiles(0), strContextMenu, 10)
                 ' A blank answer from CopyFile (file skipped or copy refused) cancels the upload of the first file.
                 If strResult.Trim <> "" Then
-                    DownloadChunkFileToDB(gForm, strFiles(0), strResult)
+                    UploadChunkFileToDB(gForm, strFiles(0), strResult)
                 End If
             End If
         Catch ex As Exception

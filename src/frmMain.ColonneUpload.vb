@@ -266,7 +266,7 @@ Partial Public Class frmMain
                 fsSource.Close()
                 fsSource = Nothing
 
-                DownloadChunkFileToDB(sender, strFile, strDir__)
+                UploadChunkFileToDB(sender, strFile, strDir__)
                 ' Exit Sub still runs Finally, but the operations request below is not sent on
                 ' this path.
                 Exit Sub
@@ -299,7 +299,7 @@ Partial Public Class frmMain
                 If strFileName.Trim = "" Then
 
                 Else
-                    DownloadChunkFileToDB(sender, strFile, strFileName, nMaxMbSize)
+                    UploadChunkFileToDB(sender, strFile, strFileName, nMaxMbSize)
                 End If
             End If
 
@@ -378,7 +378,7 @@ Partial Public Class frmMain
                 Return ""
             End If
 
-            ' The non-empty result has the form "directory<sep>filename" and is what DownloadChunkFileToDB
+            ' The non-empty result has the form "directory<sep>filename" and is what UploadChunkFileToDB
             ' receives.
             Return Directory & NTSCLNMask.varSep & strFileName
 
@@ -392,7 +392,7 @@ NextFile:
                 ' Queued files are checked against the same nMaxMbSize. Each run of skipped
                 ' files nests one more call deep.
                 Dim strNextFileName As String = CopyFile(FORM, strNextFile, Directory, nMaxMbSize)
-                If strNextFileName.Trim <> "" Then DownloadChunkFileToDB(FORM, strNextFile, strNextFileName, nMaxMbSize)
+                If strNextFileName.Trim <> "" Then UploadChunkFileToDB(FORM, strNextFile, strNextFileName, nMaxMbSize)
             Else
                 strRequest = FORM.Name & NTSCLNMask.varSep & FORM.nIstanceID.ToString & NTSCLNVariable.varModule_GrpBox_Operations
                 strResult = InviaRicevi(strRequest)

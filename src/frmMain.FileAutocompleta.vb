@@ -18,60 +18,60 @@ Partial Public Class frmMain
 #End Region
 
 #Region "Connessione al server"
-    Private Function DownloadChunkFileToDB(ByVal otility As NTSUIFORM, ByVal m As String, ByVal o As String, Optional ByVal nMaxMbSize As Integer = 10) As Boolean
+    Private Function UploadChunkFileToDB(ByVal oForm As NTSUIFORM, ByVal strFile As String, ByVal strDestinazione As String, Optional ByVal nMaxMbSize As Integer = 10) As Boolean
         Dim fs As FileStream = Nothing
-        Dim lb_ As System.Windows.Forms.Label = Nothing
-        Dim sCollapseWarning As String = ""
+        Dim lbAvanzamento As System.Windows.Forms.Label = Nothing
+        Dim strRisposta As String = ""
         Try
-            fs = File.Open(m, FileMode.Open, FileAccess.Read)
+            fs = File.Open(strFile, FileMode.Open, FileAccess.Read)
             Dim nSize As Integer = CInt(fs.Length)
             If nSize > 5000000 Then
                 Dim nStart As Integer = 0
                 Dim nBlockSize As Integer = 1024000
                 Dim chunktxt As String = fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(27440)
-                lb_ = New System.Windows.Forms.Label
-                lb_.Name = fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(12442)
-                lb_.Top = 20
-                lb_.Left = 0
-                lb_.Parent = pnMenu
-                lb_.BringToFront()
+                lbAvanzamento = New System.Windows.Forms.Label
+                lbAvanzamento.Name = fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(12442)
+                lbAvanzamento.Top = 20
+                lbAvanzamento.Left = 0
+                lbAvanzamento.Parent = pnMenu
+                lbAvanzamento.BringToFront()
                 While nStart <= nSize
                     If nStart > 0 Then chunktxt = fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(27456)
                     If nStart + nBlockSize >= nSize Then
                         chunktxt = fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(27472)
                     End If
-                    lb_.Text = (nStart / 1024000).ToString(fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(27082)) & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(7718) & (nSize / 1024000).ToString(fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(27082)) & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(27488)
-                    lb_.Refresh()
-                    Dim strFilestream64 As String = o & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(23318) & FileToString(fs, nStart, nBlockSize)
-                    Dim aMess = otility.Name & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(3328) & otility.nIstanceID.ToString & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(3328) & otility.Name & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(3328) & chunktxt & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(3328) & strFilestream64
+                    lbAvanzamento.Text = (nStart / 1024000).ToString(fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(27082)) & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(7718) & (nSize / 1024000).ToString(fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(27082)) & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(27488)
+                    lbAvanzamento.Refresh()
+                    Dim strFilestream64 As String = strDestinazione & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(23318) & FileToString(fs, nStart, nBlockSize)
+                    Dim aMess = oForm.Name & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(3328) & oForm.nIstanceID.ToString & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(3328) & oForm.Name & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(3328) & chunktxt & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(3328) & strFilestream64
                     nStart = nStart + nBlockSize
-                    sCollapseWarning = InviaRicevi(aMess)
-                    If Not sCollapseWarning.EndsWith(fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(27498)) Then Exit While
+                    strRisposta = InviaRicevi(aMess)
+                    If Not strRisposta.EndsWith(fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(27498)) Then Exit While
                 End While
-                ProcessServerMessage(sCollapseWarning)
+                ProcessServerMessage(strRisposta)
             Else
-                Dim strFilestream64 As String = o & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(23318) & FileToString(fs, 0, -1)
-                Dim aMess = otility.Name & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(3328) & otility.nIstanceID.ToString & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(3328) & otility.Name & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(27510) & strFilestream64
-                sCollapseWarning = InviaRicevi(aMess)
-                ProcessServerMessage(sCollapseWarning)
+                Dim strFilestream64 As String = strDestinazione & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(23318) & FileToString(fs, 0, -1)
+                Dim aMess = oForm.Name & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(3328) & oForm.nIstanceID.ToString & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(3328) & oForm.Name & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(27510) & strFilestream64
+                strRisposta = InviaRicevi(aMess)
+                ProcessServerMessage(strRisposta)
             End If
             fs.Close()
             fs = Nothing
 
             If lstFileInCoda.Count > 0 Then
                 Dim strfileDB As String
-                Dim strOutDir As String = o.Substring(0, Math.Max(o.LastIndexOf(NTSCLNMask.varSep), 0))
+                Dim strOutDir As String = strDestinazione.Substring(0, Math.Max(strDestinazione.LastIndexOf(NTSCLNMask.varSep), 0))
                 strfileDB = lstFileInCoda(0)
                 lstFileInCoda.RemoveAt(0)
-                Dim strfilDir As String = CopyFile(otility, strfileDB, strOutDir, nMaxMbSize)
+                Dim strfilDir As String = CopyFile(oForm, strfileDB, strOutDir, nMaxMbSize)
                 If strfilDir.Trim <> "" Then
-                    DownloadChunkFileToDB(otility, strfileDB, strfilDir, nMaxMbSize)
+                    UploadChunkFileToDB(oForm, strfileDB, strfilDir, nMaxMbSize)
                 End If
             Else
-                Dim aMess = otility.Name & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(3328) & otility.nIstanceID.ToString & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(23476)
-                sCollapseWarning = InviaRicevi(aMess)
-                If sCollapseWarning <> "" Then
-                    ProcessServerMessage(sCollapseWarning)
+                Dim aMess = oForm.Name & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(3328) & oForm.nIstanceID.ToString & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(23476)
+                strRisposta = InviaRicevi(aMess)
+                If strRisposta <> "" Then
+                    ProcessServerMessage(strRisposta)
                 End If
             End If
 
@@ -82,9 +82,9 @@ Partial Public Class frmMain
                 fs.Close()
                 fs = Nothing
             End If
-            If Not lb_ Is Nothing Then
-                lb_.Dispose()
-                lb_ = Nothing
+            If Not lbAvanzamento Is Nothing Then
+                lbAvanzamento.Dispose()
+                lbAvanzamento = Nothing
             End If
         End Try
 

@@ -151,7 +151,7 @@ Partial Public Class ServerApplicativo
     End Function
 
     ''' <summary>
-    ''' An upload (DownloadChunkFileToDB): "form S id S form" eSFm2vGuYq(27510) "dir|name"
+    ''' An upload (UploadChunkFileToDB): "form S id S form" eSFm2vGuYq(27510) "dir|name"
     ''' eSFm2vGuYq(23318) content for a file of up to 5,000,000 bytes (S = eSFm2vGuYq(3328)); a
     ''' larger one comes in parts "form S id S form S part S dir|name" eSFm2vGuYq(23318) content,
     ''' part eSFm2vGuYq(27440) the first, 27456 the next ones, 27472 the last. The client sends
