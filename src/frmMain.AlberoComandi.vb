@@ -245,15 +245,15 @@ Partial Public Class frmMain
             Dim sAnswer As String = ""
             ' The area left of the node text grows by one Indent per level. A node at depth 2 with
             ' Indent 19 gives 57 px.
-            Dim sOffset As Integer = CType(sender, ZALLAVEXTreeView).Indent
+            Dim nOffset As Integer = CType(sender, ZALLAVEXTreeView).Indent
             Dim oNode As TreeNode = e.Node
             While Not oNode.Parent Is Nothing
-                sOffset = sOffset + CType(sender, ZALLAVEXTreeView).Indent
+                nOffset = nOffset + CType(sender, ZALLAVEXTreeView).Indent
                 oNode = oNode.Parent
             End While
             ' A click in that area on a node with more than one child counts as expand or
             ' collapse. No CLICK is sent, only EXPAND when the node is now open.
-            If e.X < sOffset Then
+            If e.X < nOffset Then
                 If e.Node.Nodes.Count > 1 Then
                     GoTo post
                 End If
@@ -267,7 +267,7 @@ Partial Public Class frmMain
             sAnswer = InviaRicevi(sCommand)
             ProcessServerMessage(sAnswer)
 post:
-            If e.X < sOffset And e.Node.IsExpanded Then
+            If e.X < nOffset And e.Node.IsExpanded Then
                 sCommand = FindFormFromControl(CType(sender, ZALLAVEXTreeView)).Name & "|" & FindFormFromControl(CType(sender, ZALLAVEXTreeView)).nIstanceID.ToString & "|" & CType(sender, ZALLAVEXTreeView).Name & "|EXPAND|" & e.Node.Tag.ToString
                 sAnswer = InviaRicevi(sCommand)
                 ProcessServerMessage(sAnswer)

@@ -241,12 +241,12 @@ Partial Public Class frmMain
         If oUYsOfyCgf Then Exit Sub
         If kgMsaoMf3K Then Exit Sub
         If HaqsTpkdKI Then Exit Sub
-        Dim LPX_oGrid As ZALLAVEXGrid = Nothing
-        LPX_oGrid = DirectCast(DirectCast(sender, ZALLAVEXGridView).GridControl, ZALLAVEXGrid)
+        Dim oGrid As ZALLAVEXGrid = Nothing
+        oGrid = DirectCast(DirectCast(sender, ZALLAVEXGridView).GridControl, ZALLAVEXGrid)
         ' A left click in the top-left corner, where the indicator column meets the column header
         ' row, opens the layout settings.
-        If e.X < LPX_oGrid.oView.IndicatorWidth And e.Y < LPX_oGrid.oView.ColumnPanelRowHeight And e.Button = MouseButtons.Left Then
-            GriConfig(LPX_oGrid)
+        If e.X < oGrid.oView.IndicatorWidth And e.Y < oGrid.oView.ColumnPanelRowHeight And e.Button = MouseButtons.Left Then
+            GriConfig(oGrid)
         End If
     End Sub
 

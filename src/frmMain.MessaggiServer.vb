@@ -95,13 +95,13 @@ Partial Public Class frmMain
         Try
             'N.B. Le seguenti righe dovrebbero avere tutte lo stesso codice breakNotifyKey:55k|#ROW3889?B.t7.Selected:0
             Dim nCnt As Integer = 0
-            Dim nRiga As Integer = 0
+            Dim nPosSep As Integer = 0
             ' Messages from nItem onward that share this prefix form one batch, and the loop ends
             ' at the first message without it.
             Dim strTesta = strMsg(nItem).Substring(0, strMsg(nItem).IndexOf(ConstSession.BreakNotifyKey) + 6)
-            Dim n0 As Integer = 0
+            Dim nPosPrecedente As Integer = 0
             Dim grGrid As ZALLAVEXGrid = ctrl
-            n0 = grGrid.DataSource.Position
+            nPosPrecedente = grGrid.DataSource.Position
 
             ' Edits go to a copy, so the grid is rebound once, and an exception mid-batch leaves
             ' the grid's rows unchanged.
@@ -120,13 +120,13 @@ Partial Public Class frmMain
                         ' The value starts one character after the delimiter. A pair without the
                         ' delimiter makes Substring(0, -1) throw, and the Catch reports the whole
                         ' batch.
-                        nRiga = values(nCnt).IndexOf(ConstSession.NewDelimitedKey)
+                        nPosSep = values(nCnt).IndexOf(ConstSession.NewDelimitedKey)
                         ' Escapes are undone only after splitting on "|", so restored text cannot
                         ' split the pair list.
-                        Dim val As Object = values(nCnt).Substring(nRiga + 1).Replace(ConstSession.BreakCRLFKey, System.Environment.NewLine).Replace(ConstSession.BreakNotifyKey, ConstSession.NewDelimitedKey).Replace(ConstSession.EscapeNewDelimitedKey, ConstSession.EscapeNewDelimitedKey2)
-                        If dt.Columns.Contains(values(nCnt).Substring(0, nRiga)) Then
+                        Dim val As Object = values(nCnt).Substring(nPosSep + 1).Replace(ConstSession.BreakCRLFKey, System.Environment.NewLine).Replace(ConstSession.BreakNotifyKey, ConstSession.NewDelimitedKey).Replace(ConstSession.EscapeNewDelimitedKey, ConstSession.EscapeNewDelimitedKey2)
+                        If dt.Columns.Contains(values(nCnt).Substring(0, nPosSep)) Then
                             With dr1
-                                Select Case dt.Columns(values(nCnt).Substring(0, nRiga)).DataType
+                                Select Case dt.Columns(values(nCnt).Substring(0, nPosSep)).DataType
                                     ' Empty text cannot go into Date or Decimal columns, so Date
                                     ' becomes DBNull and Decimal becomes 0.
                                     Case GetType(Date)
@@ -134,8 +134,8 @@ Partial Public Class frmMain
                                     Case GetType(Decimal)
                                         If val.ToString = "" Then val = 0
                                 End Select
-                                .Item(values(nCnt).Substring(0, nRiga)) = val
-                                AggiustaFormatCella(grGrid, values(nCnt).Substring(0, nRiga), val)
+                                .Item(values(nCnt).Substring(0, nPosSep)) = val
+                                AggiustaFormatCella(grGrid, values(nCnt).Substring(0, nPosSep), val)
                             End With
                         End If
                     Next
@@ -154,13 +154,13 @@ Partial Public Class frmMain
                     strMsg(index) = ""
 
                     Dim values() As String = strValue.Split(New Char() {"|"c})
-                    nRiga = values(1).IndexOf(":"c)
-                    Dim val As Object = values(1).Substring(nRiga + 1).Replace(ConstSession.BreakCRLFKey, System.Environment.NewLine).Replace(ConstSession.BreakNotifyKey, ConstSession.NewDelimitedKey).Replace(ConstSession.EscapeNewDelimitedKey, ConstSession.EscapeNewDelimitedKey2)
+                    nPosSep = values(1).IndexOf(":"c)
+                    Dim val As Object = values(1).Substring(nPosSep + 1).Replace(ConstSession.BreakCRLFKey, System.Environment.NewLine).Replace(ConstSession.BreakNotifyKey, ConstSession.NewDelimitedKey).Replace(ConstSession.EscapeNewDelimitedKey, ConstSession.EscapeNewDelimitedKey2)
                     ' Row indexes beyond the table are ignored. A negative one skips the write but
                     ' still adjusts the format.
                     If dt.Rows.Count > CInt(values(0).Substring(11)) Then
-                        If dt.Columns.Contains(values(1).Substring(0, nRiga)) Then
-                            Select Case dt.Columns(values(1).Substring(0, nRiga)).DataType
+                        If dt.Columns.Contains(values(1).Substring(0, nPosSep)) Then
+                            Select Case dt.Columns(values(1).Substring(0, nPosSep)).DataType
                                 Case GetType(Date)
                                     If val.ToString = "" Then val = DBNull.Value
                                 Case GetType(Decimal)
@@ -168,16 +168,16 @@ Partial Public Class frmMain
                             End Select
                             If CInt(values(0).Substring(11)) < 0 Then
                             Else
-                                dt.Rows(CInt(values(0).Substring(11)))(values(1).Substring(0, nRiga)) = val
+                                dt.Rows(CInt(values(0).Substring(11)))(values(1).Substring(0, nPosSep)) = val
                             End If
-                            AggiustaFormatCella(grGrid, values(1).Substring(0, nRiga), val)
+                            AggiustaFormatCella(grGrid, values(1).Substring(0, nPosSep), val)
 
                             ' If the user is on this cell, the open editor is closed without
                             ' storing its text rather than left over the new value. It is not
                             ' disposed: the view keeps it for the column's next edit.
                             If grGrid.DefaultView.FocusedRowHandle = CInt(values(0).Substring(11)) AndAlso
                                     grGrid.DefaultView.FocusedColumn IsNot Nothing AndAlso
-                                    grGrid.DefaultView.FocusedColumn.Name = values(1).Substring(0, nRiga) Then
+                                    grGrid.DefaultView.FocusedColumn.Name = values(1).Substring(0, nPosSep) Then
                                 If grGrid.DefaultView.ActiveEditor IsNot Nothing Then
                                     grGrid.DefaultView.HideEditor()
                                 End If
@@ -214,7 +214,7 @@ Partial Public Class frmMain
             grGrid.DataSource.DataSource = dt.Copy()
             HaqsTpkdKI = False
             ' The previous row is restored only if it still exists after the batch.
-            If n0 > -1 And n0 < dt.Rows.Count And grGrid.DataSource.Position <> n0 Then grGrid.DataSource.Position = n0
+            If nPosPrecedente > -1 And nPosPrecedente < dt.Rows.Count And grGrid.DataSource.Position <> nPosPrecedente Then grGrid.DataSource.Position = nPosPrecedente
 
             ' The grid holds its own copy, so clearing dt does not empty it.
             dt.Clear()
@@ -229,25 +229,25 @@ Partial Public Class frmMain
     Public Sub AggiustaFormatCella(ByRef grGrid As ZALLAVEXGrid, strColName As String, ByRef oValore As Object)
         If Not (IsNumeric(oValore)) Then Exit Sub
 
-        Dim newDocDetail As ZALLAVEXGridColumn = Nothing
-        newDocDetail = grGrid.DefaultView.Columns.ColumnByName(strColName)
-        If newDocDetail IsNot Nothing Then
-            If newDocDetail.SOLNONEXTipoColonna = ConstSession.TipoControllo.Numerico AndAlso newDocDetail.strZoomTable = "" Then
+        Dim oColonna As ZALLAVEXGridColumn = Nothing
+        oColonna = grGrid.DefaultView.Columns.ColumnByName(strColName)
+        If oColonna IsNot Nothing Then
+            If oColonna.SOLNONEXTipoColonna = ConstSession.TipoControllo.Numerico AndAlso oColonna.strZoomTable = "" Then
                 ' Columns whose name contains "id" in any case are never formatted here.
-                If newDocDetail.Name.ToLower.Contains("id") = False Then
+                If oColonna.Name.ToLower.Contains("id") = False Then
                     ' Only a column still without a format gets one, so the first numeric value
                     ' received fixes its decimals.
-                    If newDocDetail.ColumnEdit.DisplayFormat.FormatType = DevExpress.Utils.FormatType.None Then
-                        newDocDetail.ColumnEdit.DisplayFormat.FormatType = DevExpress.Utils.FormatType.Custom
+                    If oColonna.ColumnEdit.DisplayFormat.FormatType = DevExpress.Utils.FormatType.None Then
+                        oColonna.ColumnEdit.DisplayFormat.FormatType = DevExpress.Utils.FormatType.Custom
                         Dim nNumCifreDecimali As Integer = 0
                         ' Counts the digits after the part Val can read, minus the separator. For
                         ' "3,25", Val reads 3 and leaves ",25", giving 2 and format "n2". With
                         ' nothing left the result is -1, giving "n0".
                         nNumCifreDecimali = oValore.ToString.Substring(Val(oValore.ToString).ToString.Length).Length - 1
                         If nNumCifreDecimali <= 0 Then
-                            newDocDetail.ColumnEdit.DisplayFormat.FormatString = "n0"
+                            oColonna.ColumnEdit.DisplayFormat.FormatString = "n0"
                         Else
-                            newDocDetail.ColumnEdit.DisplayFormat.FormatString = "n" & nNumCifreDecimali
+                            oColonna.ColumnEdit.DisplayFormat.FormatString = "n" & nNumCifreDecimali
                         End If
                     End If
                 End If

@@ -228,21 +228,21 @@ Partial Public Class frmMain
             Dim strRet As String = ""
             sMSG = ""
             NascondSmartArt()
-            Dim [oF] As NTSUIFORM = FindFormFromControl(oCtrlIn)
+            Dim oForm As NTSUIFORM = FindFormFromControl(oCtrlIn)
             ' The message is form name, instance id and control name, plus the column name for
             ' grids, then the request code. CONSTRICHIEDIPATTERN is sent as 1010, and any other
             ' strAsk is sent as given. For grids oFocusedColumn must not be Nothing.
             If strAsk = ConstSmartArt.CONSTRICHIEDIPATTERN Then
                 If oCtrlIn.GetType().ToString = "SytaVan.ZALLAVEXGrid" Then
-                    sMSG = [oF].Name & "|" & [oF].nIstanceID.ToString & "|" & oCtrlIn.Name & "|" & oFocusedColumn.Name & "|1010"
+                    sMSG = oForm.Name & "|" & oForm.nIstanceID.ToString & "|" & oCtrlIn.Name & "|" & oFocusedColumn.Name & "|1010"
                 Else
-                    sMSG = [oF].Name & "|" & [oF].nIstanceID.ToString & "|" & oCtrlIn.Name & "|1010"
+                    sMSG = oForm.Name & "|" & oForm.nIstanceID.ToString & "|" & oCtrlIn.Name & "|1010"
                 End If
             Else
                 If oCtrlIn.GetType().ToString = "SytaVan.ZALLAVEXGrid" Then
-                    sMSG = [oF].Name & "|" & [oF].nIstanceID.ToString & "|" & oCtrlIn.Name & "|" & oFocusedColumn.Name & "|" & strAsk
+                    sMSG = oForm.Name & "|" & oForm.nIstanceID.ToString & "|" & oCtrlIn.Name & "|" & oFocusedColumn.Name & "|" & strAsk
                 Else
-                    sMSG = [oF].Name & "|" & [oF].nIstanceID.ToString & "|" & oCtrlIn.Name & "|" & strAsk
+                    sMSG = oForm.Name & "|" & oForm.nIstanceID.ToString & "|" & oCtrlIn.Name & "|" & strAsk
                 End If
             End If
             strRet = InviaRicevi(sMSG)
@@ -491,19 +491,19 @@ Partial Public Class frmMain
 
     Private Sub TXcall_EditValueChanged(sender As Object, e As System.EventArgs)
         If TypeOf CType(sender, Control).Parent Is ZALLAVEXTextBox Then
-            Dim XX As ZALLAVEXTextBox = CType(sender, Control).Parent
+            Dim oTextBox As ZALLAVEXTextBox = CType(sender, Control).Parent
             ' The calendar editor is detached from its host before the value is written back, so
             ' each pick is applied once.
             CType(sender, Control).Parent = Nothing
-            If XX Is Nothing Then Exit Sub
+            If oTextBox Is Nothing Then Exit Sub
             ' Empty text clears the target. Any other text is parsed with CDate and written as a
             ' short date in the current culture.
             If dtEdit.Text.Trim = "" Then
-                XX.Text = dtEdit.Text
+                oTextBox.Text = dtEdit.Text
             Else
-                XX.Text = CDate(dtEdit.Text).ToShortDateString
+                oTextBox.Text = CDate(dtEdit.Text).ToShortDateString
             End If
-            XX.Focus()
+            oTextBox.Focus()
         ElseIf TypeOf CType(sender, Control).Parent Is ZALLAVEXGrid Then
             Dim GridView As ZALLAVEXGridView = CType(CType(sender, Control).Parent, ZALLAVEXGrid).oView
             CType(sender, Control).Parent = Nothing
