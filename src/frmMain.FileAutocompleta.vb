@@ -434,14 +434,14 @@ Partial Public Class frmMain
             nRigaOut = nRigaIn
         Else
             If bOutDx6 Then
-                If nRigaIn = -999999 Or nRigaIn = -2147483648 Then
+                If nRigaIn = -999999 Or nRigaIn = Integer.MinValue Then
                     nRigaOut = -999999
                 ElseIf nRigaIn = -999998 Or nRigaIn = -2147483647 Then
                     nRigaOut = -999998
                 Else
                 End If
             Else
-                If nRigaIn = -999999 Or nRigaIn = -2147483648 Then
+                If nRigaIn = -999999 Or nRigaIn = Integer.MinValue Then
                     nRigaOut = Integer.MinValue
                 ElseIf nRigaIn = -999998 Or nRigaIn = -2147483647 Then
                     nRigaOut = -2147483647

@@ -306,7 +306,7 @@ Partial Public Class frmMain
         Dim i As Int32 = 0
         Dim keyLen As Int32 = 0
 
-        Dim min As Int32 = 20
+        Dim min As Int32 = MinLenght
 
         Try
             If bytesFromFile.Length = 0 Then Return bytesFromFile  'do nothing 
