@@ -47,7 +47,7 @@ Partial Public Class frmMain
                 Dim strCmd As String = SOLNONEXCore.mdl_Language.TranslateMSG(14782)
 
                 Dim lstrRisposta As String = ""
-                strCmd = CType(FindFormFromControl(CType(sender, Control)).Name & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & FindFormFromControl(CType(sender, Control)).nIstanceID.ToString() & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & CType(CType(sender, ListView).SelectedItems(0).Name, String) & SOLNONEXCore.mdl_Language.TranslateMSG(15086), String)
+                strCmd = FindFormFromControl(CType(sender, Control)).Name & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & FindFormFromControl(CType(sender, Control)).nIstanceID.ToString() & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & CType(sender, ListView).SelectedItems(0).Name & SOLNONEXCore.mdl_Language.TranslateMSG(15086)
 
                 ' When sender is the toolbar list, it is disposed here. Everything needed from it
                 ' is read into strCmd first.
@@ -118,7 +118,7 @@ Partial Public Class frmMain
 
             ' The live editor text is preferred over e.Value, except for one column type and when
             ' an autocomplete item was picked (bSelezionato). In those cases e.Value is sent.
-            If CType(CType(sender, ZALLAVEXGridView).ActiveEditor, DevExpress.XtraEditors.BaseEdit) IsNot Nothing Then
+            If CType(sender, ZALLAVEXGridView).ActiveEditor IsNot Nothing Then
 
                 If CType(e.Column, ZALLAVEXGridColumn).SOLNONEXTipoColonna <> SOLNONEXCore.mdl_Language.TranslateMSG(8720) Then
 
@@ -157,7 +157,7 @@ Partial Public Class frmMain
 
             ' The value is appended last, after the column name, so anything after the final
             ' separator belongs to the value.
-            lstrCmd = CStr(FindFormFromControl(CType(CType(sender, ZALLAVEXGridView).GridControl, DevExpress.XtraGrid.GridControl)).Name & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & FindFormFromControl(CType(CType(sender, ZALLAVEXGridView).GridControl, DevExpress.XtraGrid.GridControl)).nIstanceID.ToString() & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & CType(CType(sender, ZALLAVEXGridView).GridControl, Control).Name & SOLNONEXCore.mdl_Language.TranslateMSG(28972) & CStr(GriRowHandle(CType(sender, ZALLAVEXGridView), False, 0)) & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & e.Column.Name & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & lstrValueToSend)
+            lstrCmd = FindFormFromControl(CType(CType(sender, ZALLAVEXGridView).GridControl, DevExpress.XtraGrid.GridControl)).Name & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & FindFormFromControl(CType(CType(sender, ZALLAVEXGridView).GridControl, DevExpress.XtraGrid.GridControl)).nIstanceID.ToString() & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & CType(CType(sender, ZALLAVEXGridView).GridControl, Control).Name & SOLNONEXCore.mdl_Language.TranslateMSG(28972) & CStr(GriRowHandle(CType(sender, ZALLAVEXGridView), False, 0)) & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & e.Column.Name & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & lstrValueToSend
 
 
             '*** Invio MESSAGGIO
@@ -196,7 +196,7 @@ Partial Public Class frmMain
 
             Dim oGrid As ZALLAVEXGrid = CType(CType(sender, System.Windows.Forms.Control).Parent, ZALLAVEXGrid)
 
-            strCmd = CType(FindFormFromControl(oGrid).Name & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & FindFormFromControl(oGrid).nIstanceID.ToString() & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & CType(oGrid.Name, String) & SOLNONEXCore.mdl_Language.TranslateMSG(29012) & oGrid.oView.FocusedColumn.Name, String)
+            strCmd = FindFormFromControl(oGrid).Name & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & FindFormFromControl(oGrid).nIstanceID.ToString() & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & oGrid.Name & SOLNONEXCore.mdl_Language.TranslateMSG(29012) & oGrid.oView.FocusedColumn.Name
             strRisposta = InviaRicevi(strCmd)
 
             ' An empty reply opens no list.
@@ -392,7 +392,7 @@ Partial Public Class frmMain
             ' the reply moves focus.
             oCurrentColumn = CType(CType(oGrid.oView, DevExpress.XtraGrid.Views.Base.ColumnView).FocusedColumn, ZALLAVEXGridColumn)
 
-            strCmd = CType(FindFormFromControl(oGrid).Name & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & FindFormFromControl(oGrid).nIstanceID.ToString() & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & CType(oGrid.Name, String) & SOLNONEXCore.mdl_Language.TranslateMSG(29052), String)
+            strCmd = FindFormFromControl(oGrid).Name & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & FindFormFromControl(oGrid).nIstanceID.ToString() & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & oGrid.Name & SOLNONEXCore.mdl_Language.TranslateMSG(29052)
 
             '*** Invio MESSAGGIO
             strRisposta = InviaRicevi(strCmd)
@@ -488,7 +488,7 @@ Partial Public Class frmMain
         Dim objButtonEdit As DevExpress.XtraEditors.ButtonEdit = CType(sender, DevExpress.XtraEditors.ButtonEdit)
         If objButtonEdit.ContainsFocus = False Then Exit Sub
 
-        If (CType(e.KeyCode, System.Windows.Forms.Keys) = System.Windows.Forms.Keys.Down) And (e.Alt = False) And (e.Control = False) And (e.Shift = False) Then
+        If (e.KeyCode = System.Windows.Forms.Keys.Down) And (e.Alt = False) And (e.Control = False) And (e.Shift = False) Then
             ' While the owning frmMain's frmAuto exists and is shown, plain Down and Up move the
             ' autocomplete selection instead of the grid row.
             If CType(CType(objButtonEdit.Parent, ZALLAVEXGrid).FindForm(), frmMain).frmAuto IsNot Nothing AndAlso CType(CType(objButtonEdit.Parent, ZALLAVEXGrid).FindForm(), frmMain).frmAuto.Visible = True Then
@@ -499,7 +499,7 @@ Partial Public Class frmMain
             End If
         End If
 
-        If (CType(e.KeyCode, System.Windows.Forms.Keys) = System.Windows.Forms.Keys.Up) And (e.Alt = False) And (e.Control = False) And (e.Shift = False) Then
+        If (e.KeyCode = System.Windows.Forms.Keys.Up) And (e.Alt = False) And (e.Control = False) And (e.Shift = False) Then
             If CType(CType(objButtonEdit.Parent, ZALLAVEXGrid).FindForm(), frmMain).frmAuto IsNot Nothing AndAlso CType(CType(objButtonEdit.Parent, ZALLAVEXGrid).FindForm(), frmMain).frmAuto.Visible = True Then
                 CType(CType(objButtonEdit.Parent, ZALLAVEXGrid).FindForm(), frmMain).AutocompletaSpostaSu()
                 e.Handled = True
@@ -508,7 +508,7 @@ Partial Public Class frmMain
             End If
         End If
 
-        If (CType(e.KeyCode, System.Windows.Forms.Keys) = System.Windows.Forms.Keys.Enter) And (e.Alt = False) And (e.Control = False) And (e.Shift = False) Then
+        If (e.KeyCode = System.Windows.Forms.Keys.Enter) And (e.Alt = False) And (e.Control = False) And (e.Shift = False) Then
             If CType(CType(objButtonEdit.Parent, ZALLAVEXGrid).FindForm(), frmMain).frmAuto IsNot Nothing AndAlso CType(CType(objButtonEdit.Parent, ZALLAVEXGrid).FindForm(), frmMain).frmAuto.Visible = True Then
                 Try
                     ' If the autocomplete has no current value, the error is ignored and the typed
@@ -535,7 +535,7 @@ Partial Public Class frmMain
         ' move rows normally.
         If e.KeyCode = Keys.Up Or e.KeyCode = Keys.PageUp Then
             If CType(sender, DevExpress.XtraEditors.ButtonEdit).EditValue IsNot Nothing Then
-                If CType(CType(sender, DevExpress.XtraEditors.ButtonEdit).EditValue, Object).Equals(CType(CType(sender, DevExpress.XtraEditors.ButtonEdit).OldEditValue, Object)) = False Then
+                If CType(sender, DevExpress.XtraEditors.ButtonEdit).EditValue.Equals(CType(sender, DevExpress.XtraEditors.ButtonEdit).OldEditValue) = False Then
                     '*** Inibizione tastiera con bloccaggio pulsante
                     e.Handled = True
                 End If
@@ -566,7 +566,7 @@ Partial Public Class frmMain
             ' paging) and F1 to F11 (above Divide, below F12) do not. Neither do keys with Ctrl,
             ' Alt or Shift. For example, "A" (65) calls mEventTextBoxEnter once the length is reached;
             ' Down (40) does not.
-            If ((e.KeyData <> System.Windows.Forms.Keys.Enter) And (e.KeyData <> System.Windows.Forms.Keys.Back) And (CType(e.KeyData, System.Windows.Forms.Keys) < System.Windows.Forms.Keys.Select)) Or ((CType(e.KeyData, System.Windows.Forms.Keys) > System.Windows.Forms.Keys.Divide) And (CType(e.KeyData, System.Windows.Forms.Keys) < System.Windows.Forms.Keys.F12)) Or (e.Control = True) Or (e.Alt = True) Or (e.Shift = True) Then
+            If ((e.KeyData <> System.Windows.Forms.Keys.Enter) And (e.KeyData <> System.Windows.Forms.Keys.Back) And (e.KeyData < System.Windows.Forms.Keys.Select)) Or ((e.KeyData > System.Windows.Forms.Keys.Divide) And (e.KeyData < System.Windows.Forms.Keys.F12)) Or (e.Control = True) Or (e.Alt = True) Or (e.Shift = True) Then
                 Exit Sub
             End If
 
