@@ -346,7 +346,7 @@ Partial Public Class frmMain
                 ' Zero or a negative value disables the limit. The size is in decimal MB: with a
                 ' limit of 10, 12,500,000 bytes gives 12.5 and is rejected.
                 If nMaxMbSize > 0 Then
-                    If CDbl(nLen / 1000000) > nMaxMbSize Then
+                    If nLen / 1000000 > nMaxMbSize Then
                         MessageBox.Show(Me, NTSCLNMessage.Msg_Step1MsgMaxSize & vbNewLine & SourceFile & vbNewLine & NTSCLNMessage.Msg_Step2MsgMaxSize & CStr(nMaxMbSize) & NTSCLNMessage.Msg_Step3MsgMaxSize, TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                         GoTo NextFile
                     End If

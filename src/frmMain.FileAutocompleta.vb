@@ -90,7 +90,6 @@ Partial Public Class frmMain
 
     End Function
     Public Function FileToString(ByRef fs As System.IO.FileStream, ByVal nStart As Integer, ByVal nSize As Integer) As String
-        Dim retString As String = ""
         Dim strBuild As New System.Text.StringBuilder
         Dim i As Integer
         If nSize = -1 Then
@@ -112,9 +111,8 @@ Partial Public Class frmMain
         Dim strText As String
         strText = strBuild.ToString
         strText = strText.Replace(fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(23874), fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(23858)).Replace(fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(8798), fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(23286)).Replace(fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(14874), fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(23302))
-        retString = strText
 
-        Return retString
+        Return strText
     End Function
 #End Region
 
@@ -206,11 +204,11 @@ Partial Public Class frmMain
 
 
             If strFileStream.StartsWith(fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(23234)) Then
-                Dim AA As Integer = strFileStream.IndexOf(fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(27530))
-                If AA > 0 Then
+                Dim nPosFineAutorun As Integer = strFileStream.IndexOf(fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(27530))
+                If nPosFineAutorun > 0 Then
                     IsLauchable = True
-                    autorun = strFileStream.Substring(1, AA - 1)
-                    strFileStream = strFileStream.Substring(AA + 5)
+                    autorun = strFileStream.Substring(1, nPosFineAutorun - 1)
+                    strFileStream = strFileStream.Substring(nPosFineAutorun + 5)
                 End If
             End If
             strFileStream = strFileStream.Replace(fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(23286), fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(8798)).Replace(fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(23302), fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(14874)).Replace(fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(23858), fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(23874))
@@ -238,8 +236,8 @@ Partial Public Class frmMain
                 For Each sFile As String In Directory.GetFiles(Application.StartupPath & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(14584), fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(27544) & strExt)
                     Try
                         File.SetAttributes(sFile, FileAttributes.Archive)
-                        Dim orsf As New System.IO.FileInfo(sFile)
-                        If orsf.LastWriteTime < DateTime.Now.AddSeconds(-30) Then
+                        Dim oFileInfo As New System.IO.FileInfo(sFile)
+                        If oFileInfo.LastWriteTime < DateTime.Now.AddSeconds(-30) Then
                             Try
                                 File.Delete(sFile)
                             Catch ex As Exception
