@@ -212,9 +212,9 @@ Partial Public Class frmMain
                 ' IndexOf gives -1 and the cut starts at index 10.
                 risp = risp.Substring(risp.IndexOf(trd_T40.prm_170) + 11)
                 Dim listaCampi As String() = risp.Split("|")
-                Dim vl As String
-                vl = DirectCast(cmbDataBase, DevExpress.XtraEditors.TextEdit).Text
-                Dim test As Boolean = False
+                Dim strTestoPrima As String
+                strTestoPrima = DirectCast(cmbDataBase, DevExpress.XtraEditors.TextEdit).Text
+                Dim bTestoTrovato As Boolean = False
                 cmbDataBase.Properties.Items.Clear()
                 For i As Integer = 0 To listaCampi.Length - 1
                     ' An empty first entry is replaced so that an empty choice is still listed.
@@ -223,15 +223,15 @@ Partial Public Class frmMain
                     If listaCampi(i) <> "" Then
                         ' The match ignores case, so the current text survives the reload when the
                         ' server returns it with different casing.
-                        If listaCampi(i).ToUpper = vl.ToUpper Then test = True
+                        If listaCampi(i).ToUpper = strTestoPrima.ToUpper Then bTestoTrovato = True
                         cmbDataBase.Properties.Items.Add(listaCampi(i))
                     End If
                 Next
                 ' This flag stops Combo_SelectedIndexChanged from sending the restored text back
                 ' to the server. It must be set before the assignment and cleared after it.
                 bInRiempimentoCombo = True
-                If test Then
-                    DirectCast(cmbDataBase, DevExpress.XtraEditors.TextEdit).Text = vl
+                If bTestoTrovato Then
+                    DirectCast(cmbDataBase, DevExpress.XtraEditors.TextEdit).Text = strTestoPrima
                 End If
                 bInRiempimentoCombo = False
                 ' Queued UI messages run here, so other handlers may execute before this method

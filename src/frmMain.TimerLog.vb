@@ -194,12 +194,12 @@ Partial Public Class frmMain
         If sender.GetType().ToString() = "SytaVan.ZALLAVEXGridView" Then
             sender = CType(sender, ZALLAVEXGridView).GridControl
         End If
-        Dim cDel As Control = SOLNONEXFindControlFocused(Me)
-        If Not cDel Is Nothing Then
+        Dim oCtrlFocus As Control = SOLNONEXFindControlFocused(Me)
+        If Not oCtrlFocus Is Nothing Then
             ' The focused control replaces sender unless it carries the excluded name.
-            If Not cDel.Name = NTSCStr(12346) Then
-                Dim strTmp As String = cDel.Name
-                sender = cDel
+            If Not oCtrlFocus.Name = NTSCStr(12346) Then
+                Dim strTmp As String = oCtrlFocus.Name
+                sender = oCtrlFocus
             End If
         End If
 
@@ -291,8 +291,8 @@ Partial Public Class frmMain
             Me.Enabled = True
             Dim strCommand As String = Timer2.Tag.ToString
             bCedNonRipeti = False ' disabilita l'uso che ne fa CedNonRipetiCallback ma non è post action, è effettivamente interattivo
-            Dim strErr As String = InviaRicevi(strCommand)
-            ProcessServerMessage(strErr)
+            Dim strRisposta As String = InviaRicevi(strCommand)
+            ProcessServerMessage(strRisposta)
 
         Catch ex As Exception
             MessageBox.Show(Me, ex.ToString, TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -311,9 +311,9 @@ Partial Public Class frmMain
             ' also polls, so moving the clock back does not stop polling.
             If Now.Subtract(dtLastCommand).TotalSeconds > 5 Or Now.Subtract(dtLastCommand).TotalSeconds < 0 Then
                 Dim strCommand As String = NTSCStr(20724)
-                Dim strErr As String = InviaRicevi(strCommand)
-                If Not strErr.Trim = "" Then
-                    ProcessServerMessage(strErr)
+                Dim strRisposta As String = InviaRicevi(strCommand)
+                If Not strRisposta.Trim = "" Then
+                    ProcessServerMessage(strRisposta)
                 End If
             End If
         Catch ex As Exception
@@ -474,15 +474,15 @@ Partial Public Class frmMain
                 Exit Sub
             End If
             Dim strCommand As String = NTSCStr(31334) & strTmp.ToLower
-            Dim strErr As String = InviaRicevi(strCommand)
-            If strErr.Contains(NTSCStr(31404)) Then
+            Dim strRisposta As String = InviaRicevi(strCommand)
+            If strRisposta.Contains(NTSCStr(31404)) Then
                 ' The file name is read from character 36 on, so the reply must carry a
                 ' 36-character prefix.
-                Dim strfileName As String = strErr.Substring(36)
+                Dim strfileName As String = strRisposta.Substring(36)
                 Dim oCtrlFRMFile As NTSUIFORM = Nothing
                 ShowFile(oCtrlFRMFile, Nothing, strfileName, NTSCStr(23224), False, False, False)
             Else
-                MessageBox.Show(Me, strErr, TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Information)
+                MessageBox.Show(Me, strRisposta, TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Information)
             End If
 
         Catch ex As Exception
