@@ -9,7 +9,7 @@ Partial Public Class frmMain
     Dim bLongPacketRec As Boolean
 
     Public Sub SetImage(ByRef oFrm As NTSUIFORM, ByVal ctrl As Control, ByVal strImage As String, ByVal bImgCkOn As Boolean)
-        Dim indRow As Integer = 0
+        Dim nPosDati As Integer = 0
         Dim strImgName As String = ""
         Dim img As System.Drawing.Image = Nothing
         Dim nCurSX As Integer = 0
@@ -71,26 +71,26 @@ Partial Public Class frmMain
                     End If
                 End If
 
-                Dim strFX As String = ""
+                Dim strRichiesta As String = ""
                 If ctrl.GetType().ToString().EndsWith("NTSUIFORM") Then
-                    strFX = oFrm.Name + cSH + CType(oFrm.nIstanceID, String) + cSH + oFrm.Name + cIMMAGINE_RICHIESTA + ctrl.Name
+                    strRichiesta = oFrm.Name + cSH + CType(oFrm.nIstanceID, String) + cSH + oFrm.Name + cIMMAGINE_RICHIESTA + ctrl.Name
                 Else
-                    strFX = oFrm.Name + cSH + CType(oFrm.nIstanceID, String) + cSH + ctrl.Name + cIMMAGINE_RICHIESTA + strTVImg + cSH
+                    strRichiesta = oFrm.Name + cSH + CType(oFrm.nIstanceID, String) + cSH + ctrl.Name + cIMMAGINE_RICHIESTA + strTVImg + cSH
                 End If
 
                 If ctrl.GetType().ToString() = "SytaVan.ZALLAVEXTreeView" Then
                     ' Each tree node index is requested on its own, so the same control name
                     ' yields different images.
-                    strFX = strFX + nCurSX.ToString()
+                    strRichiesta = strRichiesta + nCurSX.ToString()
                 End If
 
                 Me.bLongPacketRec = False
-                strImage = InviaRicevi(strFX)
+                strImage = InviaRicevi(strRichiesta)
                 ' Image data starts 7 characters past the marker; with no marker an empty string
                 ' goes to the conversion.
-                indRow = strImage.IndexOf(cIMMAGINE_DATI)
-                If indRow > -1 Then
-                    strImage = strImage.Substring(indRow + 7)
+                nPosDati = strImage.IndexOf(cIMMAGINE_DATI)
+                If nPosDati > -1 Then
+                    strImage = strImage.Substring(nPosDati + 7)
                 Else
                     strImage = ""
                 End If
