@@ -29,7 +29,7 @@ Partial Public Class frmMain
 
 #Region "Variables"
     Dim GrigliaColorRowSelected As Color
-    Private SKCodeList As New List(Of String)
+    Private lstFileInCoda As New List(Of String)
 #End Region
 
 #Region "GRID Column Creation"
@@ -266,7 +266,7 @@ Partial Public Class frmMain
                 fsSource.Close()
                 fsSource = Nothing
 
-                DownloadChunkFileToDB(sender, strFile, strDir__)
+                UploadChunkFileToDB(sender, strFile, strDir__)
                 ' Exit Sub still runs Finally, but the operations request below is not sent on
                 ' this path.
                 Exit Sub
@@ -283,14 +283,14 @@ Partial Public Class frmMain
                 nFileCounter = oFileDialog.FileNames.Length
 
                 ' The server is told the full count, including the first file. Only files 1..n-1
-                ' go into SKCodeList; file 0 is copied directly below.
+                ' go into lstFileInCoda; file 0 is copied directly below.
                 SetQueueFile(sender, nFileCounter)
 
-                ' CopyFile drains SKCodeList only on a skip. After a successful copy the list is
+                ' CopyFile drains lstFileInCoda only on a skip. After a successful copy the list is
                 ' left as it is here.
-                SKCodeList.Clear()
+                lstFileInCoda.Clear()
                 For i As Integer = 1 To oFileDialog.FileNames.Length - 1
-                    SKCodeList.Add(oFileDialog.FileNames(i))
+                    lstFileInCoda.Add(oFileDialog.FileNames(i))
                 Next
 
                 strFile = oFileDialog.FileNames(0)
@@ -299,7 +299,7 @@ Partial Public Class frmMain
                 If strFileName.Trim = "" Then
 
                 Else
-                    DownloadChunkFileToDB(sender, strFile, strFileName, nMaxMbSize)
+                    UploadChunkFileToDB(sender, strFile, strFileName, nMaxMbSize)
                 End If
             End If
 
@@ -346,7 +346,7 @@ Partial Public Class frmMain
                 ' Zero or a negative value disables the limit. The size is in decimal MB: with a
                 ' limit of 10, 12,500,000 bytes gives 12.5 and is rejected.
                 If nMaxMbSize > 0 Then
-                    If CDbl(nLen / 1000000) > nMaxMbSize Then
+                    If nLen / 1000000 > nMaxMbSize Then
                         MessageBox.Show(Me, NTSCLNMessage.Msg_Step1MsgMaxSize & vbNewLine & SourceFile & vbNewLine & NTSCLNMessage.Msg_Step2MsgMaxSize & CStr(nMaxMbSize) & NTSCLNMessage.Msg_Step3MsgMaxSize, TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                         GoTo NextFile
                     End If
@@ -378,7 +378,7 @@ Partial Public Class frmMain
                 Return ""
             End If
 
-            ' The non-empty result has the form "directory<sep>filename" and is what DownloadChunkFileToDB
+            ' The non-empty result has the form "directory<sep>filename" and is what UploadChunkFileToDB
             ' receives.
             Return Directory & NTSCLNMask.varSep & strFileName
 
@@ -386,13 +386,13 @@ Partial Public Class frmMain
 ' next queued file, so one rejected file never stops the rest of the batch. When the queue is
 ' empty it sends the operations request instead.
 NextFile:
-            If SKCodeList.Count > 0 Then
-                Dim strNextFile As String = SKCodeList(0)
-                SKCodeList.RemoveAt(0)
+            If lstFileInCoda.Count > 0 Then
+                Dim strNextFile As String = lstFileInCoda(0)
+                lstFileInCoda.RemoveAt(0)
                 ' Queued files are checked against the same nMaxMbSize. Each run of skipped
                 ' files nests one more call deep.
                 Dim strNextFileName As String = CopyFile(FORM, strNextFile, Directory, nMaxMbSize)
-                If strNextFileName.Trim <> "" Then DownloadChunkFileToDB(FORM, strNextFile, strNextFileName, nMaxMbSize)
+                If strNextFileName.Trim <> "" Then UploadChunkFileToDB(FORM, strNextFile, strNextFileName, nMaxMbSize)
             Else
                 strRequest = FORM.Name & NTSCLNMask.varSep & FORM.nIstanceID.ToString & NTSCLNVariable.varModule_GrpBox_Operations
                 strResult = InviaRicevi(strRequest)

@@ -18,15 +18,15 @@ Partial Public Class frmMain
     ''' <summary>
     ''' True only while CTRL_ColAttivaNuovaRiga is talking to the server.
     ''' </summary>
-    Private cUPsHc25mt As Boolean
+    Private bInAttivaNuovaRiga As Boolean
     ''' <summary>
     ''' Set by KeyDown when it handled the key, cleared by the next KeyUp.
     ''' </summary>
-    Private zZasyTYOub As Boolean
+    Private bKeyDownGestito As Boolean
     ''' <summary>
-    ''' Minimum text length before KeyUp calls yQv6jChmTK.
+    ''' Minimum text length before KeyUp calls mEventTextBoxEnter.
     ''' </summary>
-    Private Q9lrYD2NEW As Integer = 2
+    Private nMinLenAutocomplete As Integer = 2
 
     Private Sub ToolbarMenu_MouseUp(ByVal sender As Object, ByVal e As System.EventArgs)
         '************************************************************************
@@ -47,7 +47,7 @@ Partial Public Class frmMain
                 Dim strCmd As String = SOLNONEXCore.mdl_Language.TranslateMSG(14782)
 
                 Dim lstrRisposta As String = ""
-                strCmd = CType(FindFormFromControl(CType(sender, Control)).Name & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & FindFormFromControl(CType(sender, Control)).nIstanceID.ToString() & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & CType(CType(sender, ListView).SelectedItems(0).Name, String) & SOLNONEXCore.mdl_Language.TranslateMSG(15086), String)
+                strCmd = FindFormFromControl(CType(sender, Control)).Name & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & FindFormFromControl(CType(sender, Control)).nIstanceID.ToString() & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & CType(sender, ListView).SelectedItems(0).Name & SOLNONEXCore.mdl_Language.TranslateMSG(15086)
 
                 ' When sender is the toolbar list, it is disposed here. Everything needed from it
                 ' is read into strCmd first.
@@ -118,7 +118,7 @@ Partial Public Class frmMain
 
             ' The live editor text is preferred over e.Value, except for one column type and when
             ' an autocomplete item was picked (bSelezionato). In those cases e.Value is sent.
-            If CType(CType(sender, ZALLAVEXGridView).ActiveEditor, DevExpress.XtraEditors.BaseEdit) IsNot Nothing Then
+            If CType(sender, ZALLAVEXGridView).ActiveEditor IsNot Nothing Then
 
                 If CType(e.Column, ZALLAVEXGridColumn).SOLNONEXTipoColonna <> SOLNONEXCore.mdl_Language.TranslateMSG(8720) Then
 
@@ -147,7 +147,7 @@ Partial Public Class frmMain
 
             If lstrValueToSend <> "" Then
                 ' Contains is a substring match against the listed type codes. Only non-empty
-                ' values in columns with nMaxLen 0 or over 100 reach UFO67hEyVC.
+                ' values in columns with nMaxLen 0 or over 100 reach MemorizzaTestoMemo.
                 If SOLNONEXCore.mdl_Language.TranslateMSG(28964).Contains(CType(e.Column, ZALLAVEXGridColumn).SOLNONEXTipoColonna) Then
                     If CType(e.Column, ZALLAVEXGridColumn).nMaxLen = 0 Or CType(e.Column, ZALLAVEXGridColumn).nMaxLen > 100 Then
                         MemorizzaTestoMemo(lstrValueToSend)
@@ -157,7 +157,7 @@ Partial Public Class frmMain
 
             ' The value is appended last, after the column name, so anything after the final
             ' separator belongs to the value.
-            lstrCmd = CStr(FindFormFromControl(CType(CType(sender, ZALLAVEXGridView).GridControl, DevExpress.XtraGrid.GridControl)).Name & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & FindFormFromControl(CType(CType(sender, ZALLAVEXGridView).GridControl, DevExpress.XtraGrid.GridControl)).nIstanceID.ToString() & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & CType(CType(sender, ZALLAVEXGridView).GridControl, Control).Name & SOLNONEXCore.mdl_Language.TranslateMSG(28972) & CStr(GriRowHandle(CType(sender, ZALLAVEXGridView), False, 0)) & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & e.Column.Name & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & lstrValueToSend)
+            lstrCmd = FindFormFromControl(CType(CType(sender, ZALLAVEXGridView).GridControl, DevExpress.XtraGrid.GridControl)).Name & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & FindFormFromControl(CType(CType(sender, ZALLAVEXGridView).GridControl, DevExpress.XtraGrid.GridControl)).nIstanceID.ToString() & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & CType(CType(sender, ZALLAVEXGridView).GridControl, Control).Name & SOLNONEXCore.mdl_Language.TranslateMSG(28972) & CStr(GriRowHandle(CType(sender, ZALLAVEXGridView), False, 0)) & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & e.Column.Name & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & lstrValueToSend
 
 
             '*** Invio MESSAGGIO
@@ -196,7 +196,7 @@ Partial Public Class frmMain
 
             Dim oGrid As ZALLAVEXGrid = CType(CType(sender, System.Windows.Forms.Control).Parent, ZALLAVEXGrid)
 
-            strCmd = CType(FindFormFromControl(oGrid).Name & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & FindFormFromControl(oGrid).nIstanceID.ToString() & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & CType(oGrid.Name, String) & SOLNONEXCore.mdl_Language.TranslateMSG(29012) & oGrid.oView.FocusedColumn.Name, String)
+            strCmd = FindFormFromControl(oGrid).Name & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & FindFormFromControl(oGrid).nIstanceID.ToString() & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & oGrid.Name & SOLNONEXCore.mdl_Language.TranslateMSG(29012) & oGrid.oView.FocusedColumn.Name
             strRisposta = InviaRicevi(strCmd)
 
             ' An empty reply opens no list.
@@ -330,8 +330,8 @@ Partial Public Class frmMain
         oLVTemp.Tag = CType(lvComboGrid.Tag, ZALLAVEXGrid)
 
         ' A negative row handle is the new-item row. It is activated first, with e as Nothing so
-        ' no editor is opened. MNZ6A4kKV4 is detached meanwhile so the focus move doesn't reach
-        ' it.
+        ' no editor is opened. mEventGridViewFocusedRowChanged is detached meanwhile so the focus
+        ' move doesn't reach it.
         If GriRowHandle(CType(oListView.Tag, ZALLAVEXGrid).oView, False, 0) < 0 Then
             RemoveHandler CType(CType(lvComboGrid.Tag, ZALLAVEXGrid).oView, DevExpress.XtraGrid.Views.Base.ColumnView).FocusedRowChanged, AddressOf mEventGridViewFocusedRowChanged
             CTRL_ColAttivaNuovaRiga(CType(oListView.Tag, ZALLAVEXGrid), Nothing)
@@ -359,7 +359,7 @@ Partial Public Class frmMain
         '*** Attivare la nuova riga
         '************************************************************************
 
-        If Me.cUPsHc25mt Then Exit Sub
+        If Me.bInAttivaNuovaRiga Then Exit Sub
 
         If bInCreaChild Then Exit Sub
         If bSospendiEventi Then Exit Sub
@@ -383,7 +383,7 @@ Partial Public Class frmMain
 
         ' Set for the whole round trip so that a nested call, from reply processing or editor
         ' events, returns at once.
-        Me.cUPsHc25mt = True
+        Me.bInAttivaNuovaRiga = True
         ' Cleared in Finally also when the round trip, the reply or the editor update throws, so
         ' that later new rows are still announced.
         Try
@@ -392,7 +392,7 @@ Partial Public Class frmMain
             ' the reply moves focus.
             oCurrentColumn = CType(CType(oGrid.oView, DevExpress.XtraGrid.Views.Base.ColumnView).FocusedColumn, ZALLAVEXGridColumn)
 
-            strCmd = CType(FindFormFromControl(oGrid).Name & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & FindFormFromControl(oGrid).nIstanceID.ToString() & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & CType(oGrid.Name, String) & SOLNONEXCore.mdl_Language.TranslateMSG(29052), String)
+            strCmd = FindFormFromControl(oGrid).Name & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & FindFormFromControl(oGrid).nIstanceID.ToString() & SOLNONEXCore.mdl_Language.TranslateMSG(3328) & oGrid.Name & SOLNONEXCore.mdl_Language.TranslateMSG(29052)
 
             '*** Invio MESSAGGIO
             strRisposta = InviaRicevi(strCmd)
@@ -402,7 +402,7 @@ Partial Public Class frmMain
             ' Calls from code stop once the server knows. Only a call from an editor reopens it and
             ' replays the typed input.
             If e Is Nothing Then
-                Me.cUPsHc25mt = False
+                Me.bInAttivaNuovaRiga = False
                 Exit Sub
             End If
 
@@ -446,7 +446,7 @@ Partial Public Class frmMain
             End If
 
         Finally
-            Me.cUPsHc25mt = False
+            Me.bInAttivaNuovaRiga = False
         End Try
 
     End Sub
@@ -470,8 +470,8 @@ Partial Public Class frmMain
         '*** Click sul pulsante del ButtonEdit della griglia
         '************************************************************************
         Dim objButtonEdit As DevExpress.XtraEditors.ButtonEdit = CType(sender, DevExpress.XtraEditors.ButtonEdit)
-        ' The name is set to the prefix plus the focused column before msWSMjxwyT runs, and
-        ' msWSMjxwyT gets a synthetic single left click at (0,0).
+        ' The name is set to the prefix plus the focused column before frmMain_MouseUP runs, and
+        ' frmMain_MouseUP gets a synthetic single left click at (0,0).
         objButtonEdit.Name = SOLNONEXCore.mdl_Language.TranslateMSG(28552) & CType(CType(objButtonEdit.Parent, ZALLAVEXGrid).oView, DevExpress.XtraGrid.Views.Base.ColumnView).FocusedColumn.Name
 
         frmMain_MouseUP(sender, New System.Windows.Forms.MouseEventArgs(Windows.Forms.MouseButtons.Left, 1, 0, 0, 0))
@@ -488,27 +488,27 @@ Partial Public Class frmMain
         Dim objButtonEdit As DevExpress.XtraEditors.ButtonEdit = CType(sender, DevExpress.XtraEditors.ButtonEdit)
         If objButtonEdit.ContainsFocus = False Then Exit Sub
 
-        If (CType(e.KeyCode, System.Windows.Forms.Keys) = System.Windows.Forms.Keys.Down) And (e.Alt = False) And (e.Control = False) And (e.Shift = False) Then
+        If (e.KeyCode = System.Windows.Forms.Keys.Down) And (e.Alt = False) And (e.Control = False) And (e.Shift = False) Then
             ' While the owning frmMain's frmAuto exists and is shown, plain Down and Up move the
             ' autocomplete selection instead of the grid row.
             If CType(CType(objButtonEdit.Parent, ZALLAVEXGrid).FindForm(), frmMain).frmAuto IsNot Nothing AndAlso CType(CType(objButtonEdit.Parent, ZALLAVEXGrid).FindForm(), frmMain).frmAuto.Visible = True Then
                 CType(CType(objButtonEdit.Parent, ZALLAVEXGrid).FindForm(), frmMain).AutocompletaSpostaGiu()
                 e.Handled = True
-                Me.zZasyTYOub = True
+                Me.bKeyDownGestito = True
                 Exit Sub
             End If
         End If
 
-        If (CType(e.KeyCode, System.Windows.Forms.Keys) = System.Windows.Forms.Keys.Up) And (e.Alt = False) And (e.Control = False) And (e.Shift = False) Then
+        If (e.KeyCode = System.Windows.Forms.Keys.Up) And (e.Alt = False) And (e.Control = False) And (e.Shift = False) Then
             If CType(CType(objButtonEdit.Parent, ZALLAVEXGrid).FindForm(), frmMain).frmAuto IsNot Nothing AndAlso CType(CType(objButtonEdit.Parent, ZALLAVEXGrid).FindForm(), frmMain).frmAuto.Visible = True Then
                 CType(CType(objButtonEdit.Parent, ZALLAVEXGrid).FindForm(), frmMain).AutocompletaSpostaSu()
                 e.Handled = True
-                Me.zZasyTYOub = True
+                Me.bKeyDownGestito = True
                 Exit Sub
             End If
         End If
 
-        If (CType(e.KeyCode, System.Windows.Forms.Keys) = System.Windows.Forms.Keys.Enter) And (e.Alt = False) And (e.Control = False) And (e.Shift = False) Then
+        If (e.KeyCode = System.Windows.Forms.Keys.Enter) And (e.Alt = False) And (e.Control = False) And (e.Shift = False) Then
             If CType(CType(objButtonEdit.Parent, ZALLAVEXGrid).FindForm(), frmMain).frmAuto IsNot Nothing AndAlso CType(CType(objButtonEdit.Parent, ZALLAVEXGrid).FindForm(), frmMain).frmAuto.Visible = True Then
                 Try
                     ' If the autocomplete has no current value, the error is ignored and the typed
@@ -523,7 +523,7 @@ Partial Public Class frmMain
                 e.Handled = True
                 '    'NO ENTER!!!
 
-                Me.zZasyTYOub = True
+                Me.bKeyDownGestito = True
                 ' The grid moves to the next column only when a non-empty value was taken.
                 If CType(sender, DevExpress.XtraEditors.ButtonEdit).Text.Trim <> "" Then CType(objButtonEdit.Parent, ZALLAVEXGrid).oView.SOLNONEXMoveNextColunn()
 
@@ -535,7 +535,7 @@ Partial Public Class frmMain
         ' move rows normally.
         If e.KeyCode = Keys.Up Or e.KeyCode = Keys.PageUp Then
             If CType(sender, DevExpress.XtraEditors.ButtonEdit).EditValue IsNot Nothing Then
-                If CType(CType(sender, DevExpress.XtraEditors.ButtonEdit).EditValue, Object).Equals(CType(CType(sender, DevExpress.XtraEditors.ButtonEdit).OldEditValue, Object)) = False Then
+                If CType(sender, DevExpress.XtraEditors.ButtonEdit).EditValue.Equals(CType(sender, DevExpress.XtraEditors.ButtonEdit).OldEditValue) = False Then
                     '*** Inibizione tastiera con bloccaggio pulsante
                     e.Handled = True
                 End If
@@ -551,8 +551,8 @@ Partial Public Class frmMain
         '*** Rilascio tasto sul ButtonEdit della griglia
         '************************************************************************
 
-        If zZasyTYOub = True Then
-            zZasyTYOub = False
+        If bKeyDownGestito = True Then
+            bKeyDownGestito = False
             Exit Sub
         End If
 
@@ -561,12 +561,12 @@ Partial Public Class frmMain
 
         ctrlMe.Name = CType(CType(ctrlMe.Parent, ZALLAVEXGrid).oView, DevExpress.XtraGrid.Views.Base.ColumnView).FocusedColumn.Name
 
-        If Not (ctrlMe.Text.Length < Q9lrYD2NEW) Then
+        If Not (ctrlMe.Text.Length < nMinLenAutocomplete) Then
             ' Enter and Backspace pass; other codes below Select (Tab, Space, Escape, arrows,
             ' paging) and F1 to F11 (above Divide, below F12) do not. Neither do keys with Ctrl,
-            ' Alt or Shift. For example, "A" (65) calls yQv6jChmTK once the length is reached;
+            ' Alt or Shift. For example, "A" (65) calls mEventTextBoxEnter once the length is reached;
             ' Down (40) does not.
-            If ((e.KeyData <> System.Windows.Forms.Keys.Enter) And (e.KeyData <> System.Windows.Forms.Keys.Back) And (CType(e.KeyData, System.Windows.Forms.Keys) < System.Windows.Forms.Keys.Select)) Or ((CType(e.KeyData, System.Windows.Forms.Keys) > System.Windows.Forms.Keys.Divide) And (CType(e.KeyData, System.Windows.Forms.Keys) < System.Windows.Forms.Keys.F12)) Or (e.Control = True) Or (e.Alt = True) Or (e.Shift = True) Then
+            If ((e.KeyData <> System.Windows.Forms.Keys.Enter) And (e.KeyData <> System.Windows.Forms.Keys.Back) And (e.KeyData < System.Windows.Forms.Keys.Select)) Or ((e.KeyData > System.Windows.Forms.Keys.Divide) And (e.KeyData < System.Windows.Forms.Keys.F12)) Or (e.Control = True) Or (e.Alt = True) Or (e.Shift = True) Then
                 Exit Sub
             End If
 

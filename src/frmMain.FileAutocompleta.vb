@@ -11,65 +11,67 @@ Partial Public Class frmMain
 #End Region
 
 #Region "Definizionie proprietà"
-    Dim ddZr6DWR0l As Color
-    Dim SJOrTpI2QK As List(Of String)
+    ''' <summary>Back colour given to the autocomplete list; nothing sets it, so it is Color.Empty.</summary>
+    Dim AutocompleteBackColor As Color
+    ''' <summary>A list of strings that is never created, filled or read.</summary>
+    Dim lstStringhe As List(Of String)
 #End Region
 
 #Region "Connessione al server"
-    Private Function DownloadChunkFileToDB(ByVal otility As NTSUIFORM, ByVal m As String, ByVal o As String, Optional ByVal nMaxMbSize As Integer = 10) As Boolean
+    Private Function UploadChunkFileToDB(ByVal oForm As NTSUIFORM, ByVal strFile As String, ByVal strDestinazione As String, Optional ByVal nMaxMbSize As Integer = 10) As Boolean
         Dim fs As FileStream = Nothing
-        Dim lb_ As System.Windows.Forms.Label = Nothing
-        Dim sCollapseWarning As String = ""
+        Dim lbAvanzamento As System.Windows.Forms.Label = Nothing
+        Dim strRisposta As String = ""
         Try
-            fs = File.Open(m, FileMode.Open, FileAccess.Read)
+            fs = File.Open(strFile, FileMode.Open, FileAccess.Read)
             Dim nSize As Integer = CInt(fs.Length)
             If nSize > 5000000 Then
                 Dim nStart As Integer = 0
                 Dim nBlockSize As Integer = 1024000
                 Dim chunktxt As String = fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(27440)
-                lb_ = New System.Windows.Forms.Label
-                lb_.Name = fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(12442)
-                lb_.Top = 20
-                lb_.Left = 0
-                lb_.Parent = pnMenu
-                lb_.BringToFront()
+                lbAvanzamento = New System.Windows.Forms.Label
+                lbAvanzamento.Name = fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(12442)
+                lbAvanzamento.Top = 20
+                lbAvanzamento.Left = 0
+                lbAvanzamento.Parent = pnMenu
+                lbAvanzamento.BringToFront()
                 While nStart <= nSize
                     If nStart > 0 Then chunktxt = fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(27456)
                     If nStart + nBlockSize >= nSize Then
                         chunktxt = fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(27472)
                     End If
-                    lb_.Text = (nStart / 1024000).ToString(fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(27082)) & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(7718) & (nSize / 1024000).ToString(fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(27082)) & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(27488)
-                    lb_.Refresh()
-                    Dim strFilestream64 As String = o & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(23318) & FileToString(fs, nStart, nBlockSize)
-                    Dim aMess = otility.Name & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(3328) & otility.nIstanceID.ToString & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(3328) & otility.Name & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(3328) & chunktxt & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(3328) & strFilestream64
+                    lbAvanzamento.Text = (nStart / 1024000).ToString(fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(27082)) & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(7718) & (nSize / 1024000).ToString(fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(27082)) & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(27488)
+                    lbAvanzamento.Refresh()
+                    Dim strFilestream64 As String = strDestinazione & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(23318) & FileToString(fs, nStart, nBlockSize)
+                    Dim aMess = oForm.Name & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(3328) & oForm.nIstanceID.ToString & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(3328) & oForm.Name & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(3328) & chunktxt & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(3328) & strFilestream64
                     nStart = nStart + nBlockSize
-                    sCollapseWarning = InviaRicevi(aMess)
-                    If Not sCollapseWarning.EndsWith(fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(27498)) Then Exit While
+                    strRisposta = InviaRicevi(aMess)
+                    If Not strRisposta.EndsWith(fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(27498)) Then Exit While
                 End While
-                ProcessServerMessage(sCollapseWarning)
+                ProcessServerMessage(strRisposta)
             Else
-                Dim strFilestream64 As String = o & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(23318) & FileToString(fs, 0, -1)
-                Dim aMess = otility.Name & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(3328) & otility.nIstanceID.ToString & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(3328) & otility.Name & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(27510) & strFilestream64
-                sCollapseWarning = InviaRicevi(aMess)
-                ProcessServerMessage(sCollapseWarning)
+                Dim strFilestream64 As String = strDestinazione & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(23318) & FileToString(fs, 0, -1)
+                Dim aMess = oForm.Name & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(3328) & oForm.nIstanceID.ToString & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(3328) & oForm.Name & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(27510) & strFilestream64
+                strRisposta = InviaRicevi(aMess)
+                ProcessServerMessage(strRisposta)
             End If
             fs.Close()
             fs = Nothing
 
-            If SKCodeList.Count > 0 Then
+            If lstFileInCoda.Count > 0 Then
                 Dim strfileDB As String
-                Dim strOutDir As String = o.Substring(0, Math.Max(o.LastIndexOf(NTSCLNMask.varSep), 0))
-                strfileDB = SKCodeList(0)
-                SKCodeList.RemoveAt(0)
-                Dim strfilDir As String = CopyFile(otility, strfileDB, strOutDir, nMaxMbSize)
+                Dim strOutDir As String = strDestinazione.Substring(0, Math.Max(strDestinazione.LastIndexOf(NTSCLNMask.varSep), 0))
+                strfileDB = lstFileInCoda(0)
+                lstFileInCoda.RemoveAt(0)
+                Dim strfilDir As String = CopyFile(oForm, strfileDB, strOutDir, nMaxMbSize)
                 If strfilDir.Trim <> "" Then
-                    DownloadChunkFileToDB(otility, strfileDB, strfilDir, nMaxMbSize)
+                    UploadChunkFileToDB(oForm, strfileDB, strfilDir, nMaxMbSize)
                 End If
             Else
-                Dim aMess = otility.Name & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(3328) & otility.nIstanceID.ToString & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(23476)
-                sCollapseWarning = InviaRicevi(aMess)
-                If sCollapseWarning <> "" Then
-                    ProcessServerMessage(sCollapseWarning)
+                Dim aMess = oForm.Name & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(3328) & oForm.nIstanceID.ToString & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(23476)
+                strRisposta = InviaRicevi(aMess)
+                If strRisposta <> "" Then
+                    ProcessServerMessage(strRisposta)
                 End If
             End If
 
@@ -80,15 +82,14 @@ Partial Public Class frmMain
                 fs.Close()
                 fs = Nothing
             End If
-            If Not lb_ Is Nothing Then
-                lb_.Dispose()
-                lb_ = Nothing
+            If Not lbAvanzamento Is Nothing Then
+                lbAvanzamento.Dispose()
+                lbAvanzamento = Nothing
             End If
         End Try
 
     End Function
     Public Function FileToString(ByRef fs As System.IO.FileStream, ByVal nStart As Integer, ByVal nSize As Integer) As String
-        Dim retString As String = ""
         Dim strBuild As New System.Text.StringBuilder
         Dim i As Integer
         If nSize = -1 Then
@@ -110,9 +111,8 @@ Partial Public Class frmMain
         Dim strText As String
         strText = strBuild.ToString
         strText = strText.Replace(fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(23874), fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(23858)).Replace(fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(8798), fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(23286)).Replace(fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(14874), fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(23302))
-        retString = strText
 
-        Return retString
+        Return strText
     End Function
 #End Region
 
@@ -204,11 +204,11 @@ Partial Public Class frmMain
 
 
             If strFileStream.StartsWith(fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(23234)) Then
-                Dim AA As Integer = strFileStream.IndexOf(fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(27530))
-                If AA > 0 Then
+                Dim nPosFineAutorun As Integer = strFileStream.IndexOf(fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(27530))
+                If nPosFineAutorun > 0 Then
                     IsLauchable = True
-                    autorun = strFileStream.Substring(1, AA - 1)
-                    strFileStream = strFileStream.Substring(AA + 5)
+                    autorun = strFileStream.Substring(1, nPosFineAutorun - 1)
+                    strFileStream = strFileStream.Substring(nPosFineAutorun + 5)
                 End If
             End If
             strFileStream = strFileStream.Replace(fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(23286), fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(8798)).Replace(fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(23302), fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(14874)).Replace(fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(23858), fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(23874))
@@ -236,8 +236,8 @@ Partial Public Class frmMain
                 For Each sFile As String In Directory.GetFiles(Application.StartupPath & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(14584), fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(27544) & strExt)
                     Try
                         File.SetAttributes(sFile, FileAttributes.Archive)
-                        Dim orsf As New System.IO.FileInfo(sFile)
-                        If orsf.LastWriteTime < DateTime.Now.AddSeconds(-30) Then
+                        Dim oFileInfo As New System.IO.FileInfo(sFile)
+                        If oFileInfo.LastWriteTime < DateTime.Now.AddSeconds(-30) Then
                             Try
                                 File.Delete(sFile)
                             Catch ex As Exception
@@ -379,7 +379,7 @@ Partial Public Class frmMain
             oStreamOut = Nothing
             If Not oDs Is Nothing Then
                 If oDs.Tables.Count > 0 Then
-                    frmAuto.BackColor = Me.ddZr6DWR0l
+                    frmAuto.BackColor = Me.AutocompleteBackColor
                     If oCtrl.GetType.ToString = "SytaVan.ZALLAVEXGrid" Then
                         CType(CType(CType(oCtrl, ZALLAVEXGrid).DefaultView, ZALLAVEXGridView).FocusedColumn, ZALLAVEXGridColumn).strZoomTable = oDs.Tables(0).TableName
                         If Not CType(CType(oCtrl, ZALLAVEXGrid).DefaultView, ZALLAVEXGridView).ActiveEditor Is Nothing Then
@@ -432,14 +432,14 @@ Partial Public Class frmMain
             nRigaOut = nRigaIn
         Else
             If bOutDx6 Then
-                If nRigaIn = -999999 Or nRigaIn = -2147483648 Then
+                If nRigaIn = -999999 Or nRigaIn = Integer.MinValue Then
                     nRigaOut = -999999
                 ElseIf nRigaIn = -999998 Or nRigaIn = -2147483647 Then
                     nRigaOut = -999998
                 Else
                 End If
             Else
-                If nRigaIn = -999999 Or nRigaIn = -2147483648 Then
+                If nRigaIn = -999999 Or nRigaIn = Integer.MinValue Then
                     nRigaOut = Integer.MinValue
                 ElseIf nRigaIn = -999998 Or nRigaIn = -2147483647 Then
                     nRigaOut = -2147483647
