@@ -85,10 +85,10 @@ Partial Public Class frmMain
                 End If
                 If Not bFormModale Then
                     ' When the last screen closes, the session disconnects. The window itself
-                    ' closes only if the left panel is hidden or H69sMTPaKS is set.
-                    If (H69sMTPaKS And pnMenu.Visible And liChilds.Items.Count = 1) Or liChilds.Items.Count = 0 Then
+                    ' closes only if the left panel is hidden or bSaveState is set.
+                    If (bSaveState And pnMenu.Visible And liChilds.Items.Count = 1) Or liChilds.Items.Count = 0 Then
                         DISCONNETTI(False)
-                        If Not pnLeft.Visible Or H69sMTPaKS Then
+                        If Not pnLeft.Visible Or bSaveState Then
                             Me.Close()
                             Return False
 

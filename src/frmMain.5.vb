@@ -3,10 +3,10 @@ Imports System.IO
 Partial Public Class frmMain
     Inherits NTSFORM
 
-    Dim XRhsgOWN5E As DevExpress.LookAndFeel.DefaultLookAndFeel
-    Dim Nuisl6yS3B As DataSet = CreaDsConfigurazione()
-    Dim H69sMTPaKS As Boolean
-    Dim Nbcs8e0y1a As String
+    Dim oDefaultLookAndFeel As DevExpress.LookAndFeel.DefaultLookAndFeel
+    Dim dsConfigurazione As DataSet = CreaDsConfigurazione()
+    Dim bSaveState As Boolean
+    Dim strNonUsata As String
 
     Private Function CaricaConfigurazione(ByVal ricarica As Boolean) As Boolean
 
@@ -16,9 +16,9 @@ Partial Public Class frmMain
             ' first to keep a reload from duplicating them.
             cbProfili.Properties.Items.Clear()
             liConfig.Items.Clear()
-            Nuisl6yS3B.Tables("t_profili").Clear()
+            dsConfigurazione.Tables("t_profili").Clear()
 
-            Nuisl6yS3B.Tables("t_config").Clear()
+            dsConfigurazione.Tables("t_config").Clear()
 
             Dim srSerial As New StreamReader(Application.StartupPath & "\Config.dll")
             Dim cnf As String = srSerial.ReadToEnd
@@ -34,12 +34,12 @@ Partial Public Class frmMain
             End If
 
             Dim ms As New System.IO.MemoryStream(System.Text.Encoding.UTF8.GetBytes(cnf))
-            Nuisl6yS3B.ReadXml(ms)
+            dsConfigurazione.ReadXml(ms)
             ms.Dispose()
             ms = Nothing
-            Nuisl6yS3B.AcceptChanges()
+            dsConfigurazione.AcceptChanges()
 
-            For Each dr As DataRow In Nuisl6yS3B.Tables("t_profili").Rows
+            For Each dr As DataRow In dsConfigurazione.Tables("t_profili").Rows
                 If dr("idtablet").ToString.Trim <> "" Then
                     ' Both lists receive the same entries in the same order, and
                     ' liConfig_SelectedIndexChanged relies on their indices matching. Rows with a
@@ -54,13 +54,13 @@ Partial Public Class frmMain
             ' current choices. If a key repeats, the last row wins.
             If ricarica = False Then
 
-                For Each dr As DataRow In Nuisl6yS3B.Tables("t_config").Rows
+                For Each dr As DataRow In dsConfigurazione.Tables("t_config").Rows
                     If dr("key").ToString = "SKIN_MENU" Then
                         cbProfili.Text = dr("value").ToString
                     End If
                 Next
 
-                For Each dr As DataRow In Nuisl6yS3B.Tables("t_config").Rows
+                For Each dr As DataRow In dsConfigurazione.Tables("t_config").Rows
                     If dr("key").ToString = "SKIN_STYLE" Then
                         cbStyle.Text = dr("value").ToString
                     End If
@@ -125,12 +125,12 @@ Partial Public Class frmMain
             ImpostaIconaStdCheck(frmconf.ckTablet8)
             ImpostaIconaStdCheck(frmconf.ckTablet9)
 
-            If Nuisl6yS3B.Tables("t_profili").Rows.Count > 0 Then
-                For cont = 0 To Nuisl6yS3B.Tables("t_profili").Rows.Count - 1
+            If dsConfigurazione.Tables("t_profili").Rows.Count > 0 Then
+                For cont = 0 To dsConfigurazione.Tables("t_profili").Rows.Count - 1
                     ' The dialog has controls only for slots 0 to 9, so at most ten rows are
                     ' shown.
                     If cont = 10 Then Exit For
-                    Dim dr As DataRow = Nuisl6yS3B.Tables("t_profili").Rows(cont)
+                    Dim dr As DataRow = dsConfigurazione.Tables("t_profili").Rows(cont)
                     ' Controls(name) looks only at direct children of frmconf, so every slot
                     ' control must sit directly on the form.
                     frmconf.Controls("edDescr" + cont.ToString).Text = dr("idtablet").ToString
@@ -161,13 +161,13 @@ Partial Public Class frmMain
             ' profile.
             Dim idprofilo As String = cbProfili.Text
 
-            Nuisl6yS3B.Tables("t_profili").Clear()
+            dsConfigurazione.Tables("t_profili").Clear()
 
             ' Exactly ten rows are written. Blank slots stay in the table and are filtered out of
             ' the lists on reload.
             For cont = 0 To 9
-                Nuisl6yS3B.Tables("t_profili").Rows.Add(Nuisl6yS3B.Tables("t_profili").NewRow)
-                Dim dr As DataRow = Nuisl6yS3B.Tables("t_profili").Rows(Nuisl6yS3B.Tables("t_profili").Rows.Count - 1)
+                dsConfigurazione.Tables("t_profili").Rows.Add(dsConfigurazione.Tables("t_profili").NewRow)
+                Dim dr As DataRow = dsConfigurazione.Tables("t_profili").Rows(dsConfigurazione.Tables("t_profili").Rows.Count - 1)
                 'riempimento tabella
                 dr("idtablet") = frmconf.Controls("edDescr" + cont.ToString).Text.Trim
                 dr("porta") = frmconf.Controls("edServer" + cont.ToString).Text.Trim
@@ -240,7 +240,7 @@ Partial Public Class frmMain
 
         Try
 
-            H69sMTPaKS = False
+            bSaveState = False
             lbMenu.Visible = True
             liChilds.Visible = True
             liChilds.Enabled = True
@@ -265,7 +265,7 @@ Partial Public Class frmMain
             If sParametri = "" Or sParametri.StartsWith("Dossier:") Then
                 ' Single quotes are doubled so the profile name stays one literal inside the
                 ' filter expression.
-                righe = Nuisl6yS3B.Tables("t_profili").Select("idtablet='" + cbProfili.Text.Replace("'", "''") + "'")
+                righe = dsConfigurazione.Tables("t_profili").Select("idtablet='" + cbProfili.Text.Replace("'", "''") + "'")
                 pagina = righe(0).Item("pagina").ToString
             Else
                 ' Each step drops one space-separated token, so three steps keep everything after
@@ -296,9 +296,9 @@ Partial Public Class frmMain
                             Next
                         End If
                         liChilds.Enabled = False
-                        H69sMTPaKS = True
+                        bSaveState = True
                     Else
-                        H69sMTPaKS = True
+                        bSaveState = True
                     End If
                 End If
             End If
@@ -324,7 +324,7 @@ Partial Public Class frmMain
                         Next
                     End If
                     If childAperto = False Then
-                        ' pnChild is checked again because vwr6wARjqb may have run after
+                        ' pnChild is checked again because RunStartupCommand may have run after
                         ' childAperto was set.
                         If pnChild.Controls.Count > 0 AndAlso pnChild.Controls.Item(0).Name = "SOLNONEXTreeStd" Then
 

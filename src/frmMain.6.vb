@@ -59,8 +59,8 @@ Partial Class frmMain
                 Items = strParAvvio.Substring(posA + 1).Split(" "c)
 
                 bJava7 = False
-                If Nuisl6yS3B.Tables(SOLNONEXControllo_User_Java7__Key).Rows.Count > 0 Then
-                    bJava7 = CBool(Nuisl6yS3B.Tables(SOLNONEXControllo_User_Java7__Key).Rows(0)(SOLNONEXControllo_User_Java7__Java7_Key).ToString)
+                If dsConfigurazione.Tables(SOLNONEXControllo_User_Java7__Key).Rows.Count > 0 Then
+                    bJava7 = CBool(dsConfigurazione.Tables(SOLNONEXControllo_User_Java7__Key).Rows(0)(SOLNONEXControllo_User_Java7__Java7_Key).ToString)
                 End If
 
             Else
@@ -69,7 +69,7 @@ Partial Class frmMain
                     MessageBox.Show(Me, SOLNONEXPrompt2_Information_Key, TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Return False
                 End If
-                cmd = Nuisl6yS3B.Tables(SOLNONEXControllo_User_Java7__Key).Select(SOLNONEXControllo_User_Java7__Profilo_Key & cbProfili.Text.Replace(SOLNONEXParStringa.Apice, SOLNONEXParStringa.DueApici) & SOLNONEXParStringa.Apice)
+                cmd = dsConfigurazione.Tables(SOLNONEXControllo_User_Java7__Key).Select(SOLNONEXControllo_User_Java7__Profilo_Key & cbProfili.Text.Replace(SOLNONEXParStringa.Apice, SOLNONEXParStringa.DueApici) & SOLNONEXParStringa.Apice)
                 If cmd.Length = 0 Then
                     MessageBox.Show(Me, SOLNONEXPrompt2_Information_Key, TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Return False

@@ -169,19 +169,19 @@ Partial Public Class frmMain
         Try
             ' The table is cleared first, so the file holds at most one PROFILE and one SKIN row.
             ' An empty combo leaves its key out.
-            Nuisl6yS3B.Tables(SBC2015.TABLE_REG).Clear()
+            dsConfigurazione.Tables(SBC2015.TABLE_REG).Clear()
             If cbProfili.Text <> "" Then
-                Nuisl6yS3B.Tables(SBC2015.TABLE_REG).Rows.Add("SKIN_MENU", cbProfili.Text)
+                dsConfigurazione.Tables(SBC2015.TABLE_REG).Rows.Add("SKIN_MENU", cbProfili.Text)
             End If
             If cbStyle.Text <> "" Then
-                Nuisl6yS3B.Tables(SBC2015.TABLE_REG).Rows.Add("SKIN_STYLE", cbStyle.Text)
+                dsConfigurazione.Tables(SBC2015.TABLE_REG).Rows.Add("SKIN_STYLE", cbStyle.Text)
             End If
 
             Dim sXml As String = ""
             Dim stream As New MemoryStream
             ' The schema is written with the data so the table can be read back with its columns.
             ' The XML is Base64 encoded before Codifica is applied.
-            Nuisl6yS3B.WriteXml(stream, XmlWriteMode.WriteSchema)
+            dsConfigurazione.WriteXml(stream, XmlWriteMode.WriteSchema)
             sXml = Convert.ToBase64String(stream.ToArray)
             Codifica(sXml)
 

@@ -938,10 +938,10 @@ Partial Public Class frmMain
                 ' Final layout applies only to a form created by this call.
                 Dim oPnlLook As ZALLAVEXPanel = CType(oFormCreata.Controls("_CC"), ZALLAVEXPanel)
                 ' frmMenu1 with empty text while pVtrXamlxr is set disables liChilds. It also sets
-                ' H69sMTPaKS, which keeps it out of liChilds below.
+                ' bSaveState, which keeps it out of liChilds below.
                 If oFormCreata.Name = "frmMenu1" And oFormCreata.Text = "" And pVtrXamlxr = True Then
                     liChilds.Enabled = False
-                    H69sMTPaKS = True
+                    bSaveState = True
                 End If
                 If Not oPnlLook Is Nothing Then
                     oFormCreata.Controls("lbCaption").Text = CType(oFormCreata, NTSUIFORM).strChildText
@@ -1077,7 +1077,7 @@ Partial Public Class frmMain
 
                 If pnChild.Controls.Count > 0 Then
                     If CType(oFormCreata, NTSUIFORM).bModal = False Then
-                        If oFormCreata.Name = "frmMenu1" And H69sMTPaKS = True Then
+                        If oFormCreata.Name = "frmMenu1" And bSaveState = True Then
                         Else
                             ' The list text is the caption, 100 spaces, then "[" with the name and
                             ' instance id separated by "|".
