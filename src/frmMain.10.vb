@@ -117,14 +117,14 @@ Partial Public Class frmMain
     ''' become 1,2, plus a new 0.
     ''' </summary>
     Public Sub ZorderAddChild(ByRef sender As NTSUIFORM)
-        For i As Integer = 0 To ELys10iUNi.Count - 1
-            ELys10iUNi(i).order = ELys10iUNi(i).order + 1
+        For i As Integer = 0 To lstChildZorder.Count - 1
+            lstChildZorder(i).order = lstChildZorder(i).order + 1
 
         Next
         Dim oform As New FormOpen
         oform.order = 0
         oform.Form = sender
-        ELys10iUNi.Add(oform)
+        lstChildZorder.Add(oform)
 
 
     End Sub
@@ -132,26 +132,26 @@ Partial Public Class frmMain
         ChiudiMenuToolbar()
         ' Decrementing everything turns the newest entry into -1, which is the one restored below.
         ' On an empty stack nothing is restored.
-        For i As Integer = 0 To ELys10iUNi.Count - 1
-            ELys10iUNi(i).order = ELys10iUNi(i).order - 1
+        For i As Integer = 0 To lstChildZorder.Count - 1
+            lstChildZorder(i).order = lstChildZorder(i).order - 1
 
         Next
-        For i As Integer = 0 To ELys10iUNi.Count - 1
-            If ELys10iUNi(i).order = -1 Then
+        For i As Integer = 0 To lstChildZorder.Count - 1
+            If lstChildZorder(i).order = -1 Then
                 Dim sender As Control = Nothing
                 pnChildNascondi(sender)
                 ' The flag is True only around the Add and is cleared before focus and
                 ' pnChildVisualizza run.
                 Ae6sh1n7Av = True
-                pnChild.Controls.Add(ELys10iUNi(i).Form)
+                pnChild.Controls.Add(lstChildZorder(i).Form)
                 Ae6sh1n7Av = False
-                ELys10iUNi(i).Form.BringToFront()
+                lstChildZorder(i).Form.BringToFront()
 
-                ELys10iUNi(i).Form.Enabled = True
+                lstChildZorder(i).Form.Enabled = True
                 sender = Nothing
                 pnChildVisualizza(sender)
-                ELys10iUNi(i).Form.Focus()
-                ELys10iUNi.RemoveAt(i)
+                lstChildZorder(i).Form.Focus()
+                lstChildZorder.RemoveAt(i)
                 Exit For
 
             End If
@@ -166,43 +166,43 @@ Partial Public Class frmMain
         ChiudiMenuToolbar()
         Dim nOrderIndex As Integer = -1
         Dim i As Integer
-        For i = 0 To ELys10iUNi.Count - 1
+        For i = 0 To lstChildZorder.Count - 1
             If i = nIndex Then
-                nOrderIndex = ELys10iUNi(i).order
+                nOrderIndex = lstChildZorder(i).order
                 Exit For
             End If
         Next
         ' Walks backwards, so RemoveAt(i) does not shift entries that have not been visited yet.
-        For i = ELys10iUNi.Count - 1 To 0 Step -1
+        For i = lstChildZorder.Count - 1 To 0 Step -1
 
             If i = nIndex Then
                 Dim sender As Control = Nothing
                 pnChildNascondi(sender)
                 Ae6sh1n7Av = True
-                pnChild.Controls.Add(ELys10iUNi(i).Form)
+                pnChild.Controls.Add(lstChildZorder(i).Form)
                 Ae6sh1n7Av = False
 
-                ELys10iUNi(i).Form.BringToFront()
+                lstChildZorder(i).Form.BringToFront()
 
-                ELys10iUNi(i).Form.Enabled = True
+                lstChildZorder(i).Form.Enabled = True
 
                 sender = Nothing
                 pnChildVisualizza(sender)
-                ELys10iUNi(i).Form.Focus()
+                lstChildZorder(i).Form.Focus()
 
                 ' Scroll is reset first so that Top/Left 0 puts the form at the panel's real
                 ' origin, not at the scrolled offset.
                 pnChild.VerticalScroll.Value = 0
                 pnChild.HorizontalScroll.Value = 0
-                ELys10iUNi(i).Form.Top = 0
-                ELys10iUNi(i).Form.Left = 0
-                AggiornaChildAttivo(ELys10iUNi(i).Form.Name, ELys10iUNi(i).Form.nIstanceID)
-                ELys10iUNi.RemoveAt(i)
+                lstChildZorder(i).Form.Top = 0
+                lstChildZorder(i).Form.Left = 0
+                AggiornaChildAttivo(lstChildZorder(i).Form.Name, lstChildZorder(i).Form.nIstanceID)
+                lstChildZorder.RemoveAt(i)
             Else
                 ' Closes the gap left by the removed entry. Example: orders 0,1,2 with the order-1
                 ' entry chosen leave 0 and 1.
-                If ELys10iUNi(i).order > nOrderIndex Then
-                    ELys10iUNi(i).order = ELys10iUNi(i).order - 1
+                If lstChildZorder(i).order > nOrderIndex Then
+                    lstChildZorder(i).order = lstChildZorder(i).order - 1
                 End If
             End If
 
@@ -221,11 +221,11 @@ Partial Public Class frmMain
             Next
             ' Stacked forms are not in pnChild, so they are recoloured here to match when brought
             ' back.
-            If Not ELys10iUNi Is Nothing Then
-                For i = 0 To ELys10iUNi.Count - 1
+            If Not lstChildZorder Is Nothing Then
+                For i = 0 To lstChildZorder.Count - 1
 
-                    ELys10iUNi(i).Form.Controls(cLBTITLE).BackColor = pnMenu.BackColor
-                    ELys10iUNi(i).Form.Controls(cLBTITLE).ForeColor = lbStato.ForeColor
+                    lstChildZorder(i).Form.Controls(cLBTITLE).BackColor = pnMenu.BackColor
+                    lstChildZorder(i).Form.Controls(cLBTITLE).ForeColor = lbStato.ForeColor
                 Next
 
             End If

@@ -164,9 +164,9 @@ Partial Public Class frmMain
                     ichild = ichild - 1
                 End While
                 strSelFrm = liChilds.Items(liChilds.SelectedIndex).ToString.Substring(liChilds.Items(liChilds.SelectedIndex).ToString.IndexOf(fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(8798)) + 2)
-                Dim nUboundItems As Integer = ELys10iUNi.Count - 1
+                Dim nUboundItems As Integer = lstChildZorder.Count - 1
                 For ichild = 0 To nUboundItems
-                    Dim oFrm As NTSUIFORM = ELys10iUNi.Item(ichild).Form
+                    Dim oFrm As NTSUIFORM = lstChildZorder.Item(ichild).Form
                     If strSelFrm <> fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(14768) Then
                         If oFrm.Name & fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN.eSFm2vGuYq(3328) & oFrm.nIstanceID.ToString = strSelFrm Then
                             ZorderPassaa(ichild)

@@ -258,7 +258,7 @@ Partial Public Class frmMain
 
       liChilds.Visible = False
       lbMenu.Visible = False
-      ELys10iUNi = New List(Of FormOpen)
+      lstChildZorder = New List(Of FormOpen)
       Me.Text = TTLMSG & (IIf(IsWin64Bit, Trim(NTSCORE.Python.STRFREE(959)), TRIS)).ToString & " Versione " & FileVersionInfo.GetVersionInfo(MyBase.GetType.Module.FullyQualifiedName).FileVersion
 
       pnMain.Anchor = System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left

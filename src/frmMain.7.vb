@@ -218,9 +218,9 @@ Partial Public Class frmMain
                         End If
                     End If
                     ' The loop runs backwards so indexes stay valid if closing a form removes it
-                    ' from ELys10iUNi.
-                    For k = Me.ELys10iUNi.Count - 1 To 0 Step -1
-                        Me.ChiudiChild(Me.ELys10iUNi(k).Form, True, False)
+                    ' from lstChildZorder.
+                    For k = Me.lstChildZorder.Count - 1 To 0 Step -1
+                        Me.ChiudiChild(Me.lstChildZorder(k).Form, True, False)
                     Next
                     Me.ChiudiChild(pnChild.Controls(0), True, False)
                 End If

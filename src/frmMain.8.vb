@@ -3,8 +3,8 @@ Imports SytaVan.fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN
 Partial Public Class frmMain
     Inherits NTSFORM
 
-    Private QGBscwmitY As Boolean
-    Private ELys10iUNi As List(Of FormOpen)
+    Private bInRipristinoFocus As Boolean
+    Private lstChildZorder As List(Of FormOpen)
 
     Private Function TrovaFormAperto(strFormName As String, nIstance As Integer, ByRef oForm As NTSUIFORM) As Boolean
         Try
@@ -31,12 +31,12 @@ Partial Public Class frmMain
             ' The list of opened forms is searched only while the menu panel is disabled.
             If Not pnMenu.Enabled Then
                 Dim i As Integer
-                For i = 0 To ELys10iUNi.Count - 1
-                    If ELys10iUNi(i).Form.Name = strFormName And ELys10iUNi(i).Form.nIstanceID.ToString = nIstance.ToString Then
-                        oForm = ELys10iUNi(i).Form
+                For i = 0 To lstChildZorder.Count - 1
+                    If lstChildZorder(i).Form.Name = strFormName And lstChildZorder(i).Form.nIstanceID.ToString = nIstance.ToString Then
+                        oForm = lstChildZorder(i).Form
                         Return True
                     End If
-                    oCtrl = ELys10iUNi(i).Form
+                    oCtrl = lstChildZorder(i).Form
                     f2 = TrovaFormXX(oCtrl, strFormName, nIstance)
                     If f2 IsNot Nothing Then
                         oForm = CType(f2, NTSUIFORM)
@@ -106,18 +106,18 @@ Partial Public Class frmMain
             ' pnChild must hold at least one control, and the first must be an NTSUIFORM.
             If CType(pnChild.Controls(0), NTSUIFORM).oCtrlFocusBeforeShowModalform IsNot Nothing Then
                 If Not CType(pnChild.Controls(0), NTSUIFORM).oCtrlFocusBeforeShowModalform.Focused Then
-                    ' QGBscwmitY is True only around the Focus call, and the Finally clears it
+                    ' bInRipristinoFocus is True only around the Focus call, and the Finally clears it
                     ' even if Focus throws.
-                    QGBscwmitY = True
+                    bInRipristinoFocus = True
                     Call CType(pnChild.Controls(0), NTSUIFORM).oCtrlFocusBeforeShowModalform.Focus()
-                    QGBscwmitY = False
+                    bInRipristinoFocus = False
                     Call frmMain_GotFocus(CType(pnChild.Controls(0), NTSUIFORM).oCtrlFocusBeforeShowModalform, New EventArgs())
                 End If
             End If
         Catch e1 As Exception
             MessageBox.Show(Me, e1.ToString, TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         Finally
-            QGBscwmitY = False
+            bInRipristinoFocus = False
         End Try
     End Function
 

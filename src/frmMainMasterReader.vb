@@ -296,7 +296,7 @@ Partial Public Class frmMain
             ChiudiMenuToolbar()
             NascondiComboGrid()
             If oUYsOfyCgf Then Exit Sub
-            If QGBscwmitY Then Exit Sub
+            If bInRipristinoFocus Then Exit Sub
             If kgMsaoMf3K Then Exit Sub
             If HaqsTpkdKI Then Exit Sub
             If e Is Nothing Then Exit Sub
