@@ -1,12 +1,12 @@
 Partial Public Class frmMain
     Inherits NTSFORM
 
-    ' Layout options kept across builds: split screens (Vlgsk2GphL), a menu form that locks the
-    ' open-screens list (pVtrXamlxr), the back colour of "_CC" panels, and the timer that runs
+    ' Layout options kept across builds: split screens (bSchermoSplittato), a menu form that locks the
+    ' open-screens list (bMenuBloccaLista), the back colour of "_CC" panels, and the timer that runs
     ' once a large zoom panel is shown.
-    Private Vlgsk2GphL As Boolean
-    Private pVtrXamlxr As Boolean
-    Private h3yrueU14j As Color
+    Private bSchermoSplittato As Boolean
+    Private bMenuBloccaLista As Boolean
+    Private ColorPannelliCC As Color
     Private WithEvents mktGrpZOOMP As New Timer
 
     ''' <summary>
@@ -114,8 +114,8 @@ Partial Public Class frmMain
                             Case "PANEL"
                                 oCtl = New ZALLAVEXPanel
                                 ' The SizeChanged handler for panels, group boxes and grids is
-                                ' attached only when Vlgsk2GphL is False. Forms always get it.
-                                If Vlgsk2GphL = False Then
+                                ' attached only when bSchermoSplittato is False. Forms always get it.
+                                If bSchermoSplittato = False Then
                                     AddHandler oCtl.SizeChanged, AddressOf Me.frmMain_ControlStateChanged
                                 End If
 
@@ -131,7 +131,7 @@ Partial Public Class frmMain
                             Case "PANELFLOW"
                                 oCtl = New ZALLAVEXPanel
                                 CType(oCtl, ZALLAVEXPanel).bFlowLayout = True
-                                If Vlgsk2GphL = False Then
+                                If bSchermoSplittato = False Then
                                     AddHandler oCtl.SizeChanged, AddressOf Me.frmMain_ControlStateChanged
                                 End If
 
@@ -187,7 +187,7 @@ Partial Public Class frmMain
                             Case "GROUPBOX"
                                 oCtl = New ZALLAVEXGroupBox
                                 AddHandler oCtl.Click, AddressOf Me.Form_Leave
-                                If Vlgsk2GphL = False Then
+                                If bSchermoSplittato = False Then
                                     AddHandler oCtl.SizeChanged, AddressOf Me.frmMain_ControlStateChanged
                                 End If
 
@@ -204,8 +204,8 @@ Partial Public Class frmMain
                                 'AUMENTO LA LARGHEZZA DEL PULSANTE DEL COMBO
                                 CType(oCtl, ZALLAVEXComboBox).Properties.Buttons(0).Width = NN(16)
 
-                                ' Combo boxes use sdK6b2FbkS for Click instead of the shared
-                                ' Ow76Uqmrt1.
+                                ' Combo boxes use Combo_CaricaVoci for Click instead of the shared
+                                ' Form_Leave.
                                 AddHandler oCtl.Click, AddressOf Me.Combo_CaricaVoci
                             Case "LISTBOX"
                                 oCtl = New ZALLAVEXListBox
@@ -236,7 +236,7 @@ Partial Public Class frmMain
                             Case "GRID"
                                 oCtl = New ZALLAVEXGrid
                                 lstGrid.Add(oCtl)
-                                If Vlgsk2GphL = False Then
+                                If bSchermoSplittato = False Then
                                     AddHandler oCtl.SizeChanged, AddressOf Me.frmMain_ControlStateChanged
                                 End If
 
@@ -359,7 +359,7 @@ Partial Public Class frmMain
                         ' Naming rules: "_CC" gets its own back colour, and "_DesLook" and "_Abi"
                         ' are never tab stops.
                         If oCtl.Name.EndsWith("_CC") Then
-                            oCtl.BackColor = h3yrueU14j
+                            oCtl.BackColor = ColorPannelliCC
                         End If
                         If oCtl.Name.EndsWith("_DesLook") Then
                             oCtl.TabStop = False
@@ -891,7 +891,7 @@ Partial Public Class frmMain
                         Select Case valore
                             Case "CLICK"
                                 ' The bSubmenu flag is read at this moment, so SUBMENU must come
-                                ' before ADDEVENT=CLICK; otherwise the plain handler msWSMjxwyT is
+                                ' before ADDEVENT=CLICK; otherwise the plain handler frmMain_MouseUP is
                                 ' attached. Clicks are wired through MouseUp, not Click.
                                 If oCtl.GetType.ToString = "SytaVan.ZALLAVEXButton" AndAlso CType(oCtl, ZALLAVEXButton).bSubmenu Then
                                     AddHandler oCtl.MouseUp, AddressOf Me.Controllo_MouseClick
@@ -903,7 +903,7 @@ Partial Public Class frmMain
                             Case "DBLCLICK"
                                 AddHandler oCtl.MouseDoubleClick, AddressOf Me.frmMain_MouseDown
                             Case "ENTER"    'controllo insert-update_x tiporecord tbNDoc
-                                ' Enter is wired only when D21SDbBic5 returns True for the
+                                ' Enter is wired only when ControlUI returns True for the
                                 ' control.
                                 If ControlUI(oCtl) = True Then
                                     AddHandler oCtl.Enter, AddressOf Me.frmMain_GotFocus
@@ -937,9 +937,9 @@ Partial Public Class frmMain
             If Not oFormCreata Is Nothing Then
                 ' Final layout applies only to a form created by this call.
                 Dim oPnlLook As ZALLAVEXPanel = CType(oFormCreata.Controls("_CC"), ZALLAVEXPanel)
-                ' frmMenu1 with empty text while pVtrXamlxr is set disables liChilds. It also sets
+                ' frmMenu1 with empty text while bMenuBloccaLista is set disables liChilds. It also sets
                 ' bSaveState, which keeps it out of liChilds below.
-                If oFormCreata.Name = "frmMenu1" And oFormCreata.Text = "" And pVtrXamlxr = True Then
+                If oFormCreata.Name = "frmMenu1" And oFormCreata.Text = "" And bMenuBloccaLista = True Then
                     liChilds.Enabled = False
                     bSaveState = True
                 End If
@@ -950,7 +950,7 @@ Partial Public Class frmMain
                 ' pnRiepilogo1, Panel2 and Panel3 as direct children. A missing one throws into
                 ' the Catch.
                 If oFormCreata.Name = "frmVetrina" Then
-                    If Vlgsk2GphL = True Then
+                    If bSchermoSplittato = True Then
                         oFormCreata.Controls("lbCaption").Dock = DockStyle.Top
                     End If
 
@@ -1092,7 +1092,7 @@ Partial Public Class frmMain
                         End If
 
                     End If
-                    ' An empty Text marks a program popup, which is not announced with PXwSLNSw1k.
+                    ' An empty Text marks a program popup, which is not announced with AggiornaChildAttivo.
                     If oFormCreata.Text = "" Then
                         'INDICA UN POPUP DEL PROGRAMMA 
                     Else
@@ -1165,7 +1165,7 @@ Partial Public Class frmMain
                         Exit For
                     End If
                 Next
-                If Vlgsk2GphL Then
+                If bSchermoSplittato Then
                     'se splittato sposta verso l'alto
                     pnChild.VerticalScroll.Value = 0
                     pnChild.HorizontalScroll.Value = 0
