@@ -1,13 +1,13 @@
 Partial Public Class frmMain
     Inherits NTSFORM
-    Dim GdirUCbniA As DevExpress.XtraEditors.DateEdit
-    Dim RBnsdObHSY As Boolean
-    Dim Ae6sh1n7Av As Boolean
+    Dim dtEditNonUsato As DevExpress.XtraEditors.DateEdit
+    Dim bNonUsato As Boolean
+    Dim bInRipristinoForm As Boolean
     ''' <summary>
     ''' Another name of nScala, the scale factor applied only to vertical values (Height in SetSize
     ''' and Top in SetLocation; widths and lefts are used as received). Nothing uses it.
     ''' </summary>
-    Dim S85r9WTGIw As Decimal
+    Dim nScalaVerticale As Decimal
 
 
     ''' <summary>
@@ -142,9 +142,9 @@ Partial Public Class frmMain
                 pnChildNascondi(sender)
                 ' The flag is True only around the Add and is cleared before focus and
                 ' pnChildVisualizza run.
-                Ae6sh1n7Av = True
+                bInRipristinoForm = True
                 pnChild.Controls.Add(lstChildZorder(i).Form)
-                Ae6sh1n7Av = False
+                bInRipristinoForm = False
                 lstChildZorder(i).Form.BringToFront()
 
                 lstChildZorder(i).Form.Enabled = True
@@ -178,9 +178,9 @@ Partial Public Class frmMain
             If i = nIndex Then
                 Dim sender As Control = Nothing
                 pnChildNascondi(sender)
-                Ae6sh1n7Av = True
+                bInRipristinoForm = True
                 pnChild.Controls.Add(lstChildZorder(i).Form)
-                Ae6sh1n7Av = False
+                bInRipristinoForm = False
 
                 lstChildZorder(i).Form.BringToFront()
 

@@ -199,10 +199,10 @@ Partial Public Class frmMain
         Try
             ChiudiMenuToolbar()
             NascondiComboGrid()
-            ' With Ae6sh1n7Av set, the move is undone. bInChangeRow stops the reset of
+            ' With bInRipristinoForm set, the move is undone. bInChangeRow stops the reset of
             ' FocusedRowHandle from re-entering here. With m Nothing, as from ControlloGotFocus,
             ' nothing is undone.
-            If Ae6sh1n7Av Then
+            If bInRipristinoForm Then
                 If Not CType(e, ZALLAVEXGridView).bInChangeRow Then
                     If Not m Is Nothing Then
                         CType(e, ZALLAVEXGridView).bInChangeRow = True
