@@ -384,7 +384,7 @@ Partial Public Class frmMain
                         ' only after the control is visible.
                         If oCtrl.Height > 200 Or oCtrl.Width > 200 Then
                             timerAttivo = True
-                            mktGrpZOOMP.Tag = Nothing
+                            TimerZoomPanel.Tag = Nothing
                             pnChildNascondi(oCtrl)
                         End If
                     End If
@@ -399,7 +399,7 @@ Partial Public Class frmMain
             ' Any value other than cTRUE hides the control.
             oCtrl.Visible = IIf(strValue = cTRUE, True, False)
             If timerAttivo Then
-                mktGrpZOOMP.Start()
+                TimerZoomPanel.Start()
             End If
             If oCtrl.GetType().ToString = "SytaVan.ZALLAVEXTextBox" Then
                 If Not CType(oCtrl, ZALLAVEXTextBox).oCmdZoom Is Nothing Then

@@ -7,7 +7,7 @@ Partial Public Class frmMain
     Private bSchermoSplittato As Boolean
     Private bMenuBloccaLista As Boolean
     Private ColorPannelliCC As Color
-    Private WithEvents mktGrpZOOMP As New Timer
+    Private WithEvents TimerZoomPanel As New Timer
 
     ''' <summary>
     ''' Builds controls from strRespond, a "|"-separated list of KEY=VALUE commands. A CTRL command
