@@ -17,7 +17,7 @@ Imports DevExpress.XtraGrid.Views.Grid
 
 Partial Public Class frmMain
   Inherits NTSFORM
-  Private AppearaceColor As Color
+  Private AppearanceColor As Color
 
   Public Sub SetEnable(ByVal ctrl As Control, ByVal bEnable As Boolean)
     ' This matches the exact runtime type name, so subclasses fall through and are left untouched.
@@ -65,7 +65,7 @@ Partial Public Class frmMain
           ctrl.BackColor = Color.Transparent
         Else
           ctrl.Enabled = False
-          ctrl.BackColor = AppearaceColor
+          ctrl.BackColor = AppearanceColor
         End If
       Case "SytaVan.ZALLAVEXTabControl"
         ctrl.Enabled = bEnable
