@@ -16,11 +16,11 @@ Partial Public Class frmMain
             ' first to keep a reload from duplicating them.
             cbProfili.Properties.Items.Clear()
             liConfig.Items.Clear()
-            dsConfigurazione.Tables("t_profili").Clear()
+            dsConfigurazione.Tables(SOLNONEXControllo_User_Java7__Key).Clear()
 
-            dsConfigurazione.Tables("t_config").Clear()
+            dsConfigurazione.Tables(SBC2015.TABLE_REG).Clear()
 
-            Dim srSerial As New StreamReader(Application.StartupPath & "\Config.dll")
+            Dim srSerial As New StreamReader(Application.StartupPath & SBC2015.REG_FILE)
             Dim cnf As String = srSerial.ReadToEnd
             srSerial.Close()
             srSerial.Dispose()
@@ -28,7 +28,7 @@ Partial Public Class frmMain
 
             ' Text containing "t_config" is parsed as XML directly. Any other text goes through
             ' Decodifica and is then decoded from Base64 as UTF-8.
-            If cnf.Contains("t_config") = False Then
+            If cnf.Contains(SBC2015.TABLE_REG) = False Then
                 Decodifica(cnf)
                 cnf = System.Text.Encoding.UTF8.GetString(Convert.FromBase64String(cnf))
             End If
@@ -39,7 +39,7 @@ Partial Public Class frmMain
             ms = Nothing
             dsConfigurazione.AcceptChanges()
 
-            For Each dr As DataRow In dsConfigurazione.Tables("t_profili").Rows
+            For Each dr As DataRow In dsConfigurazione.Tables(SOLNONEXControllo_User_Java7__Key).Rows
                 If dr("idtablet").ToString.Trim <> "" Then
                     ' Both lists receive the same entries in the same order, and
                     ' liConfig_SelectedIndexChanged relies on their indices matching. Rows with a
@@ -54,13 +54,13 @@ Partial Public Class frmMain
             ' current choices. If a key repeats, the last row wins.
             If ricarica = False Then
 
-                For Each dr As DataRow In dsConfigurazione.Tables("t_config").Rows
+                For Each dr As DataRow In dsConfigurazione.Tables(SBC2015.TABLE_REG).Rows
                     If dr("key").ToString = "SKIN_MENU" Then
                         cbProfili.Text = dr("value").ToString
                     End If
                 Next
 
-                For Each dr As DataRow In dsConfigurazione.Tables("t_config").Rows
+                For Each dr As DataRow In dsConfigurazione.Tables(SBC2015.TABLE_REG).Rows
                     If dr("key").ToString = "SKIN_STYLE" Then
                         cbStyle.Text = dr("value").ToString
                     End If
@@ -82,13 +82,13 @@ Partial Public Class frmMain
         oLookAndFeel.LookAndFeel.SkinName = cbStyle.Text
         ' Each channel is darkened by 30 and clamped at 0, so pnLeft is darker than the form.
         ' (40,20,100) gives (10,0,70).
-        Dim dum1 As Integer = BackColor.R - 30
-        Dim dum2 As Integer = BackColor.G - 30
-        Dim dum3 As Integer = BackColor.B - 30
-        If dum1 < 0 Then dum1 = 0
-        If dum2 < 0 Then dum2 = 0
-        If dum3 < 0 Then dum3 = 0
-        pnLeft.BackColor = Color.FromArgb(255, dum1, dum2, dum3)
+        Dim nRosso As Integer = BackColor.R - 30
+        Dim nVerde As Integer = BackColor.G - 30
+        Dim nBlu As Integer = BackColor.B - 30
+        If nRosso < 0 Then nRosso = 0
+        If nVerde < 0 Then nVerde = 0
+        If nBlu < 0 Then nBlu = 0
+        pnLeft.BackColor = Color.FromArgb(255, nRosso, nVerde, nBlu)
         If cmdConn.Enabled = False Then
             WriteRegedit()
         End If
@@ -125,12 +125,12 @@ Partial Public Class frmMain
             ImpostaIconaStdCheck(frmconf.ckTablet8)
             ImpostaIconaStdCheck(frmconf.ckTablet9)
 
-            If dsConfigurazione.Tables("t_profili").Rows.Count > 0 Then
-                For cont = 0 To dsConfigurazione.Tables("t_profili").Rows.Count - 1
+            If dsConfigurazione.Tables(SOLNONEXControllo_User_Java7__Key).Rows.Count > 0 Then
+                For cont = 0 To dsConfigurazione.Tables(SOLNONEXControllo_User_Java7__Key).Rows.Count - 1
                     ' The dialog has controls only for slots 0 to 9, so at most ten rows are
                     ' shown.
                     If cont = 10 Then Exit For
-                    Dim dr As DataRow = dsConfigurazione.Tables("t_profili").Rows(cont)
+                    Dim dr As DataRow = dsConfigurazione.Tables(SOLNONEXControllo_User_Java7__Key).Rows(cont)
                     ' Controls(name) looks only at direct children of frmconf, so every slot
                     ' control must sit directly on the form.
                     frmconf.Controls("edDescr" + cont.ToString).Text = dr("idtablet").ToString
@@ -161,13 +161,13 @@ Partial Public Class frmMain
             ' profile.
             Dim idprofilo As String = cbProfili.Text
 
-            dsConfigurazione.Tables("t_profili").Clear()
+            dsConfigurazione.Tables(SOLNONEXControllo_User_Java7__Key).Clear()
 
             ' Exactly ten rows are written. Blank slots stay in the table and are filtered out of
             ' the lists on reload.
             For cont = 0 To 9
-                dsConfigurazione.Tables("t_profili").Rows.Add(dsConfigurazione.Tables("t_profili").NewRow)
-                Dim dr As DataRow = dsConfigurazione.Tables("t_profili").Rows(dsConfigurazione.Tables("t_profili").Rows.Count - 1)
+                dsConfigurazione.Tables(SOLNONEXControllo_User_Java7__Key).Rows.Add(dsConfigurazione.Tables(SOLNONEXControllo_User_Java7__Key).NewRow)
+                Dim dr As DataRow = dsConfigurazione.Tables(SOLNONEXControllo_User_Java7__Key).Rows(dsConfigurazione.Tables(SOLNONEXControllo_User_Java7__Key).Rows.Count - 1)
                 'riempimento tabella
                 dr("idtablet") = frmconf.Controls("edDescr" + cont.ToString).Text.Trim
                 dr("porta") = frmconf.Controls("edServer" + cont.ToString).Text.Trim
@@ -265,7 +265,7 @@ Partial Public Class frmMain
             If sParametri = "" Or sParametri.StartsWith("Dossier:") Then
                 ' Single quotes are doubled so the profile name stays one literal inside the
                 ' filter expression.
-                righe = dsConfigurazione.Tables("t_profili").Select("idtablet='" + cbProfili.Text.Replace("'", "''") + "'")
+                righe = dsConfigurazione.Tables(SOLNONEXControllo_User_Java7__Key).Select("idtablet='" + cbProfili.Text.Replace("'", "''") + "'")
                 pagina = righe(0).Item("pagina").ToString
             Else
                 ' Each step drops one space-separated token, so three steps keep everything after
