@@ -21,13 +21,13 @@ Partial Public Class frmMain
 
 
         ' Values cannot contain "|". Parts without "=" are skipped below.
-        Dim comands As String() = strRespond.Split("|")
+        Dim strComandi As String() = strRespond.Split("|")
         Dim chiave As String = ""
         Dim valore As String = ""
         Dim oCtl As Control = Nothing
         Dim oFormBack As Control = Nothing
         Dim i As Integer = 0
-        Dim strGC As String = ""
+        Dim strNomeCtrl As String = ""
 
         ' Stays True for the whole build and is set back to False in the Finally block, also after
         ' an error.
@@ -35,18 +35,18 @@ Partial Public Class frmMain
 
         Dim lstGrid As New ArrayList
         Dim lstTreeview As New ArrayList
-        Dim dttForm As New DataTable
-        Dim oCombo As Control = Nothing
+        Dim dttInputValue As New DataTable
+        Dim oCtlPrimoFocus As Control = Nothing
 
-        Dim strSplitter As New System.Text.StringBuilder
+        Dim sbContenitoriSospesi As New System.Text.StringBuilder
 
         Dim bTabFocus As Boolean = False
-        Dim strPC As String = ""
-        Dim strNomeTemp As String = ""
-        Dim strCTL As String = ""
+        Dim strUltimoCmd As String = ""
+        Dim strPenultimoCmd As String = ""
+        Dim strTerzultimoCmd As String = ""
         Dim oCmdCC As Control = Nothing
         Dim oCmdCCForm As Control = Nothing
-        Dim oOld As Control = Nothing
+        Dim oCtlFocus As Control = Nothing
         Dim oPnZoom As Control = Nothing
         Dim oPnParent As Control = Nothing
         Try
@@ -72,27 +72,27 @@ Partial Public Class frmMain
                 WriteLog("CreaChild SU PULSANTE MENU")
             End If
 
-            For i = 0 To comands.Length - 1
-                Dim n As Integer = comands(i).IndexOf("=")
+            For i = 0 To strComandi.Length - 1
+                Dim n As Integer = strComandi(i).IndexOf("=")
                 If n = -1 Then Continue For
-                chiave = comands(i).Substring(0, n).Trim
+                chiave = strComandi(i).Substring(0, n).Trim
                 ' The value keeps everything after the first "=" and is not trimmed, so values may
                 ' contain "=", as in the SMARTART flags.
-                valore = comands(i).Substring(n + 1)
+                valore = strComandi(i).Substring(n + 1)
                 ' Keeps the last three raw commands for the error message. While command C runs
-                ' after A and B, strPC is C, strNomeTemp is B and strCTL is A.
-                strCTL = strNomeTemp
-                strNomeTemp = strPC
-                strPC = comands(i)
+                ' after A and B, strUltimoCmd is C, strPenultimoCmd is B and strTerzultimoCmd is A.
+                strTerzultimoCmd = strPenultimoCmd
+                strPenultimoCmd = strUltimoCmd
+                strUltimoCmd = strComandi(i)
                 Select Case chiave
                     Case "CTRL"
                         oCtl = Nothing
                         ' CTRL value fields: index 0 is the control type, index 1 is the parent
                         ' name after its first 7 characters, and index 2 is the control name after
                         ' its first 5 characters.
-                        Dim oNewComand As String() = valore.Split(";")
+                        Dim strCampiCtrl As String() = valore.Split(";")
 
-                        Select Case oNewComand(0)
+                        Select Case strCampiCtrl(0)
                             Case "FORM"
                                 oCtl = New NTSUIFORM
                                 ' The first FORM of a build started without a form becomes
@@ -152,12 +152,12 @@ Partial Public Class frmMain
                                 oCtl = New ZALLAVEXTextBox
                                 oCtl.Font = New Font(oCtl.Font.Name, CSng(NN(14)))
 
-                                CType(oCtl, ZALLAVEXTextBox).setType(oNewComand(0))
+                                CType(oCtl, ZALLAVEXTextBox).setType(strCampiCtrl(0))
 
                                 ' Multiline is on for every text type. Turning WordWrap off keeps
                                 ' the non-memo types on a single line.
                                 CType(oCtl, ZALLAVEXTextBox).Multiline = True
-                                If oNewComand(0) = "MEMO" Then
+                                If strCampiCtrl(0) = "MEMO" Then
                                     CType(oCtl, ZALLAVEXTextBox).bMemo = True
                                     CType(oCtl, ZALLAVEXTextBox).ScrollBars = ScrollBars.Vertical
                                 Else
@@ -173,7 +173,7 @@ Partial Public Class frmMain
                             Case "PASSWORD"
                                 oCtl = New ZALLAVEXTextBox
                                 oCtl.Font = New Font(oCtl.Font.Name, CSng(NN(14)))
-                                CType(oCtl, ZALLAVEXTextBox).setType(oNewComand(0))
+                                CType(oCtl, ZALLAVEXTextBox).setType(strCampiCtrl(0))
                                 CType(oCtl, ZALLAVEXTextBox).Multiline = False
                                 CType(oCtl, ZALLAVEXTextBox).bMemo = True
                                 CType(oCtl, ZALLAVEXTextBox).ScrollBars = ScrollBars.Vertical
@@ -345,13 +345,13 @@ Partial Public Class frmMain
                                 ' An unknown type is replaced by a panel so the keys that follow
                                 ' still have a control. Keys that cast to a specific type will
                                 ' then fail into the Catch.
-                                MessageBox.Show(Me, "NO IMPLEMENTATO " & oNewComand(0) & " CONTATTARE FABRIKAM.", TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                                MessageBox.Show(Me, "NO IMPLEMENTATO " & strCampiCtrl(0) & " CONTATTARE FABRIKAM.", TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Warning)
                                 oCtl = New ZALLAVEXPanel
 
                         End Select
                         ' Kept before naming so the error message can name the control.
-                        strGC = oNewComand(2).Substring(5)
-                        oCtl.Name = oNewComand(2).Substring(5)
+                        strNomeCtrl = strCampiCtrl(2).Substring(5)
+                        oCtl.Name = strCampiCtrl(2).Substring(5)
                         If oCtl.Name = "lbCaption" Then
                             SettaColoreLbCaption(oCtl)
                             CType(oCtl, Label).TextAlign = ContentAlignment.MiddleLeft
@@ -378,7 +378,7 @@ Partial Public Class frmMain
 
                         If oCtl.GetType.ToString = "SytaVan.ZALLAVEXGrid" Then
                             'RINOMINARE LA default view ALL'INTERNO DEL RELATIVO GRID
-                            CType(oCtl, ZALLAVEXGrid).oView.Name = "grv" & oNewComand(2).Substring(7)
+                            CType(oCtl, ZALLAVEXGrid).oView.Name = "grv" & strCampiCtrl(2).Substring(7)
                         End If
 
 
@@ -390,14 +390,14 @@ Partial Public Class frmMain
                         If oCtl.GetType.ToString = "SytaVan.ZALLAVEXPanel" Or oCtl.GetType.ToString = "SytaVan.ZALLAVEXSplitter" Or oCtl.GetType.ToString = "SytaVan.ZALLAVEXGroupBox" Or oCtl.GetType.ToString = "SytaVan.ZALLAVEXTabControl" Or oCtl.GetType.ToString = "SytaVan.ZALLAVEXTabPage" Then
 
                             'aggiungere alla lista con il ; e alla fine anche il resume layout
-                            strSplitter.Append(oCtl.Name & ";")
+                            sbContenitoriSospesi.Append(oCtl.Name & ";")
                             ' Suspended containers are recorded by name, separated by ";", and
                             ' resumed at the end by searching for that name. A duplicate name
                             ' resumes only the first match, and a name containing ";" is split
                             ' apart.
                             oCtl.SuspendLayout()
                         End If
-                        If oNewComand(1).Substring(7).Trim = "" Then
+                        If strCampiCtrl(1).Substring(7).Trim = "" Then
                             ' The loop runs backwards because RemoveAt(n) shifts the later
                             ' indexes. The showcase form is the one that stays: when frmVetrina is
                             ' being built, the other forms stay in pnChild and are disabled below.
@@ -431,16 +431,16 @@ Partial Public Class frmMain
                             ' Parent lookup order is: oFormBack itself, then its descendants, then
                             ' oForm itself or its descendants. When oForm is Nothing, the last
                             ' control in pnChild is used instead.
-                            If oFormBack.Name = oNewComand(1).Substring(7).Trim Then
+                            If oFormBack.Name = strCampiCtrl(1).Substring(7).Trim Then
                                 oCtl.Parent = oFormBack
                             Else
-                                Dim oCtlsF As Control() = oFormBack.Controls.Find(oNewComand(1).Substring(7).Trim, True)
+                                Dim oCtlsF As Control() = oFormBack.Controls.Find(strCampiCtrl(1).Substring(7).Trim, True)
                                 If oCtlsF.Length = 0 Then
                                     If Not oForm Is Nothing Then
-                                        If oForm.Name = oNewComand(1).Substring(7).Trim Then
+                                        If oForm.Name = strCampiCtrl(1).Substring(7).Trim Then
                                             oCtl.Parent = oForm
                                         Else
-                                            oCtlsF = oForm.Controls.Find(oNewComand(1).Substring(7).Trim, True)
+                                            oCtlsF = oForm.Controls.Find(strCampiCtrl(1).Substring(7).Trim, True)
                                         End If
                                     Else
                                         If pnChild.Controls.Count > 0 Then
@@ -452,11 +452,11 @@ Partial Public Class frmMain
                                             ' at the end, and the search for suspended containers.
                                             oForm = pnChild.Controls.Item(pnChild.Controls.Count - 1)
                                         End If
-                                        If oForm.Name = oNewComand(1).Substring(7).Trim Then
+                                        If oForm.Name = strCampiCtrl(1).Substring(7).Trim Then
                                             oCtl.Parent = oForm
                                         Else
                                             'cerco se esiste solo nell'ultimo form creato
-                                            oCtlsF = oForm.Controls.Find(oNewComand(1).Substring(7).Trim, True)
+                                            oCtlsF = oForm.Controls.Find(strCampiCtrl(1).Substring(7).Trim, True)
                                         End If
 
                                     End If
@@ -521,17 +521,17 @@ Partial Public Class frmMain
                     Case "PASSWORDCHAR"
                         CType(oCtl, ZALLAVEXTextBox).PasswordChar = CChar(IIf(valore = "STD", "*", ""))
                     Case "TABINDEX"
-                        ' oCombo keeps the tab-stop, enabled control with the lowest TabIndex seen
+                        ' oCtlPrimoFocus keeps the tab-stop, enabled control with the lowest TabIndex seen
                         ' so far, and it gets focus at the end. TabStop and Enabled are read when
                         ' TABINDEX arrives, so TABSTOP or ENABLED commands sent after it are not
                         ' taken into account.
                         oCtl.TabIndex = valore
                         If oCtl.TabStop = True And oCtl.Enabled = True Then
-                            If oCombo Is Nothing = True Then
-                                oCombo = oCtl
+                            If oCtlPrimoFocus Is Nothing = True Then
+                                oCtlPrimoFocus = oCtl
                             Else
-                                If oCombo.TabIndex > oCtl.TabIndex Then
-                                    oCombo = oCtl
+                                If oCtlPrimoFocus.TabIndex > oCtl.TabIndex Then
+                                    oCtlPrimoFocus = oCtl
                                 End If
                             End If
 
@@ -600,7 +600,7 @@ Partial Public Class frmMain
                         End If
 
                     Case "FONTFAMILY"
-                        oCtl.Font = New Font(CStr(valore), oCtl.Font.Size, oCtl.Font.Style)
+                        oCtl.Font = New Font(valore, oCtl.Font.Size, oCtl.Font.Style)
 
                     Case "FONTBOLD"
                         ' The value is ignored and the style is replaced by Bold alone, dropping
@@ -612,11 +612,11 @@ Partial Public Class frmMain
                         setForeColor(oCtl, valore)
                     Case "INPUTVALUE"
                         'valori da applicare al termine della creazione
-                        If dttForm.Columns.Count = 0 Then
-                            dttForm.Columns.Add("INPUTVALUE", GetType(String))
-                            dttForm.Columns.Add("CTL", GetType(Object))
+                        If dttInputValue.Columns.Count = 0 Then
+                            dttInputValue.Columns.Add("INPUTVALUE", GetType(String))
+                            dttInputValue.Columns.Add("CTL", GetType(Object))
                         End If
-                        dttForm.Rows.Add(New Object() {valore, oCtl})
+                        dttInputValue.Rows.Add(New Object() {valore, oCtl})
                     Case "IMAGE"
                         SetImage(CType(oFormBack, NTSUIFORM), oCtl, valore, True)
                     Case "IMAGEZOOM"
@@ -837,16 +837,16 @@ Partial Public Class frmMain
 
                     Case "SETFOCUS"
                         ' Skipped when the first control in pnChild has this name. A name that is
-                        ' not found is ignored. The control found is kept in oOld and focused
-                        ' again in the Finally block, ahead of oCombo.
+                        ' not found is ignored. The control found is kept in oCtlFocus and focused
+                        ' again in the Finally block, ahead of oCtlPrimoFocus.
                         If pnChild.Controls.Count > 0 Then
                             If pnChild.Controls(0).Name <> valore Then
                                 Try
-                                    oOld = CType(oFormBack, NTSUIFORM).Controls.Find(valore, True)(0)
-                                    If oOld.GetType.ToString.Contains("SytaVan.ZALLAVEXTabPage") Then
-                                        CType(oOld, ZALLAVEXTabPage).TabControl.SelectedTabPage = CType(oOld, ZALLAVEXTabPage)
+                                    oCtlFocus = CType(oFormBack, NTSUIFORM).Controls.Find(valore, True)(0)
+                                    If oCtlFocus.GetType.ToString.Contains("SytaVan.ZALLAVEXTabPage") Then
+                                        CType(oCtlFocus, ZALLAVEXTabPage).TabControl.SelectedTabPage = CType(oCtlFocus, ZALLAVEXTabPage)
                                     Else
-                                        oOld.Focus()
+                                        oCtlFocus.Focus()
                                     End If
 
 
@@ -872,13 +872,13 @@ Partial Public Class frmMain
                             ' lower index still replaces it.
                             Dim octlSetFocus As Control() = CType(oFormBack, NTSUIFORM).Controls.Find(valore, True)
                             If octlSetFocus.Length > 0 Then
-                                oCombo = octlSetFocus(0)
+                                oCtlPrimoFocus = octlSetFocus(0)
                             End If
                         End If
                     Case "PNSYNCSCROLLV"
-                        CType(oCtl, ZALLAVEXPanel).SOLNONEXPanelLeftSyncScrollV = CStr(valore)
+                        CType(oCtl, ZALLAVEXPanel).SOLNONEXPanelLeftSyncScrollV = valore
                     Case "PNSYNCSCROLLH"
-                        CType(oCtl, ZALLAVEXPanel).SOLNONEXPanelTopSyncScrollH = CStr(valore)
+                        CType(oCtl, ZALLAVEXPanel).SOLNONEXPanelTopSyncScrollH = valore
                     Case "WORDWRAP"
                         If oCtl.GetType.ToString = "SytaVan.ZALLAVEXCheckBox" Then
                             CType(oCtl, ZALLAVEXCheckBox).Properties.Appearance.TextOptions.WordWrap = DevExpress.Utils.WordWrap.Wrap
@@ -1052,23 +1052,23 @@ Partial Public Class frmMain
                     ' with 3 visible panels of 200 gives (800 - 600) \ 4 = 50, so the lefts are
                     ' 50, 300 and 550. With none visible the divisor is 1.
                     Dim nSpacer As Integer = (oFormCreata.Width - (nTot * oFormCreata.Controls("pnRiepilogo1").Width)) \ (nTot + 1)
-                    Dim nPrjx As Integer = nSpacer
+                    Dim nPosX As Integer = nSpacer
 
                     If oFormCreata.Controls("pnRiepilogo1").Visible = True Then
-                        oFormCreata.Controls("pnRiepilogo1").Left = nPrjx
-                        nPrjx += oFormCreata.Controls("pnRiepilogo1").Width + nSpacer
+                        oFormCreata.Controls("pnRiepilogo1").Left = nPosX
+                        nPosX += oFormCreata.Controls("pnRiepilogo1").Width + nSpacer
                     End If
                     If oFormCreata.Controls("pnTotal").Visible = True Then
-                        oFormCreata.Controls("pnTotal").Left = nPrjx
-                        nPrjx += oFormCreata.Controls("pnTotal").Width + nSpacer
+                        oFormCreata.Controls("pnTotal").Left = nPosX
+                        nPosX += oFormCreata.Controls("pnTotal").Width + nSpacer
                     End If
                     If oFormCreata.Controls("Panel2").Visible = True Then
-                        oFormCreata.Controls("Panel2").Left = nPrjx
-                        nPrjx += oFormCreata.Controls("Panel2").Width + nSpacer
+                        oFormCreata.Controls("Panel2").Left = nPosX
+                        nPosX += oFormCreata.Controls("Panel2").Width + nSpacer
                     End If
                     If oFormCreata.Controls("Panel3").Visible = True Then
-                        oFormCreata.Controls("Panel3").Left = nPrjx
-                        nPrjx += oFormCreata.Controls("Panel3").Width + nSpacer
+                        oFormCreata.Controls("Panel3").Left = nPosX
+                        nPosX += oFormCreata.Controls("Panel3").Width + nSpacer
                     End If
 
 
@@ -1103,18 +1103,18 @@ Partial Public Class frmMain
 
 
             ' The form is looked up from the control, because controls may sit in different forms.
-            For Each Drowz As DataRow In dttForm.Rows
-                Dim oFormInput As Control = FindFormFromControl(Drowz("CTL"))
-                SetImage(CType(oFormInput, NTSUIFORM), Drowz("CTL"), Drowz("INPUTVALUE").ToString, False)
+            For Each drInput As DataRow In dttInputValue.Rows
+                Dim oFormInput As Control = FindFormFromControl(drInput("CTL"))
+                SetImage(CType(oFormInput, NTSUIFORM), drInput("CTL"), drInput("INPUTVALUE").ToString, False)
             Next
             ' One server request per grid, in the form
             ' "form|instance|control|BUILTONCREATION=True", with kgMsaoMf3K reset before each one.
             ' Groups are expanded only after the reply has been processed.
             For n = 0 To lstGrid.Count - 1
                 Dim oFrm As Control = FindFormFromControl(lstGrid(n))
-                Dim TTT As String = oFrm.Name & "|" & CType(oFrm, NTSUIFORM).nIstanceID & "|" & CType(lstGrid(n), ZALLAVEXGrid).Name & "|BUILTONCREATION=True"
+                Dim strRichiesta As String = oFrm.Name & "|" & CType(oFrm, NTSUIFORM).nIstanceID & "|" & CType(lstGrid(n), ZALLAVEXGrid).Name & "|BUILTONCREATION=True"
                 kgMsaoMf3K = False
-                strRespond = InviaRicevi(TTT)
+                strRespond = InviaRicevi(strRichiesta)
                 ProcessServerMessage(strRespond)
                 If CType(CType(lstGrid(n), ZALLAVEXGrid).DefaultView, ZALLAVEXGridView).GroupedColumns.Count > 0 Then
                     CType(CType(lstGrid(n), ZALLAVEXGrid).DefaultView, ZALLAVEXGridView).ExpandAllGroups()
@@ -1122,16 +1122,16 @@ Partial Public Class frmMain
             Next n
             For n = 0 To lstTreeview.Count - 1
                 Dim oFrm As Control = FindFormFromControl(lstTreeview(n))
-                Dim TTT As String = oFrm.Name & "|" & CType(oFrm, NTSUIFORM).nIstanceID & "|" & CType(lstTreeview(n), ZALLAVEXTreeView).Name & "|BUILTONCREATION=True"
+                Dim strRichiesta As String = oFrm.Name & "|" & CType(oFrm, NTSUIFORM).nIstanceID & "|" & CType(lstTreeview(n), ZALLAVEXTreeView).Name & "|BUILTONCREATION=True"
                 kgMsaoMf3K = False
-                strRespond = InviaRicevi(TTT)
+                strRespond = InviaRicevi(strRichiesta)
                 ProcessServerMessage(strRespond)
             Next n
 
 
             ' Containers not found in oFormBack or oForm stay suspended.
-            If strSplitter.ToString.Trim <> "" Then
-                Dim oCtlsSplit As String() = strSplitter.ToString.Split(";")
+            If sbContenitoriSospesi.ToString.Trim <> "" Then
+                Dim oCtlsSplit As String() = sbContenitoriSospesi.ToString.Split(";")
                 For i2 = 0 To oCtlsSplit.Length - 1
                     If oCtlsSplit(i2) <> "" Then
                         Dim oCtlsF As Control() = oFormBack.Controls.Find(oCtlsSplit(i2), True)
@@ -1195,7 +1195,7 @@ Partial Public Class frmMain
 
             Return True
         Catch ex As Exception
-            MessageBox.Show(Me, "ERRORE NEL COSTRUIRE IL MODULO " & strGC & " IN PRESENZA DI ERRORE SEGNALARE LA SEQUENZA DI OPERAZIONI AL CENTRO ASSISTENZA FABRIKAM SRL.  VALUTARE L'IPOTESI DI USCIRE, SI CONSIGLIA DI RIPETERE IL PROCESSO DI ENTRATA NEL PROGRAMMA. " & vbCrLf & strPC & "|" & strCTL & "*" & strNomeTemp & vbCrLf & " TECHNICAL REPORT " & vbCrLf & ex.ToString, TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            MessageBox.Show(Me, "ERRORE NEL COSTRUIRE IL MODULO " & strNomeCtrl & " IN PRESENZA DI ERRORE SEGNALARE LA SEQUENZA DI OPERAZIONI AL CENTRO ASSISTENZA FABRIKAM SRL.  VALUTARE L'IPOTESI DI USCIRE, SI CONSIGLIA DI RIPETERE IL PROCESSO DI ENTRATA NEL PROGRAMMA. " & vbCrLf & strUltimoCmd & "|" & strTerzultimoCmd & "*" & strPenultimoCmd & vbCrLf & " TECHNICAL REPORT " & vbCrLf & ex.ToString, TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Warning)
         Finally
             ' Runs after Return True, after the blank-input return and after errors. Panels are
             ' shown again and the toolbar is arranged before ResumeDrawing, and focus is set only
@@ -1231,15 +1231,15 @@ Partial Public Class frmMain
                     oFormBack.Focus()
                 End If
                 ' A control found by SETFOCUS takes precedence over the tab-order candidate in
-                ' oCombo.
-                If Not oOld Is Nothing Then
-                    oOld.Focus()
-                    oOld = Nothing
+                ' oCtlPrimoFocus.
+                If Not oCtlFocus Is Nothing Then
+                    oCtlFocus.Focus()
+                    oCtlFocus = Nothing
                 Else
-                    If oCombo Is Nothing = False Then
+                    If oCtlPrimoFocus Is Nothing = False Then
 
-                        oCombo.Focus()
-                        oCombo = Nothing
+                        oCtlPrimoFocus.Focus()
+                        oCtlPrimoFocus = Nothing
 
                     End If
                 End If
