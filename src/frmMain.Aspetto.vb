@@ -99,32 +99,32 @@ Partial Public Class frmMain
 
   Public Sub setBackColor(ByVal oCtrl As Control, ByVal strColor As String)
     If oCtrl.Name <> csNomeClasseCustomComponent Then
-      Dim appo() As String
+      Dim strRGBA() As String
       ' Colour text is "R:G:B:A" with alpha last, reordered for FromArgb; "255:0:0:255" gives
       ' opaque red. Parts must convert to integers from 0 to 255, or the call throws.
-      appo = strColor.Split(":")
+      strRGBA = strColor.Split(":")
       If oCtrl.GetType.ToString = "SytaVan.ZALLAVEXButton" Then
-        ' AndAlso keeps an empty string from reaching appo(3), since splitting "" yields one
+        ' AndAlso keeps an empty string from reaching strRGBA(3), since splitting "" yields one
         ' element. Matching csZERO/csNO parts restore the default button look.
-        If strColor.Trim <> "" AndAlso (appo(3) <> csNO Or appo(0) <> csZERO Or appo(1) <> csZERO Or appo(2) <> csZERO) Then
+        If strColor.Trim <> "" AndAlso (strRGBA(3) <> csNO Or strRGBA(0) <> csZERO Or strRGBA(1) <> csZERO Or strRGBA(2) <> csZERO) Then
           CType(oCtrl, ZALLAVEXButton).Appearance.Options.UseBackColor = True
           CType(oCtrl, ZALLAVEXButton).BorderStyle = BorderStyles.HotFlat
-          CType(oCtrl, ZALLAVEXButton).Appearance.BackColor = Color.FromArgb(appo(3), appo(0), appo(1), appo(2))
+          CType(oCtrl, ZALLAVEXButton).Appearance.BackColor = Color.FromArgb(strRGBA(3), strRGBA(0), strRGBA(1), strRGBA(2))
         Else
           CType(oCtrl, ZALLAVEXButton).Appearance.Options.UseBackColor = False
           CType(oCtrl, ZALLAVEXButton).BorderStyle = BorderStyles.Default
         End If
       Else
-        ' Empty or short colour text throws here, because appo needs four elements.
-        oCtrl.BackColor = Color.FromArgb(appo(3), appo(0), appo(1), appo(2))
+        ' Empty or short colour text throws here, because strRGBA needs four elements.
+        oCtrl.BackColor = Color.FromArgb(strRGBA(3), strRGBA(0), strRGBA(1), strRGBA(2))
       End If
     End If
   End Sub
 
   Public Sub setForeColor(ByVal oCtrl As Control, ByVal strColor As String)
-    Dim appo() As String
-    appo = strColor.Split(":")
-    oCtrl.ForeColor = Color.FromArgb(appo(3), appo(0), appo(1), appo(2))
+    Dim strRGBA() As String
+    strRGBA = strColor.Split(":")
+    oCtrl.ForeColor = Color.FromArgb(strRGBA(3), strRGBA(0), strRGBA(1), strRGBA(2))
   End Sub
 
   Public Sub PlaySound(ByRef oFrm As NTSUIFORM, ByVal ctrl As Control, ByVal strValue As String)

@@ -355,10 +355,10 @@ Partial Public Class frmMain
                     ' its own "//#" prefix.
                     nPos = sResp.IndexOf("//#")
                     Do While (nPos > -1)
-                        Dim sXamls As String = sResp.Substring(0, nPos)
+                        Dim sLayout As String = sResp.Substring(0, nPos)
                         ' A layout that fails to build ends the whole process rather than leaving
                         ' a partial screen set.
-                        If Not Me.CreaChild(sXamls, Nothing, False, Nothing) Then
+                        If Not Me.CreaChild(sLayout, Nothing, False, Nothing) Then
                             Process.GetCurrentProcess.Kill()
                             Return False
                         Else

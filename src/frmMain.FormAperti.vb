@@ -124,7 +124,7 @@ Partial Public Class frmMain
 #End Region
 
     Private Function IS_StringToImage(strImg As String) As Drawing.Image
-        Dim i As Drawing.Image
+        Dim imgRisultato As Drawing.Image
         If strImg <> "" Then
             strImg = strImg.Replace(eSFm2vGuYq(23286), eSFm2vGuYq(8798)).Replace(eSFm2vGuYq(23302), eSFm2vGuYq(14874)).Replace(eSFm2vGuYq(23858), eSFm2vGuYq(23874))
 
@@ -140,16 +140,16 @@ Partial Public Class frmMain
             memoryStream = New System.IO.MemoryStream(byteImg)
             ' A copy, since an image read from a stream needs that stream, closed below.
             Using imgLetta As Drawing.Image = Image.FromStream(memoryStream)
-                i = New Bitmap(imgLetta)
+                imgRisultato = New Bitmap(imgLetta)
             End Using
             memoryStream.Close()
             memoryStream.Dispose()
             memoryStream = Nothing
         Else
             ' In Visual Basic, a Nothing string equals "", so it also yields Nothing.
-            i = Nothing
+            imgRisultato = Nothing
         End If
-        Return i
+        Return imgRisultato
     End Function
 
     Public Function IS_ImageToString(ByVal img As Image) As String
@@ -160,12 +160,12 @@ Partial Public Class frmMain
         Dim bm As New Bitmap(img)
         bm.Save(memoryStream, System.Drawing.Imaging.ImageFormat.Png)
         bm.Dispose()
-        Dim a As Byte() = memoryStream.ToArray()
+        Dim bytesPng As Byte() = memoryStream.ToArray()
         memoryStream.Close()
         memoryStream.Dispose()
         memoryStream = Nothing
         ' A prefix is followed by Base64, where every 3 bytes become 4 characters.
-        Return eSFm2vGuYq(23880) & System.Convert.ToBase64String(a)
+        Return eSFm2vGuYq(23880) & System.Convert.ToBase64String(bytesPng)
     End Function
 
 End Class

@@ -18,7 +18,7 @@ Partial Public Class frmMain
     Public Function ChiudiChild(ByRef ctrlStart As Control, bIsForm As Boolean, ByRef bFormModale As Boolean) As Boolean
         Try
             Dim i As Integer
-            Dim sr As String
+            Dim sChiave As String
             ChiudiMenuToolbar()
             If bIsForm Then
                 ' Moves the shared date editor out of the tree before disposal, so disposing the
@@ -41,8 +41,8 @@ Partial Public Class frmMain
                     For i = 0 To liChilds.Items.Count - 1
                         ' The key starts two characters after where cARROW begins and must equal
                         ' Name + cSH + nIstanceID. A modal form has no entry in this list.
-                        sr = liChilds.Items(i).ToString().Substring(liChilds.Items(i).ToString().IndexOf(cARROW) + 2)
-                        If sr = ctrlStart.Name + cSH + CType(ctrlStart, NTSUIFORM).nIstanceID.ToString Then
+                        sChiave = liChilds.Items(i).ToString().Substring(liChilds.Items(i).ToString().IndexOf(cARROW) + 2)
+                        If sChiave = ctrlStart.Name + cSH + CType(ctrlStart, NTSUIFORM).nIstanceID.ToString Then
                             liChilds.Items.RemoveAt(i)
                             Exit For
                         End If
