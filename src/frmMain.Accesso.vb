@@ -28,11 +28,11 @@ Partial Class frmMain
         Dim strMsgRich As String = ""
         Dim strMsgRisp As String = ""
 
-        Dim cmd() As DataRow = Nothing
+        Dim righeProfilo() As DataRow = Nothing
         Dim posDa As Integer = 0
         Dim posA As Integer = 0
 
-        Dim Items() As String = Nothing
+        Dim strCodiciApp() As String = Nothing
 
         Try
             bError = False
@@ -56,7 +56,7 @@ Partial Class frmMain
                 posA = strParAvvio.IndexOf(SOLNONEXParStringa.Spazio, posDa + 1)
                 strUser = strParAvvio.Substring(posDa, posA - posDa).Trim
 
-                Items = strParAvvio.Substring(posA + 1).Split(" "c)
+                strCodiciApp = strParAvvio.Substring(posA + 1).Split(" "c)
 
                 bJava7 = False
                 If dsConfigurazione.Tables(SOLNONEXControllo_User_Java7__Key).Rows.Count > 0 Then
@@ -69,22 +69,22 @@ Partial Class frmMain
                     MessageBox.Show(Me, SOLNONEXPrompt2_Information_Key, TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Return False
                 End If
-                cmd = dsConfigurazione.Tables(SOLNONEXControllo_User_Java7__Key).Select(SOLNONEXControllo_User_Java7__Profilo_Key & cbProfili.Text.Replace(SOLNONEXParStringa.Apice, SOLNONEXParStringa.DueApici) & SOLNONEXParStringa.Apice)
-                If cmd.Length = 0 Then
+                righeProfilo = dsConfigurazione.Tables(SOLNONEXControllo_User_Java7__Key).Select(SOLNONEXControllo_User_Java7__Profilo_Key & cbProfili.Text.Replace(SOLNONEXParStringa.Apice, SOLNONEXParStringa.DueApici) & SOLNONEXParStringa.Apice)
+                If righeProfilo.Length = 0 Then
                     MessageBox.Show(Me, SOLNONEXPrompt2_Information_Key, TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Return False
                 End If
 
-                strAddressIp = cmd(0)(SOLNONEXControllo_User_Java7__AddressIP_Key).ToString.Split(":"c)(0)
-                If cmd(0)(SOLNONEXControllo_User_Java7__AddressIP_Key).ToString.Contains(SOLNONEXParStringa.DueP) Then
-                    iPort = CInt(cmd(0)(SOLNONEXControllo_User_Java7__AddressIP_Key).ToString.Split(":"c)(1))
+                strAddressIp = righeProfilo(0)(SOLNONEXControllo_User_Java7__AddressIP_Key).ToString.Split(":"c)(0)
+                If righeProfilo(0)(SOLNONEXControllo_User_Java7__AddressIP_Key).ToString.Contains(SOLNONEXParStringa.DueP) Then
+                    iPort = CInt(righeProfilo(0)(SOLNONEXControllo_User_Java7__AddressIP_Key).ToString.Split(":"c)(1))
                 Else
                     iPort = 85
                 End If
-                strPwd = cmd(0)(SOLNONEXControllo_User_Java7__Password_Key).ToString
-                strUser = cmd(0)(SOLNONEXControllo_User_Java7__Utente_Key).ToString
-                bJava7 = CBool(cmd(0)(SOLNONEXControllo_User_Java7__Java7_Key).ToString)
-                Items = cmd(0)(SOLNONEXControllo_User_Java7__LicenseSOLNONEX_Key).ToString.Split(" "c)
+                strPwd = righeProfilo(0)(SOLNONEXControllo_User_Java7__Password_Key).ToString
+                strUser = righeProfilo(0)(SOLNONEXControllo_User_Java7__Utente_Key).ToString
+                bJava7 = CBool(righeProfilo(0)(SOLNONEXControllo_User_Java7__Java7_Key).ToString)
+                strCodiciApp = righeProfilo(0)(SOLNONEXControllo_User_Java7__LicenseSOLNONEX_Key).ToString.Split(" "c)
             End If
 
             If nDpi > 96 And bJava7 Then
@@ -146,14 +146,14 @@ Partial Class frmMain
                 Else
                     strMsgRich &= SOLNONEXOperazioniC.LoginC & SOLNONEXParChar.DueP & SOLNONEXOperazioni.LoginI
                 End If
-                If Items.Length > 2 Then
-                    strApplicazioni = Items(0) & SOLNONEXParStringa.PV & Items(1) & SOLNONEXParStringa.PV & Items(2)
+                If strCodiciApp.Length > 2 Then
+                    strApplicazioni = strCodiciApp(0) & SOLNONEXParStringa.PV & strCodiciApp(1) & SOLNONEXParStringa.PV & strCodiciApp(2)
                 Else
-                    If Items.Length > 1 Then
-                        strApplicazioni = Items(0) & SOLNONEXParStringa.PV & Items(1) & SOLNONEXParStringa.PV_Due
+                    If strCodiciApp.Length > 1 Then
+                        strApplicazioni = strCodiciApp(0) & SOLNONEXParStringa.PV & strCodiciApp(1) & SOLNONEXParStringa.PV_Due
                     Else
-                        If Items.Length > 0 Then
-                            strApplicazioni = Items(0) & SOLNONEXParStringa.PV_Uno
+                        If strCodiciApp.Length > 0 Then
+                            strApplicazioni = strCodiciApp(0) & SOLNONEXParStringa.PV_Uno
                         End If
                     End If
                 End If
@@ -300,7 +300,7 @@ Partial Class frmMain
                             IO.File.SetAttributes(strFileUpgrade, IO.FileAttributes.Archive)
                             IO.File.Delete(strFileUpgrade)
                         End If
-                        strMsgRich = SOLNONEXUpgrade_Richiesta_Key & Items(0) & SOLNONEXParStringa.DueP & Me.GetType().Module.Name.ToUpper
+                        strMsgRich = SOLNONEXUpgrade_Richiesta_Key & strCodiciApp(0) & SOLNONEXParStringa.DueP & Me.GetType().Module.Name.ToUpper
                         Me.Cursor = Cursors.WaitCursor
                         strMsgRisp = InviaRicevi(strMsgRich)
                         Dim frmFile As NTSUIFORM = Nothing
