@@ -303,7 +303,7 @@ Public Module CostantiProgramma
     ''' <summary>The name suffix of the zoom panels.</summary>
     Public Const cPARAZOOM As String = "ZOOMP"
 
-    ' Colours, sounds and panels (frmMain.11, ZALLAVEXPanel).
+    ' Colours, sounds and panels (frmMain.Aspetto, ZALLAVEXPanel).
     Public Const csNomeClasseCustomComponent As String = "CustomComponent"
     Public Const csNO As String = "0"
     Public Const csZERO As String = "0"
