@@ -296,7 +296,7 @@ Partial Public Class frmMain
             ChiudiMenuToolbar()
             NascondiComboGrid()
             If bInCreaChild Then Exit Sub
-            If QGBscwmitY Then Exit Sub
+            If bInRipristinoFocus Then Exit Sub
             If bSospendiEventi Then Exit Sub
             If bInRebindGrid Then Exit Sub
             If e Is Nothing Then Exit Sub

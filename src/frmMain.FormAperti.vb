@@ -3,8 +3,8 @@ Imports SytaVan.fg2PJi9rg2PZJTRibT.Jt2rFMj0rAJpW3F0FN
 Partial Public Class frmMain
     Inherits NTSFORM
 
-    Private QGBscwmitY As Boolean
-    Private ELys10iUNi As List(Of FormOpen)
+    Private bInRipristinoFocus As Boolean
+    Private lstChildZorder As List(Of FormOpen)
 
     Private Function TrovaFormAperto(strFormName As String, nIstance As Integer, ByRef oForm As NTSUIFORM) As Boolean
         Try
@@ -31,12 +31,12 @@ Partial Public Class frmMain
             ' The list of opened forms is searched only while the menu panel is disabled.
             If Not pnMenu.Enabled Then
                 Dim i As Integer
-                For i = 0 To ELys10iUNi.Count - 1
-                    If ELys10iUNi(i).Form.Name = strFormName And ELys10iUNi(i).Form.nIstanceID.ToString = nIstance.ToString Then
-                        oForm = ELys10iUNi(i).Form
+                For i = 0 To lstChildZorder.Count - 1
+                    If lstChildZorder(i).Form.Name = strFormName And lstChildZorder(i).Form.nIstanceID.ToString = nIstance.ToString Then
+                        oForm = lstChildZorder(i).Form
                         Return True
                     End If
-                    oCtrl = ELys10iUNi(i).Form
+                    oCtrl = lstChildZorder(i).Form
                     f2 = TrovaFormXX(oCtrl, strFormName, nIstance)
                     If f2 IsNot Nothing Then
                         oForm = CType(f2, NTSUIFORM)
@@ -106,25 +106,25 @@ Partial Public Class frmMain
             ' pnChild must hold at least one control, and the first must be an NTSUIFORM.
             If CType(pnChild.Controls(0), NTSUIFORM).oCtrlFocusBeforeShowModalform IsNot Nothing Then
                 If Not CType(pnChild.Controls(0), NTSUIFORM).oCtrlFocusBeforeShowModalform.Focused Then
-                    ' QGBscwmitY is True only around the Focus call, and the Finally clears it
+                    ' bInRipristinoFocus is True only around the Focus call, and the Finally clears it
                     ' even if Focus throws.
-                    QGBscwmitY = True
+                    bInRipristinoFocus = True
                     Call CType(pnChild.Controls(0), NTSUIFORM).oCtrlFocusBeforeShowModalform.Focus()
-                    QGBscwmitY = False
+                    bInRipristinoFocus = False
                     Call frmMain_GotFocus(CType(pnChild.Controls(0), NTSUIFORM).oCtrlFocusBeforeShowModalform, New EventArgs())
                 End If
             End If
         Catch e1 As Exception
             MessageBox.Show(Me, e1.ToString, TTLMSG, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         Finally
-            QGBscwmitY = False
+            bInRipristinoFocus = False
         End Try
     End Function
 
 #End Region
 
     Private Function IS_StringToImage(strImg As String) As Drawing.Image
-        Dim i As Drawing.Image
+        Dim imgRisultato As Drawing.Image
         If strImg <> "" Then
             strImg = strImg.Replace(eSFm2vGuYq(23286), eSFm2vGuYq(8798)).Replace(eSFm2vGuYq(23302), eSFm2vGuYq(14874)).Replace(eSFm2vGuYq(23858), eSFm2vGuYq(23874))
 
@@ -140,16 +140,16 @@ Partial Public Class frmMain
             memoryStream = New System.IO.MemoryStream(byteImg)
             ' A copy, since an image read from a stream needs that stream, closed below.
             Using imgLetta As Drawing.Image = Image.FromStream(memoryStream)
-                i = New Bitmap(imgLetta)
+                imgRisultato = New Bitmap(imgLetta)
             End Using
             memoryStream.Close()
             memoryStream.Dispose()
             memoryStream = Nothing
         Else
             ' In Visual Basic, a Nothing string equals "", so it also yields Nothing.
-            i = Nothing
+            imgRisultato = Nothing
         End If
-        Return i
+        Return imgRisultato
     End Function
 
     Public Function IS_ImageToString(ByVal img As Image) As String
@@ -160,12 +160,12 @@ Partial Public Class frmMain
         Dim bm As New Bitmap(img)
         bm.Save(memoryStream, System.Drawing.Imaging.ImageFormat.Png)
         bm.Dispose()
-        Dim a As Byte() = memoryStream.ToArray()
+        Dim bytesPng As Byte() = memoryStream.ToArray()
         memoryStream.Close()
         memoryStream.Dispose()
         memoryStream = Nothing
         ' A prefix is followed by Base64, where every 3 bytes become 4 characters.
-        Return eSFm2vGuYq(23880) & System.Convert.ToBase64String(a)
+        Return eSFm2vGuYq(23880) & System.Convert.ToBase64String(bytesPng)
     End Function
 
 End Class

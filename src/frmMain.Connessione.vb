@@ -169,19 +169,19 @@ Partial Public Class frmMain
         Try
             ' The table is cleared first, so the file holds at most one PROFILE and one SKIN row.
             ' An empty combo leaves its key out.
-            Nuisl6yS3B.Tables(SBC2015.TABLE_REG).Clear()
+            dsConfigurazione.Tables(SBC2015.TABLE_REG).Clear()
             If cbProfili.Text <> "" Then
-                Nuisl6yS3B.Tables(SBC2015.TABLE_REG).Rows.Add("SKIN_MENU", cbProfili.Text)
+                dsConfigurazione.Tables(SBC2015.TABLE_REG).Rows.Add("SKIN_MENU", cbProfili.Text)
             End If
             If cbStyle.Text <> "" Then
-                Nuisl6yS3B.Tables(SBC2015.TABLE_REG).Rows.Add("SKIN_STYLE", cbStyle.Text)
+                dsConfigurazione.Tables(SBC2015.TABLE_REG).Rows.Add("SKIN_STYLE", cbStyle.Text)
             End If
 
             Dim sXml As String = ""
             Dim stream As New MemoryStream
             ' The schema is written with the data so the table can be read back with its columns.
             ' The XML is Base64 encoded before Codifica is applied.
-            Nuisl6yS3B.WriteXml(stream, XmlWriteMode.WriteSchema)
+            dsConfigurazione.WriteXml(stream, XmlWriteMode.WriteSchema)
             sXml = Convert.ToBase64String(stream.ToArray)
             Codifica(sXml)
 
@@ -218,9 +218,9 @@ Partial Public Class frmMain
                         End If
                     End If
                     ' The loop runs backwards so indexes stay valid if closing a form removes it
-                    ' from ELys10iUNi.
-                    For k = Me.ELys10iUNi.Count - 1 To 0 Step -1
-                        Me.ChiudiChild(Me.ELys10iUNi(k).Form, True, False)
+                    ' from lstChildZorder.
+                    For k = Me.lstChildZorder.Count - 1 To 0 Step -1
+                        Me.ChiudiChild(Me.lstChildZorder(k).Form, True, False)
                     Next
                     Me.ChiudiChild(pnChild.Controls(0), True, False)
                 End If
@@ -355,10 +355,10 @@ Partial Public Class frmMain
                     ' its own "//#" prefix.
                     nPos = sResp.IndexOf("//#")
                     Do While (nPos > -1)
-                        Dim sXamls As String = sResp.Substring(0, nPos)
+                        Dim sLayout As String = sResp.Substring(0, nPos)
                         ' A layout that fails to build ends the whole process rather than leaving
                         ' a partial screen set.
-                        If Not Me.CreaChild(sXamls, Nothing, False, Nothing) Then
+                        If Not Me.CreaChild(sLayout, Nothing, False, Nothing) Then
                             Process.GetCurrentProcess.Kill()
                             Return False
                         Else
