@@ -260,7 +260,7 @@ Partial Public Class frmMain
     End Sub
 
     ''' <summary>Runs once after SetVisible has shown a large zoom panel: shows what its Tag names (pnChild when Nothing).</summary>
-    Private Sub mktGrpZOOMP_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles TimerZoomPanel.Tick
+    Private Sub TimerZoomPanel_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles TimerZoomPanel.Tick
         TimerZoomPanel.Stop()
         Dim oCtrlTmp As Control = CType(TimerZoomPanel.Tag, Control)
         pnChildVisualizza(oCtrlTmp)
