@@ -15,7 +15,7 @@ Partial Public Class frmMain
 
     Private dtUltimoTasto As Date
 
-    Private nngrN1MdXn As Boolean
+    Private bTastieraNonUsato As Boolean
 
     Private strElencoStampanti As String
     Private bFineStampanti As Boolean
